@@ -199,6 +199,15 @@ Public Class DBConnect
 
     End Function
 
+    ''' <summary>
+    ''' Hands the command's "?" parameters, in their order, to the ODBC command that runs it.
+    ''' </summary>
+    Public Sub CopyParameters(ByVal objOleDbCommand As System.Data.OleDb.OleDbCommand, ByVal objMySqlCommand As Odbc.OdbcCommand)
+        For Each objParameter As OleDb.OleDbParameter In objOleDbCommand.Parameters
+            objMySqlCommand.Parameters.AddWithValue(objParameter.ParameterName, objParameter.Value)
+        Next
+    End Sub
+
     Public Sub MyExecuteNonQuery(
         ByVal objOleDbCommand As System.Data.OleDb.OleDbCommand)
         '------------------------------------------------------------
@@ -209,9 +218,8 @@ Public Class DBConnect
 
 
             Dim objMySqlCommand As New Odbc.OdbcCommand
-            ' Only the command text is copied to the ODBC command, so parameters added to the
-            ' OleDb command never reach MySQL. The same holds in every method below.
             objMySqlCommand.CommandText = RefineQuery(objOleDbCommand.CommandText)
+            CopyParameters(objOleDbCommand, objMySqlCommand)
             objMySqlCommand.CommandType = CommandType.Text
             ' A timeout of 0 lets the command wait without limit. A hung query therefore blocks
             ' the caller instead of failing into the next attempt.
@@ -272,6 +280,7 @@ Public Class DBConnect
 
             Dim objMySqlCommand As New Odbc.OdbcCommand
             objMySqlCommand.CommandText = RefineQuery(objOleDbCommand.CommandText)
+            CopyParameters(objOleDbCommand, objMySqlCommand)
             objMySqlCommand.Connection = objODBCConnection
             objMySqlCommand.CommandType = CommandType.Text
             objMySqlCommand.CommandTimeout = 0
@@ -312,6 +321,7 @@ Public Class DBConnect
 
             Dim objMySqlCommand As New Odbc.OdbcCommand
             objMySqlCommand.CommandText = RefineQuery(objOleDbCommand.CommandText)
+            CopyParameters(objOleDbCommand, objMySqlCommand)
             objMySqlCommand.Connection = objODBCConnection
             objMySqlCommand.CommandType = CommandType.Text
             objMySqlCommand.CommandTimeout = 0
@@ -354,6 +364,7 @@ Public Class DBConnect
 
             Dim objMySqlCommand As New Odbc.OdbcCommand
             objMySqlCommand.CommandText = RefineQuery(objOleDbCommand.CommandText)
+            CopyParameters(objOleDbCommand, objMySqlCommand)
             objMySqlCommand.CommandType = CommandType.Text
             objMySqlCommand.CommandTimeout = 0
             objMySqlCommand.Connection = objODBCConnection
@@ -414,6 +425,7 @@ Public Class DBConnect
 
             Dim objMySqlCommand As New Odbc.OdbcCommand
             objMySqlCommand.CommandText = RefineQuery(objOleDbCommand.CommandText)
+            CopyParameters(objOleDbCommand, objMySqlCommand)
             objMySqlCommand.CommandType = CommandType.Text
             objMySqlCommand.CommandTimeout = 0
             objMySqlCommand.Connection = objODBCConnection

@@ -24,7 +24,7 @@ Public Class CategoryManagement
     ''' caller can show the saved row.
     ''' </summary>
     Public Shared Sub AddCategory(ByVal objCategory As Category, ByRef objError As ErrorObj)
-        Dim dtr As OleDbDataReader
+        Dim dtr As IDataReader
         Try
             With objError
                 ' ValidateCategory opens and closes its own connection, so it runs before setupDB
@@ -175,7 +175,7 @@ Public Class CategoryManagement
         Try
             setupDB()
 
-            Dim dtr As OleDbDataReader
+            Dim dtr As IDataReader
             ' Any active employee row is enough to block the delete. The column value itself is
             ' never read.
             Dim CmdSelect As New OleDbCommand("select 1 as EmployeeStatus From Employees where CategoryId= " & CategoryId & " and RecordStatus=1 ")
@@ -215,7 +215,7 @@ Public Class CategoryManagement
             Dim cmddt As New OleDbCommand()
             cmddt.CommandText = "select * from Categories where CategoryId= ? and RecordStatus=1 "
             cmddt.Parameters.AddWithValue("@CategoryId", objCategory.CategoryId)
-            Dim dtr As OleDbDataReader
+            Dim dtr As IDataReader
             dtr = MyExecuteReader(cmddt)
 
             ' Fields are assigned straight from the reader. A DBNull in any of them raises a cast
@@ -303,7 +303,7 @@ Public Class CategoryManagement
             setupDB()
             Dim cmddt As New OleDbCommand
             cmddt.CommandText = "select * from Categories where RecordStatus=1  order by CategorySname"
-            Dim dtR As OleDbDataReader
+            Dim dtR As IDataReader
             dtR = MyExecuteReader(cmddt)
 
             While dtR.Read()
@@ -392,7 +392,7 @@ Public Class CategoryManagement
             ' UpdateCategoryById call this before opening theirs.
             Try
                 setupDB()
-                Dim dtr As OleDbDataReader
+                Dim dtr As IDataReader
                 ' Only active rows are compared, and the row with the same CategoryId is skipped,
                 ' so updating a category without renaming it does not collide with itself. A clash
                 ' on either the full name or the short name rejects the save.

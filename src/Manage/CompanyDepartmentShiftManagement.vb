@@ -13,7 +13,7 @@ Namespace Manage
 
             Try
                 Dim cmd As OleDb.OleDbCommand
-                Dim MyReader As OleDb.OleDbDataReader
+                Dim MyReader As IDataReader
                 Dim cmdToExecute As OleDb.OleDbCommand
                 setupDB()
 
@@ -102,7 +102,7 @@ Namespace Manage
         Public Shared Sub GetCompanyDepartmentShiftDetailsById(ByRef objCompanyDepartmentShift As CompanyDepartmentShift, ByRef objError As ErrorObj)
             Try
                 setupDB()
-                Dim MyReader As OleDb.OleDbDataReader
+                Dim MyReader As IDataReader
 
                 Dim cmd As OleDb.OleDbCommand
                 cmd = New OleDb.OleDbCommand
@@ -157,7 +157,7 @@ Namespace Manage
             Try
                 Dim DepartmentId As Integer
                 Dim ToDate As String
-                Dim MyReader, MyReader1, MyReader2, MyReader3 As OleDb.OleDbDataReader
+                Dim MyReader, MyReader1, MyReader2, MyReader3 As IDataReader
                 Dim cmd, cmd1, cmd2, cmd3, cmd4, cmdInsert, cmdUpdate As OleDb.OleDbCommand
                 setupDB()
                 DepartmentId = 0

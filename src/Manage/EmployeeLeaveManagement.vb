@@ -44,7 +44,7 @@ Public Class EmployeeLeaveManagement
             Command = New OleDb.OleDbCommand("Select EmployeeLeavesId from EmployeeLeaves where EmployeeId= " & _
                                               EmployeeId & " and LeaveYear=" & CInt(Year) & " and LeaveTypeId=" & LeaveTypeId)
 
-            Dim DbReader As OleDb.OleDbDataReader = MyExecuteReader(Command)
+            Dim DbReader As IDataReader = MyExecuteReader(Command)
 
             If DbReader.Read Then
                 Command = New OleDb.OleDbCommand("Update EmployeeLeaves set " & "AllowedLeaves=" & AllowedLeaves & _
@@ -82,7 +82,7 @@ Public Class EmployeeLeaveManagement
             For Helper As Integer = 0 To arrEmployeeId.Count - 1
                 Dim Command As OleDb.OleDbCommand
                 Command = New OleDb.OleDbCommand("Select EmployeeLeavesId from EmployeeLeaves where EmployeeId= " & arrEmployeeId(Helper) & " and LeaveYear=" & CInt(Year) & " and LeaveTypeId=" & arrLeaveTypeId(Helper))
-                Dim DbReader As OleDb.OleDbDataReader = MyExecuteReader(Command)
+                Dim DbReader As IDataReader = MyExecuteReader(Command)
 
                 If DbReader.Read Then
                     Command = New OleDb.OleDbCommand("Update EmployeeLeaves set " & "AllowedLeaves=" & AllowedLeaves & " where EmployeeLeavesId=" & DbReader("EmployeeLeavesId"))
@@ -107,7 +107,7 @@ Public Class EmployeeLeaveManagement
 
             ' Generate ToDate And FromDate -----------------------
             setupDB()
-            Dim ObjReader1 As OleDb.OleDbDataReader
+            Dim ObjReader1 As IDataReader
 
             Dim Command1 As New OleDb.OleDbCommand("Select AttendanceYearStartMonth,AttendanceYearStartDate From MasterSettings")
             ObjReader1 = MyExecuteReader(Command1)
@@ -184,7 +184,7 @@ Public Class EmployeeLeaveManagement
         Dim lfEmployeeLeaves As Double = -1
         Try
             setupDB()
-            Dim ObjReader As OleDb.OleDbDataReader
+            Dim ObjReader As IDataReader
             Dim ObjCommand As New OleDb.OleDbCommand
 
             ObjCommand.CommandText = "select AllowedLeaves " & _

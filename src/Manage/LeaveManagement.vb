@@ -403,7 +403,7 @@ Public Class LeaveManagement
                 MyCom = New OleDbCommand(strQuery)
                 DBCon.MyTableFill(MyCom, dtMasterSettingDetails)
                 If dtMasterSettingDetails.Rows.Count > 0 Then
-                    AttendanceDay = dtMasterSettingDetails(0).Item(0)
+                    AttendanceDay = dtMasterSettingDetails.Rows(0).Item(0)
                 End If
 
 
@@ -412,7 +412,7 @@ Public Class LeaveManagement
                 MyCom = New OleDbCommand(strQuery)
                 DBCon.MyTableFill(MyCom, dtMasterSettingDetails)
                 If dtMasterSettingDetails.Rows.Count > 0 Then
-                    AttendanceMonth = dtMasterSettingDetails(0).Item(0)
+                    AttendanceMonth = dtMasterSettingDetails.Rows(0).Item(0)
                 End If
 
 
@@ -566,11 +566,11 @@ Public Class LeaveManagement
 
         While i < dtCheck.Rows.Count
 
-            Dim FromDate As Date = CDate(dtCheck(i).Item("FromDate"))
-            Dim ToDate As Date = CDate(dtCheck(i).Item("ToDate"))
+            Dim FromDate As Date = CDate(dtCheck.Rows(i).Item("FromDate"))
+            Dim ToDate As Date = CDate(dtCheck.Rows(i).Item("ToDate"))
 
             Dim Factor As Decimal = 1
-            If dtCheck(i).Item("Duration").ToString.Contains("Half") Then
+            If dtCheck.Rows(i).Item("Duration").ToString.Contains("Half") Then
                 Factor = 0.5
             End If
 

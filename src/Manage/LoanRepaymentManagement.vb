@@ -14,7 +14,7 @@ Public Class LoanRepaymentManagement
         Try
 
             setupDB()
-            Dim ObjReader As OleDb.OleDbDataReader
+            Dim ObjReader As IDataReader
             Dim Command As OleDb.OleDbCommand
 
             Command = New OleDb.OleDbCommand("Insert into LoanRepayments(LoanId,RepaymentMonth,RepaymentYear,TotalAmount,IsAutoDeduct,Remarks)" & _
@@ -119,7 +119,7 @@ Public Class LoanRepaymentManagement
                                   "from LoanRepayments " & _
                                   "where LoanRepaymentId= " & ObjLoanRepayment.LoanRepaymentId
 
-            Dim ObjReader As OleDb.OleDbDataReader
+            Dim ObjReader As IDataReader
             ObjReader = MyExecuteReader(Command)
 
             If ObjReader.Read Then

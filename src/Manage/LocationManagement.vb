@@ -334,7 +334,7 @@ Namespace Manage
                     Dt = New DataTable
                     BindCommand(Cmd, "select Id from Locations where Code=?", varLocation)
                     DB.MyTableFill(Cmd, Dt)
-                    LocationId = Dt(0)("Id")
+                    LocationId = Dt.Rows(0)("Id")
                 End If
                 BindCommand(Cmd, "Update Holidays Set LocationId= ? where Id=?", LocationId, HolidayId)
                 DB.MyExecuteNonQuery(Cmd)
@@ -363,7 +363,7 @@ Namespace Manage
                     Dt = New DataTable
                     BindCommand(Cmd, "select Id from Locations where Code=?", varLocation)
                     DB.MyTableFill(Cmd, Dt)
-                    LocationId = Dt(0)("Id")
+                    LocationId = Dt.Rows(0)("Id")
                 End If
                 BindCommand(Cmd, "Update ShiftTypes Set LocationId= ? where Id=?", LocationId, ShiftTypeId)
                 DB.MyExecuteNonQuery(Cmd)

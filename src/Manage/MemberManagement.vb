@@ -446,7 +446,7 @@ Namespace Manage
             Else
                 ' Rejects empty entries such as "A,,B" or a trailing comma before the list is
                 ' wrapped.
-                For Each loc In objMember.Location.Split(",")
+                For Each loc As String In objMember.Location.Split(",")
                     If loc = "" Then
                         Return "Please enter valid Locations."
                     End If

@@ -22,7 +22,7 @@ Public Class WorkCodeManagement
             command.Parameters.AddWithValue("@Description", Trim(objWorkCode.Description))
             MyExecuteNonQuery(command)
             Dim cmdworkcode As New OleDbCommand("Select max(WorkCode) From WorkCodes")
-            Dim drWorkCode As OleDbDataReader
+            Dim drWorkCode As IDataReader
             drWorkCode = MyExecuteReader(cmdworkcode)
             If drWorkCode.Read() Then
                 objWorkCode.WorkCode = drWorkCode.Item(0)
@@ -95,7 +95,7 @@ Public Class WorkCodeManagement
         Try
             setupDB()
 
-            Dim drWorkCode As OleDbDataReader
+            Dim drWorkCode As IDataReader
             Dim cmd As New OleDbCommand
             cmd.CommandText = "select * from WorkCodes where WorkCode= ?"
             cmd.Parameters.AddWithValue("@WorkCode", Trim(ObjWorkCode.WorkCode))
@@ -117,7 +117,7 @@ Public Class WorkCodeManagement
         Try
             setupDB()
 
-            Dim drWorkCode As OleDbDataReader
+            Dim drWorkCode As IDataReader
             Dim cmd As New OleDbCommand
             cmd.CommandText = "select * from WorkCodes order by WorkCode"
             drWorkCode = MyExecuteReader(cmd)
@@ -143,7 +143,7 @@ Public Class WorkCodeManagement
             setupDB()
             Dim command As New OleDbCommand("Select WorkCode From WorkCodes Where WorkCode=  ?")
             command.Parameters.AddWithValue("@WorkCode", Trim(objWorkCode.WorkCode))
-            Dim dr As OleDbDataReader
+            Dim dr As IDataReader
             dr = MyExecuteReader(command)
             If dr.Read() Then
                 Return "WorkCode  already exists."
@@ -236,7 +236,7 @@ Public Class WorkCodeManagement
     Public Shared Sub GetDistinctWorkCodeFromDevicelogs(ByRef WorkCodeList As ArrayList, ByVal FilterExperession As String, ByRef objError As ErrorObj, ByVal strFromDate As String, ByVal strToDate As String)
         Try
             setupDB()
-            Dim drWorkCode As OleDbDataReader
+            Dim drWorkCode As IDataReader
             Dim cmd As New OleDbCommand
             cmd.CommandText = "select distinct WorkCode from  ( " & vw_DevicelogsWorkcodeWise & " )  a  where " & FilterExperession
             drWorkCode = MyExecuteReader(cmd)
