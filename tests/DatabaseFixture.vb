@@ -1,0 +1,40 @@
+''' <summary>
+''' Points the library at the MariaDB database that .ci/run loaded (EBIO_DB names another), by
+''' writing Settings.dat through SettingsManagement, and brings the schema up to date once.
+''' </summary>
+Public Class DatabaseFixture
+    Public Shared ReadOnly Database As String = If(Environment.GetEnvironmentVariable("EBIO_DB"), "ebio")
+
+    Public Sub New()
+        WriteSettings()
+        CompanyManagement.UpgradeSoftwareVersion()
+    End Sub
+
+    Public Shared Sub WriteSettings()
+        Dim objError As New ErrorObj
+        SettingsManagement.SaveSqlDBSettings("MySQL", "localhost", Database, "3306", "ebio", "ebio", objError)
+        Assert.Equal("", objError.Message)
+    End Sub
+
+    ''' <summary>Runs SQL as the device server would, outside the library.</summary>
+    Public Shared Sub Execute(ByVal Sql As String)
+        Using objConnection As New Odbc.OdbcConnection("DRIVER={MySQL ODBC 8.1 ANSI Driver};SERVER=localhost;DATABASE=" & Database & ";UID=ebio;PASSWORD=ebio;")
+            objConnection.Open()
+            Using objCommand As New Odbc.OdbcCommand(Sql, objConnection)
+                objCommand.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+
+    Public Shared Function Query(ByVal Sql As String) As DataTable
+        Query = New DataTable
+        Using objAdapter As New Odbc.OdbcDataAdapter(Sql, "DRIVER={MySQL ODBC 8.1 ANSI Driver};SERVER=localhost;DATABASE=" & Database & ";UID=ebio;PASSWORD=ebio;")
+            objAdapter.Fill(Query)
+        End Using
+    End Function
+End Class
+
+<CollectionDefinition("Database")>
+Public Class DatabaseCollection
+    Implements ICollectionFixture(Of DatabaseFixture)
+End Class
