@@ -135,7 +135,7 @@ Public Class DateFormat
     Function ConvertMinuteToProperFormat(ByVal minute As Integer) As String
         Dim MinuteStr As String
         If minute >= 60 Then
-            MinuteStr = (minute \ 60) & ":" & Format(minute - (minute \ 60 * 60), "00")
+            MinuteStr = (minute \ 60) & ":" & Format(minute - (minute \ 60) * 60, "00")
         Else
             If minute < 10 Then
                 MinuteStr = "00:" & "0" & minute.ToString
