@@ -175,7 +175,6 @@ CREATE TABLE Devices (
 CREATE TABLE DeviceLogs (
   DeviceLogId INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
   DeviceId INT,
-  UserId varchar(50),
   EmployeeCode varchar(50),
   MemberCode varchar(50),
   LogDate datetime,
@@ -227,10 +226,7 @@ CREATE TABLE ShiftTypes (
   FullDayDuration varchar(10),
   PartialDayDuration varchar(10),
   PunchBeginBefore varchar(10),
-  PunchEndAfter varchar(10),
-  ShiftTypeId INT,
-  ShiftTypeFName varchar(250),
-  ShiftTypeSName varchar(50)
+  PunchEndAfter varchar(10)
 );
 
 CREATE TABLE ShiftSchedule (
@@ -270,8 +266,6 @@ CREATE TABLE LeaveTypes (
   Code varchar(2),
   Name varchar(100),
   YearlyLimit decimal(10,2),
-  LeaveTypeId INT,
-  LeaveTypeFName varchar(250),
   LeaveTypeSName varchar(50),
   Gender varchar(10) DEFAULT 'All',
   RecordStatus INT DEFAULT 1
@@ -288,8 +282,7 @@ CREATE TABLE Leaves (
   ApprovedById INT,
   ApprovedDate datetime,
   Status varchar(50),
-  AppliedDate datetime,
-  IsApproved INT DEFAULT 0
+  AppliedDate datetime
 );
 
 CREATE TABLE EmployeeLeaveLimits (
