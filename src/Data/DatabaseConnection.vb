@@ -22,18 +22,22 @@ Public Class DatabaseConnection
     ''' of DeviceLogs, so callers replace "DeviceLogs" with a monthly table name.
     ''' </summary>
     Public Shared ReadOnly vw_DevicelogsWorkcodeWise As String =
-        "select d.DeviceLogId, d.DeviceId, d.UserId, d.LogDate, d.Direction, d.WorkCode, w.WorkCodeName, " &
+        "select d.DeviceLogId, d.DeviceId, d.EmployeeCode as UserId, d.LogDate, d.Direction, d.WorkCode, w.WorkCodeName, " &
         "e.EmployeeId, e.EmployeeName, e.EmployeeCode, e.StringCode, e.NumericCode, e.Location " &
-        "from DeviceLogs d inner join Employees e on e.EmployeeCode = d.UserId " &
+        "from DeviceLogs d inner join Employees e on e.EmployeeCode = d.EmployeeCode " &
         "left join WorkCodes w on w.WorkCode = d.WorkCode"
 
     Public Shared ReadOnly vw_CompanyDepartmentShifts As String =
-        "select c.*, s.ShiftTypeFName, s.ShiftTypeSName from CompanyDepartmentShifts c " &
-        "left join ShiftTypes s on s.ShiftTypeId = c.ShiftId"
+        "select c.*, s.Code as ShiftCode, s.Name as ShiftName from CompanyDepartmentShifts c " &
+        "left join ShiftTypes s on s.Id = c.ShiftId"
 
+    ''' <summary>
+    ''' Leaves with their type and employee. IsApproved is -1 (True) for an approved leave.
+    ''' </summary>
     Public Shared ReadOnly vw_LeaveEntries As String =
-        "select l.*, t.LeaveTypeFName, t.LeaveTypeSName, e.EmployeeName, e.EmployeeCode from Leaves l " &
-        "inner join LeaveTypes t on t.LeaveTypeId = l.LeaveTypeId " &
+        "select l.*, t.Code as LeaveTypeCode, t.Name as LeaveTypeName, e.EmployeeName, e.EmployeeCode, " &
+        "case when l.Status = 'Approved' then -1 else 0 end as IsApproved from Leaves l " &
+        "inner join LeaveTypes t on t.Id = l.LeaveTypeId " &
         "inner join Employees e on e.EmployeeId = l.EmployeeId"
 
     Public Shared ReadOnly vw_LoanRepayment As String =
