@@ -17,8 +17,8 @@ Public Class DatabaseFixture
     End Sub
 
     ''' <summary>Runs SQL as the device server would, outside the library.</summary>
-    Public Shared Sub Execute(ByVal Sql As String)
-        Using objConnection As New Odbc.OdbcConnection("DRIVER={MySQL ODBC 8.1 ANSI Driver};SERVER=localhost;DATABASE=" & Database & ";UID=ebio;PASSWORD=ebio;")
+    Public Shared Sub Execute(ByVal Sql As String, Optional ByVal InDatabase As String = Nothing)
+        Using objConnection As New Odbc.OdbcConnection("DRIVER={MySQL ODBC 8.1 ANSI Driver};SERVER=localhost;DATABASE=" & If(InDatabase, Database) & ";UID=ebio;PASSWORD=ebio;")
             objConnection.Open()
             Using objCommand As New Odbc.OdbcCommand(Sql, objConnection)
                 objCommand.ExecuteNonQuery()
