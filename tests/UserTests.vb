@@ -13,7 +13,7 @@ Public Class UserTests
     End Function
 
     Private Shared Function Login(ByVal Name As String, ByVal Password As String, Optional ByRef objUser As User = Nothing) As String
-        objUser = New User With {.Login = Name, .Password = Password}
+        objUser = New User With {.Login = Name, .Password = EncryptPassword.getEncryptedPassword(Password)}
         Return UserManagement.GetLoginDetails(objUser, New ErrorObj)
     End Function
 
@@ -30,7 +30,7 @@ Public Class UserTests
 
         objB.RoleName = "Operator"
         objB.Location = "U4B-L2"
-        objB.Password = ""
+        objB.Password = "Pw-U4B-B"
         UserManagement.UpdateUser(objB, objA, objError)
         Dim objView As DataView = Nothing
         UserManagement.GetUserDetails(objView, objError, objB.UserId)
@@ -74,10 +74,10 @@ Public Class UserTests
         Dim objUser As User = AddUser("U4B-EXP", "", "0", "30|" & Now.AddDays(-40).ToString("yyyy-MM-dd"))
         Assert.Equal("Password Expired.", Login("U4B-EXP", "Pw-U4B-EXP"))
         Dim objError As New ErrorObj
-        UserManagement.ChangePassword(objUser.UserId, "New-Pw", "30|" & Now.ToString("yyyy-MM-dd"), objError)
+        UserManagement.ChangePassword(objUser.UserId, EncryptPassword.getEncryptedPassword("New-Pw"), "30|" & Now.ToString("yyyy-MM-dd"), objError)
         Assert.Equal("", objError.Message)
-        Assert.True(UserManagement.IsCorrectPassword(objUser.UserId, "New-Pw", objError))
-        Assert.False(UserManagement.IsCorrectPassword(objUser.UserId, "Pw-U4B-EXP", objError))
+        Assert.True(UserManagement.IsCorrectPassword(objUser.UserId, EncryptPassword.getEncryptedPassword("New-Pw"), objError))
+        Assert.False(UserManagement.IsCorrectPassword(objUser.UserId, EncryptPassword.getEncryptedPassword("Pw-U4B-EXP"), objError))
         Assert.Equal("", Login("U4B-EXP", "New-Pw", objUser))
         Assert.Equal("30|" & Now.ToString("yyyy-MM-dd"), objUser.Expiry)
 

@@ -27,7 +27,7 @@ Namespace Manage
                                                         "LoginName,LoginPassword,RoleName,Locations,Permissions,StrongPassword, BlockInvalidLogin,Expiry) " & _
                                                       "values(?,?,?,?,?,?,?,?)")
                 AddTextParameter(objcmd1, Trim(objUser.Login))
-                AddTextParameter(objcmd1, objUser.Password)
+                AddTextParameter(objcmd1, getEncryptedPassword(objUser.Password))
                 AddTextParameter(objcmd1, Trim(objUser.RoleName))
                 AddTextParameter(objcmd1, Trim(objUser.Location))
                 AddTextParameter(objcmd1, objUser.PermissionList)
