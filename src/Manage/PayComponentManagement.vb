@@ -77,6 +77,9 @@ Public Class PayComponentManagement
             Dim cmd As New OleDbCommand
             ' Bracketing with "]" doubled keeps the Id a single identifier, so a]b becomes [a]]b].
             Dim columnName As String = "[" + If(PayComponentId, "").Replace("]", "]]") + "]"
+            If db.DBType.Contains("MYSQL") Then
+                columnName = "`" + If(PayComponentId, "").Replace("`", "``") + "`"
+            End If
             cmd.CommandText = "Select count(1)  from SalaryStructures where " + columnName + " != '' and " + columnName + " is not null"
             If CInt(db.MyExecuteScalar(cmd)) > 0 Then
                 objError.Message = "Pay Component is in Use."
