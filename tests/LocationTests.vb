@@ -72,7 +72,7 @@ Public Class LocationTests
         Dim objLocation As Location = AddLocation("LOC-E1", "")
         Dim objError As New ErrorObj
         LocationManagement.AddLocationEmployees("801", "LOC-E1", objError)
-        DatabaseFixture.Execute("update LocationEmployees set Settings='door=2' where EmployeeId=801")
+        EmployeeManagement.UpdateEmployeeLocationSettings("LOC-E1", "801", "door=2", objError)
         LocationManagement.AddLocationEmployees("801", "LOC-E1,LOC-E2", objError)
         LocationManagement.AddLocationVisitorCards("701", "LOC-E1", objError)
         Assert.Equal("", objError.Message)
