@@ -132,7 +132,7 @@ Namespace Manage
             Try
                 setupDB()
                 Dim cmd As New OleDb.OleDbCommand
-                cmd.CommandText = "select * from  ( " & vw_CompanyDepartmentShifts & " )  a  where CompanyId In(" & ObjCompanyIdList & ") and " & FilterExperession & "order by FromDate Desc,ToDate Desc"
+                cmd.CommandText = "select * from  ( " & vw_CompanyDepartmentShifts & " )  a  where CompanyId In(" & ObjCompanyIdList & ") and " & FilterExperession & " order by FromDate Desc,ToDate Desc"
                 Dim ds As New DataSet
                 MyFill(cmd, ds)
                 objdataview = ds.Tables(0).DefaultView
@@ -168,7 +168,7 @@ Namespace Manage
                     MyExecuteNonQuery(cmd1)
                 End While
 
-                cmd2 = New OleDb.OleDbCommand("Select CompanyDepartmentShiftId From CompanyDepartmentShifts Where ToDate  >= #" & objCompanyDepartmentShift.FromDate.ToString("yyyy-MM-dd") & "# and FromDate  <=#" & objCompanyDepartmentShift.FromDate.ToString("yyyy-MM-dd") & "# and ToDate  <= #" & objCompanyDepartmentShift.ToDate.ToString("yyyy-MM-dd") & "# and DepartmentId=" & objCompanyDepartmentShift.DepartmentId & " and CompanyId=" & objCompanyDepartmentShift.CompanyId & "and CompanyDepartmentShiftId<>" & objCompanyDepartmentShift.CompanyDepartmentShiftId & "")
+                cmd2 = New OleDb.OleDbCommand("Select CompanyDepartmentShiftId From CompanyDepartmentShifts Where ToDate  >= #" & objCompanyDepartmentShift.FromDate.ToString("yyyy-MM-dd") & "# and FromDate  <=#" & objCompanyDepartmentShift.FromDate.ToString("yyyy-MM-dd") & "# and ToDate  <= #" & objCompanyDepartmentShift.ToDate.ToString("yyyy-MM-dd") & "# and DepartmentId=" & objCompanyDepartmentShift.DepartmentId & " and CompanyId=" & objCompanyDepartmentShift.CompanyId & " and CompanyDepartmentShiftId<>" & objCompanyDepartmentShift.CompanyDepartmentShiftId & "")
                 MyReader3 = MyExecuteReader(cmd2)
                 While MyReader3.Read
                     cmdUpdate = New OleDb.OleDbCommand("Update CompanyDepartmentShifts set ToDate= '" & DateAdd(DateInterval.Day, -1, objCompanyDepartmentShift.FromDate).ToString("yyyy-MM-dd") & "' Where CompanyDepartmentShiftId=" & CInt(MyReader3.Item("CompanyDepartmentShiftId")))
@@ -176,7 +176,7 @@ Namespace Manage
                 End While
 
                 cmd3 = New OleDb.OleDbCommand("Select CompanyDepartmentShiftId From CompanyDepartmentShifts Where FromDate  >= #" & objCompanyDepartmentShift.FromDate.ToString("yyyy-MM-dd") & "# and FromDate  <=#" & objCompanyDepartmentShift.ToDate.ToString("yyyy-MM-dd") & _
-                                              "#  and DepartmentId=" & objCompanyDepartmentShift.DepartmentId & "and CompanyId=" & objCompanyDepartmentShift.CompanyId & " and CompanyDepartmentShiftId<>" & objCompanyDepartmentShift.CompanyDepartmentShiftId & "")
+                                              "#  and DepartmentId=" & objCompanyDepartmentShift.DepartmentId & " and CompanyId=" & objCompanyDepartmentShift.CompanyId & " and CompanyDepartmentShiftId<>" & objCompanyDepartmentShift.CompanyDepartmentShiftId & "")
                 MyReader1 = MyExecuteReader(cmd3)
                 While MyReader1.Read
                     cmdUpdate = New OleDb.OleDbCommand("Update CompanyDepartmentShifts set FromDate= '" & DateAdd(DateInterval.Day, 1, objCompanyDepartmentShift.ToDate).ToString("yyyy-MM-dd") & "' Where CompanyDepartmentShiftId=" & CInt(MyReader1.Item("CompanyDepartmentShiftId")))
@@ -184,7 +184,7 @@ Namespace Manage
                 End While
 
                 cmd4 = New OleDb.OleDbCommand("Select CompanyDepartmentShiftId,ToDate,ShiftId,ShiftType From CompanyDepartmentShifts Where FromDate  <= #" & objCompanyDepartmentShift.FromDate.ToString("yyyy-MM-dd") & "# and ToDate  >=#" & objCompanyDepartmentShift.ToDate.ToString("yyyy-MM-dd") & _
-                                              "#  and DepartmentId=" & objCompanyDepartmentShift.DepartmentId & "and CompanyId=" & objCompanyDepartmentShift.CompanyId & " and CompanyDepartmentShiftId<>" & objCompanyDepartmentShift.CompanyDepartmentShiftId & "")
+                                              "#  and DepartmentId=" & objCompanyDepartmentShift.DepartmentId & " and CompanyId=" & objCompanyDepartmentShift.CompanyId & " and CompanyDepartmentShiftId<>" & objCompanyDepartmentShift.CompanyDepartmentShiftId & "")
                 MyReader2 = MyExecuteReader(cmd4)
                 While MyReader2.Read
                     ToDate = CDate(MyReader2.Item("ToDate")).ToString("yyyy-MM-dd")

@@ -247,7 +247,7 @@ Public Class WorkCodeManagement
                     WorkCodeList.Add(0)
                     IsZeroFound = False
                 Else
-                    If CInt(drWorkCode.Item("WorkCode")) = 0 Then
+                    If IsDBNull(drWorkCode.Item("WorkCode")) OrElse CInt(drWorkCode.Item("WorkCode")) = 0 Then
                         If IsZeroFound = True Then
                             WorkCodeList.Add(0)
                             IsZeroFound = False
@@ -293,7 +293,7 @@ Public Class WorkCodeManagement
 
                             IsZeroFound = False
                         Else
-                            If CInt(drWorkCode.Item("WorkCode")) = 0 Then
+                            If IsDBNull(drWorkCode.Item("WorkCode")) OrElse CInt(drWorkCode.Item("WorkCode")) = 0 Then
                                 If IsZeroFound = True Then
                                     If (Not WorkCodeList.Contains(drWorkCode.Item("WorkCode"))) Then
                                         WorkCodeList.Add(0)
@@ -306,7 +306,6 @@ Public Class WorkCodeManagement
                                     WorkCodeList.Add(drWorkCode.Item("WorkCode"))
                                 End If
 
-                                IsZeroFound = False
                             End If
 
                         End If
