@@ -16,7 +16,7 @@ Public Class CommonFunctions
     End Sub
 
     Public Shared Function CheckSpecialCharacters(ByRef str As String, Optional ByVal ExludeAt As Boolean = False) As Boolean
-        Return Manage.VisitorLogsManagement.CheckSpecialCharacters(str, ExludeAt)
+        Return Manage.VisitorLogsManagement.CheckSpecialCharacters(str & "", ExludeAt)
     End Function
 
     Public Shared Function PrefixZero(ByVal Value As Integer, ByVal Length As Integer) As String
