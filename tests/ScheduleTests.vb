@@ -20,7 +20,7 @@ Public Class ScheduleTests
     Private Shared Function Schedule(ByVal EmployeeId As String, ByVal ParamArray Days() As String) As ShiftSchedule
         Schedule = New ShiftSchedule With {.EmployeeId = EmployeeId, .ShiftDate = Days(0)}
         For Day As Integer = 1 To 31
-            GetType(ShiftSchedule).GetField("Day" & Day).SetValue(Schedule, If(Day < Days.Length, Days(Day), ""))
+            GetType(ShiftSchedule).GetField("Day" & Day).SetValue(Schedule, If(Day < Days.Length, Days(Day), Nothing))
         Next
     End Function
 
