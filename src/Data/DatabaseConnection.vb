@@ -32,8 +32,8 @@ Public Class DatabaseConnection
         "left join ShiftTypes s on s.ShiftTypeId = c.ShiftId"
 
     Public Shared ReadOnly vw_LeaveEntries As String =
-        "select l.*, t.LeaveTypeFName, t.LeaveTypeSName, e.EmployeeName, e.EmployeeCode from Leaves l " &
-        "inner join LeaveTypes t on t.LeaveTypeId = l.LeaveTypeId " &
+        "select l.*, case when l.Status = 'Approved' then -1 else 0 end as IsApproved, t.Name as LeaveTypeFName, t.LeaveTypeSName, e.EmployeeName, e.EmployeeCode from Leaves l " &
+        "inner join LeaveTypes t on t.Id = l.LeaveTypeId " &
         "inner join Employees e on e.EmployeeId = l.EmployeeId"
 
     Public Shared ReadOnly vw_LoanRepayment As String =

@@ -12,8 +12,8 @@ CREATE TABLE MasterSettings (
   Id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
   Name varchar(100),
   Value longtext,
-  AttendanceYearStartMonth varchar(20),
-  AttendanceYearStartDate varchar(20),
+  AttendanceYearStartMonth varchar(20) DEFAULT '01',
+  AttendanceYearStartDate varchar(20) DEFAULT '01',
   UNIQUE KEY ux_MasterSettings_Name (Name)
 );
 

@@ -67,7 +67,8 @@ Namespace Manage
                 objDBConnect.MyFill(ObjOleDbCommand, objdataset)
                 objdataview = objdataset.Tables(0).DefaultView
             Catch ex As Exception
-                Return objError.Message = ex.Message
+                objError.Message = ex.Message
+                Return False
             Finally
                 objDBConnect.UnloadDB()
             End Try
@@ -117,7 +118,8 @@ Namespace Manage
 
                 objDBConnect.MyTableFill(ObjOleDbCommand, objdataTable)
             Catch ex As Exception
-                Return objError.Message = ex.Message
+                objError.Message = ex.Message
+                Return False
             Finally
                 objDBConnect.UnloadDB()
             End Try
@@ -146,7 +148,8 @@ Namespace Manage
 
                 objDBConnect.MyTableFill(ObjOleDbCommand, objdataTable)
             Catch ex As Exception
-                Return objError.Message = ex.Message
+                objError.Message = ex.Message
+                Return False
             Finally
                 objDBConnect.UnloadDB()
             End Try
@@ -459,7 +462,8 @@ Namespace Manage
 
                 objDBConnect.MyTableFill(ObjOleDbCommand, objGlobalDataSet.Tables("dtCompOffs"))
             Catch ex As Exception
-                Return objError.Message = ex.Message
+                objError.Message = ex.Message
+                Return False
             Finally
                 objDBConnect.UnloadDB()
             End Try
