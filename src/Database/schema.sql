@@ -7,13 +7,11 @@
 -- WebhookSyncStatus, DownloadDate and AttDirectionCode). Load this file, then run the upgrade.
 -- Monthly device log tables (DeviceLogs_M_YYYY) are created by the device server, not here.
 
--- Settings: one row per Name/Value; the two AttendanceYearStart columns serve EmployeeLeaveManagement.
+-- Settings: one row per Name/Value.
 CREATE TABLE MasterSettings (
   Id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
   Name varchar(100),
   Value longtext,
-  AttendanceYearStartMonth varchar(20),
-  AttendanceYearStartDate varchar(20),
   UNIQUE KEY ux_MasterSettings_Name (Name)
 );
 

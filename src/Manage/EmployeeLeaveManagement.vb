@@ -109,7 +109,7 @@ Public Class EmployeeLeaveManagement
             setupDB()
             Dim ObjReader1 As IDataReader
 
-            Dim Command1 As New OleDb.OleDbCommand("Select AttendanceYearStartMonth,AttendanceYearStartDate From MasterSettings")
+            Dim Command1 As New OleDb.OleDbCommand("Select coalesce((select Value From MasterSettings where Name='AttendanceMonth'), '01') as AttendanceYearStartMonth, coalesce((select Value From MasterSettings where Name='AttendanceDay'), '01') as AttendanceYearStartDate")
             ObjReader1 = MyExecuteReader(Command1)
 
             Dim ctr As Integer = 0
