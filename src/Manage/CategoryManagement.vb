@@ -189,7 +189,13 @@ Public Class CategoryManagement
             ' active-row duplicate check, so a new category can reuse them. There is no
             ' RecordStatus filter, so deleting an already deleted row prefixes again, for example
             ' "del_del_Night".
-            Dim cmddelete As New OleDbCommand("Update Categories set RecordStatus=0, CategoryFName= 'del_'+ CategoryFName, CategorySName= 'del_'+ CategorySName where CategoryId= " & CategoryId & "")
+            Dim cmddelete As OleDbCommand
+            If objConnection.DBType.Contains("MYSQL") Then
+                cmddelete = New OleDbCommand("Update Categories set RecordStatus=0, CategoryFName= concat('del_', CategoryFName), CategorySName= concat('del_', CategorySName) where CategoryId= ?")
+                cmddelete.Parameters.AddWithValue("@CategoryId", CategoryId)
+            Else
+                cmddelete = New OleDbCommand("Update Categories set RecordStatus=0, CategoryFName= 'del_'+ CategoryFName, CategorySName= 'del_'+ CategorySName where CategoryId= " & CategoryId & "")
+            End If
             MyExecuteNonQuery(cmddelete)
 
         Catch exp As Exception
