@@ -15,7 +15,7 @@ Public Class CompanyTests
     Public Sub CompanySettingsAreSavedAndReadBack()
         Dim objError As New ErrorObj
         Try
-            Dim objCompany As New Company With {.Name = "CT Works Ltd", .Logo = "logos/o'neil.png", .AttendanceDay = "15", .AttendanceMonth = "04", .WorkBeginTime = "08:00", .WorkEndTime = "16:45", .DuplicatePunchSeconds = "30", .PunchBeginBefore = "90", .PunchEndAfter = "300", .FullDayDuration = "525"}
+            Dim objCompany As New Company With {.Name = "CT Works Ltd", .Logo = "logos\o'neil.png", .AttendanceDay = "15", .AttendanceMonth = "04", .WorkBeginTime = "08:00", .WorkEndTime = "16:45", .DuplicatePunchSeconds = "30", .PunchBeginBefore = "90", .PunchEndAfter = "300", .FullDayDuration = "525"}
             CompanyManagement.UpdateCompany(objCompany, objError)
             CompanyManagement.UpdateCompany(objCompany, objError)
             Assert.Equal("", objError.Message)

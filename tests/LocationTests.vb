@@ -12,13 +12,13 @@ Public Class LocationTests
     <Fact>
     Public Sub LocationsAreAddedListedAndFoundByCode()
         Dim objNorth As Location = AddLocation("LOC-N", "North gate")
-        Dim objSouth As Location = AddLocation("LOC-S", "South gate")
+        Dim objSouth As Location = AddLocation("LOC-S", "South gate\B")
         Dim objError As New ErrorObj
         Dim objDt As New DataTable
         LocationManagement.GetLocations(objDt, objError)
         Assert.Equal("", objError.Message)
         Dim Rows() As DataRow = objDt.Select("Code in ('LOC-N','LOC-S')", "Code")
-        Assert.Equal({"North gate", "South gate"}, Rows.Select(Function(r) CStr(r("Description"))).ToArray())
+        Assert.Equal({"North gate", "South gate\B"}, Rows.Select(Function(r) CStr(r("Description"))).ToArray())
         Assert.Equal(CInt(objSouth.Id), LocationManagement.GetLocationId("LOC-S", objError))
         Assert.Equal(0, LocationManagement.GetLocationId("LOC-NONE", objError))
         Assert.True(LocationManagement.LocationExists("'LOC-N','LOC-S'", "", "", objError))
