@@ -227,5 +227,15 @@ Public Class EmployeeLeaveTests
         Assert.Equal(#2031-01-01#, CDate(objView(0)("FromDate")))
         Assert.Equal(#2031-01-02#, CDate(objView(0)("ToDate")))
         Assert.Equal("EL-E3", objView(0)("EmployeeCode"))
+
+        Dim objCompany As New Company With {.Name = "EL Works", .Logo = "", .AttendanceDay = "01", .AttendanceMonth = "04", .WorkBeginTime = "09:30", .WorkEndTime = "18:30", .DuplicatePunchSeconds = "60", .PunchBeginBefore = "120", .PunchEndAfter = "480", .FullDayDuration = "540"}
+        CompanyManagement.UpdateCompany(objCompany, objError)
+        Try
+            EmployeeLeaveManagement.GetLeaveSummary(CInt(EmployeeId), "2030", objView, objError)
+            Assert.Equal({#2031-01-02#}, objView.Cast(Of DataRowView).Select(Function(r) CDate(r("ToDate"))).ToArray())
+        Finally
+            objCompany.AttendanceMonth = "01"
+            CompanyManagement.UpdateCompany(objCompany, objError)
+        End Try
     End Sub
 End Class
