@@ -1,14 +1,6 @@
 <Collection("Database")>
 Public Class AttendanceTests
 
-    Private Shared Function AddLocation(ByVal Code As String) As String
-        Dim objLocation As New Location With {.Id = "0", .Code = Code, .Description = Code}
-        Dim objError As New ErrorObj
-        LocationManagement.AddUpdateLocation(objLocation, objError)
-        Assert.Equal("", objError.Message)
-        Return objLocation.Id
-    End Function
-
     Private Shared Sub AddShiftType(ByVal Code As String, ByVal LocationId As String, ByVal BeginTime As String, ByVal EndTime As String, ByVal Duration As String, Optional ByVal PartialDay As String = "")
         Dim objShiftType As New ShiftType With {.Id = "0", .Code = Code, .Name = Code, .LocationId = LocationId, .BeginTime = BeginTime, .EndTime = EndTime, .PartialDay = PartialDay, .PartialDayBeginTime = "09:00", .PartialDayEndTime = "13:00", .PartialDayDuration = "240", .FullDayDuration = Duration, .PunchBeginBefore = "60", .PunchEndAfter = "240"}
         Dim objError As New ErrorObj
@@ -66,7 +58,7 @@ Public Class AttendanceTests
 
     <Fact>
     Public Sub AttendanceIsCalculatedFromDeviceLogs()
-        Dim LocationId As String = AddLocation("ATT-L1")
+        Dim LocationId As String = LocationTests.AddLocation("ATT-L1", "ATT-L1").Id
         AddShiftType("Q1", LocationId, "09:00", "17:00", "480")
         AddEmployee("ATT-E1", "ATT-L1", LocationId, "Q1")
         AddEmployee("ATT-E2", "ATT-L1", LocationId, "Q1")
@@ -95,7 +87,7 @@ Public Class AttendanceTests
 
     <Fact>
     Public Sub PunchesArePairedByDirectionAndOvernightShiftsEndNextDay()
-        Dim LocationId As String = AddLocation("ATT-L2")
+        Dim LocationId As String = LocationTests.AddLocation("ATT-L2", "ATT-L2").Id
         AddShiftType("Q1", LocationId, "09:00", "17:00", "480")
         AddShiftType("Q2", LocationId, "22:00", "06:00", "480")
         AddEmployee("ATT-E3", "ATT-L2", LocationId, "Q1", AllPunches:="1", OverTime:="1")
@@ -123,7 +115,7 @@ Public Class AttendanceTests
 
     <Fact>
     Public Sub HolidaysWeeklyOffsAndTheRosterMarkTheDay()
-        Dim LocationId As String = AddLocation("ATT-L3")
+        Dim LocationId As String = LocationTests.AddLocation("ATT-L3", "ATT-L3").Id
         AddShiftType("Q1", LocationId, "09:00", "17:00", "480", PartialDay:="6")
         AddShiftType("Q3", LocationId, "10:00", "14:00", "240")
         ' Sundays off, and Saturdays of the 2nd and 4th week; other Saturdays are short (Q1 PartialDay 6).
@@ -158,7 +150,7 @@ Public Class AttendanceTests
 
     <Fact>
     Public Sub LeavesOutDutiesCompOffsAndApprovedHoursCompleteTheDay()
-        Dim LocationId As String = AddLocation("ATT-L4")
+        Dim LocationId As String = LocationTests.AddLocation("ATT-L4", "ATT-L4").Id
         AddShiftType("Q1", LocationId, "09:00", "17:00", "480")
         Dim EmployeeId As String = AddEmployee("ATT-E7", "ATT-L4", LocationId, "Q1")
         Dim objError As New ErrorObj
@@ -199,7 +191,7 @@ Public Class AttendanceTests
 
     <Fact>
     Public Sub PeriodsTakeTheirOwnFirstAndLastPunch()
-        Dim LocationId As String = AddLocation("ATT-L5")
+        Dim LocationId As String = LocationTests.AddLocation("ATT-L5", "ATT-L5").Id
         AddEmployee("ATT-E8", "ATT-L5", LocationId, "")
         AddEmployee("ATT-E9", "ATT-L5", LocationId, "")
         Dim DeviceId As String = AddDevice("ATT-D6", "INOUT", LocationId)

@@ -1,14 +1,6 @@
 <Collection("Database")>
 Public Class DashboardTests
 
-    Private Shared Function AddLocation(ByVal Code As String) As String
-        Dim objLocation As New Location With {.Id = "0", .Code = Code, .Description = Code}
-        Dim objError As New ErrorObj
-        LocationManagement.AddUpdateLocation(objLocation, objError)
-        Assert.Equal("", objError.Message)
-        Return objLocation.Id
-    End Function
-
     Private Shared Sub AddEmployee(ByVal Code As String, ByVal LocationId As String, Optional ByVal ReportingTo As String = "")
         Dim objEmployee As New Employee With {.EmployeeName = Code & " name", .EmployeeCode = Code, .AttendanceLocationId = LocationId, .Department = "Dash", .Designation = "Tester", .DefaultShiftCode = "", .ReportingTo = ReportingTo, .WeeklyOff1 = "", .WeeklyOff2 = "", .WeeklyOffDays = "", .AllPunchConsideration = "", .WorkStatus = "w", .OverTimeApplicable = ""}
         Dim objError As New ErrorObj
@@ -31,7 +23,7 @@ Public Class DashboardTests
     End Function
 
     Private Shared Function SetUp() As String
-        Dim LocationId As String = AddLocation("DSH-L1")
+        Dim LocationId As String = LocationTests.AddLocation("DSH-L1", "DSH-L1").Id
         For Each Code As String In {"DSH-E1", "DSH-E2", "DSH-E3"}
             AddEmployee(Code, LocationId)
         Next
@@ -75,7 +67,7 @@ Public Class DashboardTests
 
     <Fact>
     Public Sub ManagersSeeTheirPendingRequestsOfTheYear()
-        Dim LocationId As String = AddLocation("DSH-L2")
+        Dim LocationId As String = LocationTests.AddLocation("DSH-L2", "DSH-L2").Id
         AddEmployee("DSH-M1", LocationId)
         AddEmployee("DSH-S1", LocationId, "DSH-M1")
         AddEmployee("DSH-S2", LocationId)

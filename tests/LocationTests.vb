@@ -1,7 +1,7 @@
 <Collection("Database")>
 Public Class LocationTests
 
-    Private Shared Function AddLocation(ByVal Code As String, ByVal Description As String) As Location
+    Friend Shared Function AddLocation(ByVal Code As String, ByVal Description As String) As Location
         Dim objLocation As New Location With {.Id = "0", .Code = Code, .Description = Description}
         Dim objError As New ErrorObj
         LocationManagement.AddUpdateLocation(objLocation, objError)

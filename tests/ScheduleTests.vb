@@ -1,14 +1,6 @@
 <Collection("Database")>
 Public Class ScheduleTests
 
-    Private Shared Function AddLocation(ByVal Code As String) As String
-        Dim objLocation As New Location With {.Id = "0", .Code = Code, .Description = Code}
-        Dim objError As New ErrorObj
-        LocationManagement.AddUpdateLocation(objLocation, objError)
-        Assert.Equal("", objError.Message)
-        Return objLocation.Id
-    End Function
-
     Private Shared Function AddEmployee(ByVal Code As String, ByVal LocationId As String) As String
         Dim objEmployee As New Employee With {.EmployeeName = Code & " name", .EmployeeCode = Code, .AttendanceLocationId = LocationId}
         Dim objError As New ErrorObj
@@ -34,8 +26,8 @@ Public Class ScheduleTests
 
     <Fact>
     Public Sub RosterIsSavedUpdatedAndListedPerLocation()
-        Dim LocationId As String = AddLocation("SCH-L1")
-        Dim OtherLocationId As String = AddLocation("SCH-L2")
+        Dim LocationId As String = LocationTests.AddLocation("SCH-L1", "SCH-L1").Id
+        Dim OtherLocationId As String = LocationTests.AddLocation("SCH-L2", "SCH-L2").Id
         Dim EmployeeId As String = AddEmployee("SCH-E1", LocationId)
         AddEmployee("SCH-E2", LocationId)
         AddEmployee("SCH-E3", OtherLocationId)
@@ -64,7 +56,7 @@ Public Class ScheduleTests
 
     <Fact>
     Public Sub RosterRefusesLongOrSpecialShiftCodesAndValidationWritesNothing()
-        Dim EmployeeId As String = AddEmployee("SCH-V1", AddLocation("SCH-V"))
+        Dim EmployeeId As String = AddEmployee("SCH-V1", LocationTests.AddLocation("SCH-V", "SCH-V").Id)
         Dim objError As New ErrorObj
         ShiftManagement.UpdateShiftSchedule(Schedule(EmployeeId, "2031-05-01", "GS", "", "ABC"), objError)
         Assert.Equal("Please enter Shift Code with less than 2 characters.", objError.Message)
@@ -129,7 +121,7 @@ Public Class ScheduleTests
 
     <Fact>
     Public Sub HolidaysAreKeptPerLocationAndListedByYear()
-        Dim LocationId As String = AddLocation("HOL-L1")
+        Dim LocationId As String = LocationTests.AddLocation("HOL-L1", "HOL-L1").Id
         Dim objLocal As New Holiday With {.Id = "0", .HolidayDate = "2031-01-26", .Name = "HOL Local", .LocationId = LocationId}
         Dim objGlobal As New Holiday With {.Id = "0", .HolidayDate = "2031-08-15", .Name = "HOL Global", .LocationId = "0"}
         Dim objError As New ErrorObj
