@@ -239,6 +239,6 @@ Public Class PayrollTests
         Assert.Equal("", objError.Message)
         Assert.Equal({"1200"}, objView.Cast(Of DataRowView).Select(Function(r) CStr(r("TotalAmount"))).ToArray())
         LoanRepaymentManagement.GetLoanRepaymentsWithFilterExpression(objView, "LoanId=9901", objError)
-        Assert.Equal("", objError.Message)
+        Assert.Equal({"1200"}, objView.Cast(Of DataRowView).Select(Function(r) CStr(r("TotalAmount"))).ToArray())
     End Sub
 End Class

@@ -42,8 +42,8 @@ Public Class DatabaseConnection
 
     Public Shared ReadOnly vw_LoanRepayment As String =
         "select r.*, l.EmployeeId, e.EmployeeName, e.EmployeeCode from LoanRepayments r " &
-        "inner join Loans l on l.LoanId = r.LoanId " &
-        "inner join Employees e on e.EmployeeId = l.EmployeeId"
+        "left join Loans l on l.LoanId = r.LoanId " &
+        "left join Employees e on e.EmployeeId = l.EmployeeId"
 
     Public Shared Sub setupDB()
         objConnection = New DBConnect
