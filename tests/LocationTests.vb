@@ -86,4 +86,29 @@ Public Class LocationTests
         Assert.Equal(0, DatabaseFixture.Query("select count(*) from LocationEmployees where LocationId=" & objLocation.Id).Rows(0)(0))
         Assert.Equal(0, LocationManagement.GetLocationId("LOC-E1", objError))
     End Sub
+
+    <Fact>
+    Public Sub HolidaysShiftTypesAndDevicesAreMovedToALocation()
+        Dim objError As New ErrorObj
+        Dim objHoliday As New Holiday With {.Id = "0", .HolidayDate = "2033-01-26", .Name = "LOC Holiday", .LocationId = "0"}
+        HolidayManagement.AddUpdateHoliday(objHoliday, objError)
+        Dim objShiftType As New ShiftType With {.Id = "0", .Code = "LH", .Name = "LOC shift", .BeginTime = "09:00", .EndTime = "17:00", .PartialDay = "", .FullDayDuration = "480", .PunchBeginBefore = "60", .PunchEndAfter = "240"}
+        ShiftTypeManagement.AddUpdateShiftType(objShiftType, objError)
+        DatabaseFixture.Execute("insert into Devices (DeviceName, SerialNumber) values ('LOC reader', 'LOC-SN1')")
+        Dim DeviceId As String = DatabaseFixture.Query("select DeviceId from Devices where SerialNumber='LOC-SN1'").Rows(0)(0)
+        Assert.Equal("", objError.Message)
+
+        ' LOC-H is unknown and is created on the way.
+        LocationManagement.UpdateHolidayLocation(objHoliday.Id, "LOC-H", objError)
+        LocationManagement.UpdateShiftTypeLocation(objShiftType.Id, "LOC-H", objError)
+        Dim LocationId As Integer = LocationManagement.GetLocationId("LOC-H", objError)
+        LocationManagement.UpdateDeviceLocation(DeviceId, LocationId, objError)
+        Assert.Equal("", objError.Message)
+        Assert.Equal({LocationId, LocationId, LocationId}, DatabaseFixture.Query("select (select LocationId from Holidays where Id=" & objHoliday.Id & "), (select LocationId from ShiftTypes where Id=" & objShiftType.Id & "), (select LocationId from Devices where DeviceId=" & DeviceId & ")").Rows(0).ItemArray.Select(Function(v) CInt(v)).ToArray())
+
+        LocationManagement.UpdateHolidayLocation(objHoliday.Id, "", objError)
+        Assert.Equal(0, DatabaseFixture.Query("select LocationId from Holidays where Id=" & objHoliday.Id).Rows(0)(0))
+        LocationManagement.DeleteLocation(LocationId, objError)
+        Assert.Equal("Devices exists in this Location.", objError.Message)
+    End Sub
 End Class

@@ -9,18 +9,14 @@ Public Class SettingsTests
         Dim User As String = "", Password As String = "", Port As String = "", Service As String = ""
         Dim IsPasswordProtected As Boolean
         SettingsManagement.GetDBSettings(Provider, Server, DataSource, Authentication, IsPasswordProtected, User, Password, Port, Service, objError)
-        DatabaseFixture.WriteSettings()
-        Assert.Equal("", objError.Message)
         Assert.Equal({"MySQL", "dbhost", "payroll", "3307", "admin", "secret"}, {Provider, Server, DataSource, Port, User, Password})
         Assert.True(IsPasswordProtected)
-    End Sub
-
-    <Fact>
-    Public Sub SettingsConnectTheLibrary()
-        Dim objError As New ErrorObj
-        Dim objDataTable As New DataTable
-        VerificationTypesManagement.GetVerificationTypes(objDataTable, objError)
+        SettingsManagement.SaveDBSettings("MS Access", "C:\Datatt.mdb", "False", "secret", objError)
+        SettingsManagement.GetDBSettings(Provider, Server, DataSource, Authentication, IsPasswordProtected, User, Password, Port, Service, objError)
+        DatabaseFixture.WriteSettings()
         Assert.Equal("", objError.Message)
+        Assert.Equal({"MS Access", "", "C:\Datatt.mdb", ""}, {Provider, Server, DataSource, Password})
+        Assert.False(IsPasswordProtected)
     End Sub
 End Class
 

@@ -71,15 +71,16 @@ Public Class UserTests
 
     <Fact>
     Public Sub ExpiredPasswordIsRefusedUntilChanged()
-        Dim objUser As User = AddUser("U4B-EXP", "", "0", "30|" & Now.AddDays(-40).ToString("yyyy-MM-dd"))
+        Dim Today As Date = Now
+        Dim objUser As User = AddUser("U4B-EXP", "", "0", "30|" & Today.AddDays(-40).ToString("yyyy-MM-dd"))
         Assert.Equal("Password Expired.", Login("U4B-EXP", "Pw-U4B-EXP"))
         Dim objError As New ErrorObj
-        UserManagement.ChangePassword(objUser.UserId, EncryptPassword.getEncryptedPassword("New-Pw"), "30|" & Now.ToString("yyyy-MM-dd"), objError)
+        UserManagement.ChangePassword(objUser.UserId, EncryptPassword.getEncryptedPassword("New-Pw"), "30|" & Today.ToString("yyyy-MM-dd"), objError)
         Assert.Equal("", objError.Message)
         Assert.True(UserManagement.IsCorrectPassword(objUser.UserId, EncryptPassword.getEncryptedPassword("New-Pw"), objError))
         Assert.False(UserManagement.IsCorrectPassword(objUser.UserId, EncryptPassword.getEncryptedPassword("Pw-U4B-EXP"), objError))
         Assert.Equal("", Login("U4B-EXP", "New-Pw", objUser))
-        Assert.Equal("30|" & Now.ToString("yyyy-MM-dd"), objUser.Expiry)
+        Assert.Equal("30|" & Today.ToString("yyyy-MM-dd"), objUser.Expiry)
 
         UserManagement.SetAuthToken(objUser.UserId, "tok-4b", objError)
         Assert.Equal("tok-4b", UserManagement.GetAuthToken(objUser.UserId, objError))

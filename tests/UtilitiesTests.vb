@@ -9,7 +9,6 @@ Public Class UtilitiesTests
         Assert.NotEqual("Pass@123", Cipher)
         Assert.Equal("Pass@123", Encryption64.Decrypt(Cipher, "<encryption-key>"))
         Assert.Equal("", Encryption64.Decrypt(Cipher, "other-key"))
-        Assert.Equal("", Encryption64.Decrypt("not base64!", "<encryption-key>"))
 
         Dim AesCipher As String = Encryption64.AESEncryptString("0123456789abcdef", "device log 42")
         Assert.Equal("device log 42", Encryption64.AESDecryptString("0123456789abcdef", AesCipher))

@@ -69,7 +69,7 @@ Public Class WorkCodeTests
         Dim objList As New ArrayList
         WorkCodeManagement.GetDistinctWorkCodeFromDevicelogs(objList, Filter, objError, "2030-03-01", "2030-04-30")
         Assert.Equal("", objError.Message)
-        Return objList.Cast(Of Object).Select(Function(c) CInt(c)).Cast(Of Object).ToArray()
+        Return objList.Cast(Of Object).Select(Function(c) CInt(c)).OrderBy(Function(c) c).Cast(Of Object).ToArray()
     End Function
 
     <Fact>
@@ -80,7 +80,7 @@ Public Class WorkCodeTests
         Assert.Equal({"WC-E2 04-01 18 0", "WC-E2 04-01 09 9102WC Client", "WC-E2 03-05 09 9102WC Client"}, Logs("EmployeeCode = 'WC-E2'"))
 
         ' A null work code counts as 0; 0 is listed once.
-        Assert.Equal(New Object() {9101, 0, 9102}, DistinctCodes("EmployeeCode like 'WC-E%'"))
-        Assert.Equal(New Object() {9102, 0}, DistinctCodes("EmployeeCode = 'WC-E2'"))
+        Assert.Equal(New Object() {0, 9101, 9102}, DistinctCodes("EmployeeCode like 'WC-E%'"))
+        Assert.Equal(New Object() {0, 9102}, DistinctCodes("EmployeeCode = 'WC-E2'"))
     End Sub
 End Class

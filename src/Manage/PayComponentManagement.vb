@@ -75,7 +75,8 @@ Public Class PayComponentManagement
         Dim db As New DBConnect
         Try
             Dim cmd As New OleDbCommand
-            ' Bracketing with "]" doubled keeps the Id a single identifier, so a]b becomes [a]]b].
+            ' Bracketing with "]" doubled keeps the Id a single identifier, so a]b becomes [a]]b];
+            ' MySQL quotes it with backticks the same way.
             Dim columnName As String = "[" + If(PayComponentId, "").Replace("]", "]]") + "]"
             If db.DBType.Contains("MYSQL") Then
                 columnName = "`" + If(PayComponentId, "").Replace("`", "``") + "`"
