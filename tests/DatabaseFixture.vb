@@ -1,3 +1,6 @@
+' Encryption64 keeps its DES key in a Shared field, so tests that encrypt must not run side by side.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Points the library at the MariaDB database that .ci/run loaded (EBIO_DB names another), by
 ''' writing Settings.dat through SettingsManagement, and brings the schema up to date once.
