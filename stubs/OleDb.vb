@@ -3,6 +3,10 @@
 ' MYSQL path reads. There is no SQL Server here, so whatever would talk to one says so and throws.
 Namespace Global.System.Data.OleDb
 
+    Friend Module StandIn
+        Friend Const NoSqlServer As String = "No SQL Server is here: OleDb is a stand-in on this platform."
+    End Module
+
     Public Class OleDbParameter
         Public ParameterName As String
         Public Value As Object
@@ -31,7 +35,7 @@ Namespace Global.System.Data.OleDb
         End Property
 
         Public Sub Open()
-            Throw New NotSupportedException("No SQL Server is here: OleDb is a stand-in on this platform.")
+            Throw New NotSupportedException(NoSqlServer)
         End Sub
 
         Public Sub Close()
@@ -58,15 +62,15 @@ Namespace Global.System.Data.OleDb
         End Sub
 
         Public Function ExecuteNonQuery() As Integer
-            Throw New NotSupportedException("No SQL Server is here: OleDb is a stand-in on this platform.")
+            Throw New NotSupportedException(NoSqlServer)
         End Function
 
         Public Function ExecuteScalar() As Object
-            Throw New NotSupportedException("No SQL Server is here: OleDb is a stand-in on this platform.")
+            Throw New NotSupportedException(NoSqlServer)
         End Function
 
         Public Function ExecuteReader() As OleDbDataReader
-            Throw New NotSupportedException("No SQL Server is here: OleDb is a stand-in on this platform.")
+            Throw New NotSupportedException(NoSqlServer)
         End Function
 
         Public Sub Dispose() Implements IDisposable.Dispose
@@ -81,11 +85,11 @@ Namespace Global.System.Data.OleDb
         Public SelectCommand As OleDbCommand
 
         Public Function Fill(ByVal dataSet As DataSet) As Integer
-            Throw New NotSupportedException("No SQL Server is here: OleDb is a stand-in on this platform.")
+            Throw New NotSupportedException(NoSqlServer)
         End Function
 
         Public Function Fill(ByVal dataTable As DataTable) As Integer
-            Throw New NotSupportedException("No SQL Server is here: OleDb is a stand-in on this platform.")
+            Throw New NotSupportedException(NoSqlServer)
         End Function
     End Class
 
