@@ -111,6 +111,11 @@ Public Class EmployeeTests
         objEmployee.Location = "EMT-QP,EMT-QD"
         EmployeeManagement.UpdateEmployeeAccess(objEmployee, "", "", objError)
         Assert.Equal({"Add/Pending"}, Queue(objEmployee.EmployeeId))
+        ' A validation-only update checks access and writes nothing.
+        objEmployee.Location = "EMT-QP"
+        EmployeeManagement.UpdateEmployeeAccess(objEmployee, "", "", objError, True)
+        Assert.Equal({"Add/Pending"}, Queue(objEmployee.EmployeeId))
+        objEmployee.Location = "EMT-QP,EMT-QD"
         Assert.Equal("EMT-QP,EMT-QD", EmployeeManagement.GetEmployeeDetails("EMT-Q1", objError).Rows(0)("Location"))
         LocationManagement.AddUserLocations("4191", "EMT-QP", objError)
         EmployeeManagement.UpdateEmployeeAccess(objEmployee, "EMT-QP", "4191", objError)
@@ -207,6 +212,7 @@ Public Class EmployeeTests
         Dim objDt As New DataTable
         EmployeeManagement.GetAttendanceEmployees(objDt, "EMT-F2", FL, "", "", objError)
         Assert.Equal({"EMT-F2"}, Codes(objDt.Rows))
+        Assert.Equal("EMT-FL", objDt.Rows(0)("AttendanceLocation"))
         EmployeeManagement.GetEmployeeCodes(objDt, FL, "", "", objError)
         Assert.Equal({"EMT-F10", "EMT-F2"}, Codes(objDt.Rows).OrderBy(Function(c) c).ToArray())
         EmployeeManagement.SearchEmployee(objDt, "EMT-F", 2, "0", "", "", objError)

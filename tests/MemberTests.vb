@@ -67,6 +67,9 @@ Public Class MemberTests
     <Fact>
     Public Sub DeviceAccessIsQueuedForTheDevicesAtTheMembersLocations()
         DatabaseFixture.Execute("insert into Devices (DeviceName, SerialNumber, Location) values ('EMM-SN1','EMM-SN1','EMM-QD')")
+        ' A validation-only save of a new member queues nothing.
+        Assert.Equal("", Save(NewMember("EMM-Q2", "Checked", "EMM-QP,EMM-QD"), True))
+        Assert.Empty(Queue("0"))
         Dim objMember As Member = NewMember("EMM-Q1", "Queued", "EMM-QP,EMM-QD")
         Assert.Equal("", Save(objMember))
         Dim Id As String = objMember.MemberId

@@ -1,27 +1,32 @@
 <Collection("Database")>
 Public Class WorkCodeTests
 
-    Private Shared Sub AddWorkCode(ByVal Code As String, ByVal Name As String)
+    Private Shared Function AddWorkCode(ByVal Code As String, ByVal Name As String) As String
         Dim objError As New ErrorObj
-        WorkCodeManagement.AddWorkCode(New WorkCode With {.WorkCode = Code, .WorkCodeName = Name, .Description = Name & " text"}, objError)
+        Dim objWorkCode As New WorkCode With {.WorkCode = Code, .WorkCodeName = Name, .Description = Name & " text"}
+        WorkCodeManagement.AddWorkCode(objWorkCode, objError)
         Assert.Equal("", objError.Message)
-    End Sub
+        Return objWorkCode.WorkCode
+    End Function
 
     <Fact>
     Public Sub WorkCodesAreAddedListedUpdatedAndDeleted()
-        AddWorkCode("9201", "WC Travel")
-        AddWorkCode(" 9202 ", "WC Training")
+        Dim Added As String() = {"9201", " 9150 ", "007", "7", "A1"}
+        Dim Codes As String() = {"007", "7", "9150", "9201", "A1"}
+        ' Each add gives back its own code, trimmed, though a larger one is stored; codes are text.
+        Assert.Equal({"9201", "9150", "007", "7", "A1"}, Added.Select(Function(c) AddWorkCode(c, "WC Training " & c.Trim)).ToArray())
         Dim objError As New ErrorObj
-        WorkCodeManagement.UpdateWorkCode(New WorkCode With {.WorkCode = "9202", .WorkCodeName = "WC Course", .Description = "course"}, objError)
+        WorkCodeManagement.UpdateWorkCode(New WorkCode With {.WorkCode = "9150", .WorkCodeName = "WC Course", .Description = "course"}, objError)
         Assert.Equal("", objError.Message)
 
+        Dim Expected As String() = {"007 WC Training 007", "7 WC Training 7", "9150 WC Course", "9201 WC Training 9201", "A1 WC Training A1"}
         Dim objView As DataView = Nothing
         WorkCodeManagement.GetWorkCodeList(objView, objError)
-        Assert.Equal({"9201 WC Travel", "9202 WC Course"}, objView.Cast(Of DataRowView).Where(Function(r) CInt(r("WorkCode")) > 9200).Select(Function(r) r("WorkCode") & " " & r("WorkCodeName")).ToArray())
+        Assert.Equal(Expected, objView.Cast(Of DataRowView).Where(Function(r) Codes.Contains(r("WorkCode"))).Select(Function(r) r("WorkCode") & " " & r("WorkCodeName")).ToArray())
         Dim objList As New ArrayList
         WorkCodeManagement.GetWorkCodeNamesList(objList, objError)
-        Assert.Equal({"9201 WC Travel", "9202 WC Course"}, objList.Cast(Of RecordList).Where(Function(r) CInt(r.Id) > 9200).Select(Function(r) r.Id & " " & r.Name).ToArray())
-        Dim objRead As New WorkCode With {.WorkCode = "9202"}
+        Assert.Equal(Expected, objList.Cast(Of RecordList).Where(Function(r) Codes.Contains(r.Id)).Select(Function(r) r.Id & " " & r.Name).ToArray())
+        Dim objRead As New WorkCode With {.WorkCode = "9150"}
         WorkCodeManagement.GetWorkCodeDetailsByWorkCode(objRead, objError)
         Assert.Equal("", objError.Message)
         Assert.Equal({"WC Course", "course"}, {objRead.WorkCodeName, objRead.Description})
@@ -31,14 +36,16 @@ Public Class WorkCodeTests
         WorkCodeManagement.AddWorkCode(New WorkCode With {.WorkCode = "9201", .WorkCodeName = "x"}, objError)
         Assert.Equal("WorkCode  already exists.", objError.Message)
         objError = New ErrorObj
-        WorkCodeManagement.DeleteWorkCode("9202", objError)
+        WorkCodeManagement.DeleteWorkCode("9150", objError)
         Assert.Equal("", objError.Message)
-        Assert.Equal({"WC Travel"}, DatabaseFixture.Query("select WorkCodeName from WorkCodes where WorkCode > 9200").Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))).ToArray())
+        Assert.Equal({"007", "7", "9201", "A1"}, DatabaseFixture.Query("select WorkCode from WorkCodes where WorkCode in ('007','7','9150','9201','A1') order by WorkCode").Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))).ToArray())
     End Sub
 
     Private Shared Sub SetUpDeviceLogs()
         AddWorkCode("9101", "WC Site")
         AddWorkCode("9102", "WC Client")
+        ' A text code must not name the logs whose work code is 0.
+        AddWorkCode("X9", "WC Other")
         Dim objError As New ErrorObj
         Dim objLocation As New Location With {.Id = "0", .Code = "WC-L"}
         LocationManagement.AddUpdateLocation(objLocation, objError)

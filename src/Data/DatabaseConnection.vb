@@ -25,7 +25,7 @@ Public Class DatabaseConnection
         "select d.DeviceLogId, d.DeviceId, d.EmployeeCode as UserId, d.LogDate, d.Direction, d.WorkCode, w.WorkCodeName, " &
         "e.EmployeeId, e.EmployeeName, e.EmployeeCode, e.StringCode, e.NumericCode, e.Location " &
         "from DeviceLogs d inner join Employees e on e.EmployeeCode = d.EmployeeCode " &
-        "left join WorkCodes w on w.WorkCode = d.WorkCode"
+        "left join WorkCodes w on w.WorkCode = cast(d.WorkCode as char)"
 
     Public Shared ReadOnly vw_CompanyDepartmentShifts As String =
         "select c.*, s.Code as ShiftCode, s.Name as ShiftName from CompanyDepartmentShifts c " &

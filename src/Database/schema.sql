@@ -205,7 +205,7 @@ CREATE TABLE DeviceMembers (
 );
 
 CREATE TABLE WorkCodes (
-  WorkCode INT NOT NULL PRIMARY KEY,
+  WorkCode varchar(50) NOT NULL PRIMARY KEY,
   WorkCodeName varchar(100),
   Description varchar(250)
 );

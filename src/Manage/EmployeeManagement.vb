@@ -146,6 +146,7 @@ Namespace Manage
                 objErrorObj.Message = "Location not accessible."
                 Exit Sub
             End If
+            If ForValidation Then Exit Sub
             Locationschanged = False
             Dim objDB As New DBConnect()
 
@@ -789,7 +790,7 @@ Namespace Manage
             Try
                 Dim objOleDbcommand As New OleDbCommand
                 ' Employees.* returns every column, including Password.
-                objOleDbcommand.CommandText = "SELECT Employees.*, Locations.Code as AttendanceLocation " _
+                objOleDbcommand.CommandText = "SELECT Locations.Code as AttendanceLocation, Employees.* " _
                 & " FROM Employees inner join Locations on Employees.AttendanceLocationId=Locations.Id "
                 If LocationId <> "0" Then
                     objOleDbcommand.CommandText = objOleDbcommand.CommandText & " where AttendanceLocationId=? "

@@ -46,7 +46,7 @@ Namespace Manage
             ' The device queue is only rebuilt when the save succeeded and the member is new or
             ' its device-relevant data changed.
             If objErrorObj.Message = "" Then
-                If SendAddCommand Then
+                If SendAddCommand And ForValidation = False Then
                     UpdateMemberAccess(objMember, objErrorObj)
                 End If
             End If

@@ -21,7 +21,8 @@ Public Class WorkCodeManagement
             command.Parameters.AddWithValue("@WorkCodeName", Trim(objWorkCode.WorkCodeName))
             command.Parameters.AddWithValue("@Description", Trim(objWorkCode.Description))
             MyExecuteNonQuery(command)
-            Dim cmdworkcode As New OleDbCommand("Select max(WorkCode) From WorkCodes")
+            Dim cmdworkcode As New OleDbCommand("Select WorkCode From WorkCodes where WorkCode=?")
+            cmdworkcode.Parameters.AddWithValue("@WorkCode", Trim(objWorkCode.WorkCode))
             Dim drWorkCode As IDataReader
             drWorkCode = MyExecuteReader(cmdworkcode)
             If drWorkCode.Read() Then
