@@ -16,9 +16,9 @@ Public Class AttendanceTests
         Return objEmployee.EmployeeId
     End Function
 
-    ''' <summary>Registers a device as the device server would and links it to the location.</summary>
-    Private Shared Function AddDevice(ByVal Serial As String, ByVal Direction As String, ByVal LocationId As String) As String
-        DatabaseFixture.Execute("insert into Devices (DeviceName, DeviceDirection, SerialNumber, IsAttendanceDevice, LastPing) values ('" & Serial & "','" & Direction & "','" & Serial & "',1,'2000-01-01')")
+    ''' <summary>Registers a device with its last ping as the device server would and links it to the location.</summary>
+    Friend Shared Function AddDevice(ByVal Serial As String, ByVal Direction As String, ByVal LocationId As String, Optional ByVal LastPing As Date = #1/1/2000#) As String
+        DatabaseFixture.Execute("insert into Devices (DeviceName, DeviceDirection, SerialNumber, IsAttendanceDevice, LastPing) values ('" & Serial & "','" & Direction & "','" & Serial & "',1,'" & LastPing.ToString("yyyy-MM-dd HH:mm:ss") & "')")
         Dim DeviceId As String = DatabaseFixture.Query("select DeviceId from Devices where SerialNumber='" & Serial & "'").Rows(0)(0).ToString
         Dim objError As New ErrorObj
         LocationManagement.UpdateDeviceLocation(DeviceId, LocationId, objError)

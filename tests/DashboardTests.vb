@@ -8,16 +8,6 @@ Public Class DashboardTests
         Assert.Equal("", objError.Message)
     End Sub
 
-    ''' <summary>The device server registers a device, records its last ping and its logs.</summary>
-    Private Shared Function AddDevice(ByVal Serial As String, ByVal LastPing As Date, ByVal LocationId As String) As String
-        DatabaseFixture.Execute("insert into Devices (DeviceName, DeviceDirection, SerialNumber, IsAttendanceDevice, LastPing) values ('" & Serial & "','INOUT','" & Serial & "',1,'" & LastPing.ToString("yyyy-MM-dd HH:mm:ss") & "')")
-        Dim DeviceId As String = DatabaseFixture.Query("select DeviceId from Devices where SerialNumber='" & Serial & "'").Rows(0)(0).ToString
-        Dim objError As New ErrorObj
-        LocationManagement.UpdateDeviceLocation(DeviceId, LocationId, objError)
-        Assert.Equal("", objError.Message)
-        Return DeviceId
-    End Function
-
     Private Shared Function Column(ByVal objTable As DataTable, ByVal Name As String) As String()
         Return objTable.Rows.Cast(Of DataRow).Select(Function(r) r(Name).ToString).OrderBy(Function(v) v).ToArray()
     End Function
@@ -27,8 +17,8 @@ Public Class DashboardTests
         For Each Code As String In {"DSH-E1", "DSH-E2", "DSH-E3"}
             AddEmployee(Code, LocationId)
         Next
-        Dim DeviceId As String = AddDevice("DSH-D1", Now, LocationId)
-        AddDevice("DSH-D2", Now.AddMinutes(-10), LocationId)
+        Dim DeviceId As String = AttendanceTests.AddDevice("DSH-D1", "INOUT", LocationId, Now)
+        AttendanceTests.AddDevice("DSH-D2", "INOUT", LocationId, Now.AddMinutes(-10))
         DatabaseFixture.Execute("insert into DeviceLogs (DeviceId, EmployeeCode, LogDate, Direction) values (" & DeviceId & ",'DSH-E1','2029-04-02 09:00','IN'), (" & DeviceId & ",'DSH-E1','2029-04-02 18:00','OUT'), (" & DeviceId & ",'DSH-E2','2029-04-02 10:00','IN'), (" & DeviceId & ",'DSH-E3','2029-04-03 09:00','IN')")
         Return LocationId
     End Function
