@@ -21,13 +21,7 @@ Public Class WorkCodeManagement
             command.Parameters.AddWithValue("@WorkCodeName", Trim(objWorkCode.WorkCodeName))
             command.Parameters.AddWithValue("@Description", Trim(objWorkCode.Description))
             MyExecuteNonQuery(command)
-            Dim cmdworkcode As New OleDbCommand("Select WorkCode From WorkCodes where WorkCode=?")
-            cmdworkcode.Parameters.AddWithValue("@WorkCode", Trim(objWorkCode.WorkCode))
-            Dim drWorkCode As IDataReader
-            drWorkCode = MyExecuteReader(cmdworkcode)
-            If drWorkCode.Read() Then
-                objWorkCode.WorkCode = drWorkCode.Item(0)
-            End If
+            objWorkCode.WorkCode = Trim(objWorkCode.WorkCode)
 
         Catch ex As Exception
             objError.Message = ex.Message
