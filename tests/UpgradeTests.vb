@@ -4,15 +4,10 @@ Public Class UpgradeTests
     <Fact>
     Public Sub UpgradeBringsA20DatabaseToTheNewestVersion()
         Dim Database As String = DatabaseFixture.Database & "_upgrade"
-        DatabaseFixture.Execute("drop database if exists " & Database)
-        DatabaseFixture.Execute("create database " & Database)
+        DatabaseFixture.CreateDatabase(Database)
         Dim objError As New ErrorObj
         SettingsManagement.SaveSqlDBSettings("MySQL", "localhost", Database, "3306", "ebio", "ebio", objError)
         Try
-            Dim Schema As String = IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "schema.sql"))
-            For Each Statement As String In Schema.Split({";" & vbLf}, StringSplitOptions.RemoveEmptyEntries)
-                If Statement.Trim() <> "" Then DatabaseFixture.Execute(Statement, Database)
-            Next
             ' What the device server had written at 2.0: a device at a location and a face template.
             DatabaseFixture.Execute("insert into Devices (DeviceName, Location) values ('Gate reader', 'GATE-A')", Database)
             DatabaseFixture.Execute("insert into EmployeesBio (EmployeeCode, BioName, Bio) values ('E1', 'AI', 'face-template')", Database)
