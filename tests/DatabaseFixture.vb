@@ -1,6 +1,3 @@
-' Encryption64 keeps its DES key in a Shared field, so tests that encrypt must not run side by side.
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
-
 ''' <summary>
 ''' Creates the MariaDB database ebio (EBIO_DB names another) afresh, loads src/Database/schema.sql
 ''' into it, points the library at it by writing Settings.dat through SettingsManagement, and brings

@@ -9,12 +9,28 @@ Public Class UtilitiesTests
         Assert.NotEqual("Pass@123", Cipher)
         Assert.Equal("Pass@123", Encryption64.Decrypt(Cipher, "<encryption-key>"))
         Assert.Equal("", Encryption64.Decrypt(Cipher, "other-key"))
+        Assert.Equal("", Encryption64.Encrypt(Nothing, "<encryption-key>"))
 
         Dim AesCipher As String = Encryption64.AESEncryptString("0123456789abcdef", "device log 42")
         Assert.Equal("device log 42", Encryption64.AESDecryptString("0123456789abcdef", AesCipher))
 
         Assert.Equal(ChrW(65 Xor 74) & ChrW(66 Xor 74), Encryption64.DecryptLogs_XORCipher("AB"))
         Assert.Equal("1001,2024-01-05", Encryption64.DecryptLogs_XORCipher(Encryption64.DecryptLogs_XORCipher("1001,2024-01-05")))
+    End Sub
+
+    <Fact>
+    Public Sub CallsSideBySideKeepTheirOwnKeys()
+        Dim Failures As Integer = 0
+        Dim Workers = From Key In {"<encryption-key>", "other-key"}
+                      Select New Threading.Thread(Sub()
+                                                      For i As Integer = 1 To 3000
+                                                          If Encryption64.Decrypt(Encryption64.Encrypt("Pass@123", Key), Key) <> "Pass@123" Then Threading.Interlocked.Increment(Failures)
+                                                      Next
+                                                  End Sub)
+        Dim Threads = Workers.ToList()
+        Threads.ForEach(Sub(objThread) objThread.Start())
+        Threads.ForEach(Sub(objThread) objThread.Join())
+        Assert.Equal(0, Failures)
     End Sub
 
     <Fact>
@@ -26,6 +42,8 @@ Public Class UtilitiesTests
         Assert.Equal("EmployeeId=17&Month=3", URLEncodeDecode.Decode(Token))
         Assert.Equal("3", URLEncodeDecode.GetQueryString("EmployeeId=17&Month=3", "Month"))
         Assert.Equal("", URLEncodeDecode.GetQueryString("EmployeeId=17&Month=3", "Year"))
+        Assert.Equal("", URLEncodeDecode.GetQueryString("Print&Month=3", "Print"))
+        Assert.Equal("a=b", URLEncodeDecode.GetQueryString("Month=3&Filter=a=b", "Filter"))
     End Sub
 
     <Fact>
@@ -54,10 +72,11 @@ Public Class UtilitiesTests
 
     <Fact>
     Public Sub MonthsAreLoadedIntoAComboBox()
-        Dim drpMonth As New ComboBox
+        Dim drpMonth As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList}
         Call New Utilities.DateFormat().LoadMonths(drpMonth)
         Assert.Equal(12, drpMonth.Items.Count)
         Assert.Equal("Jan", drpMonth.Items(0))
         Assert.Equal("Dec", drpMonth.Items(11))
+        Assert.Equal(Now.Month - 1, drpMonth.SelectedIndex)
     End Sub
 End Class

@@ -67,7 +67,7 @@ Public Class DateFormat
         drpMonth.Items.Add("Nov")
         drpMonth.Items.Add("Dec")
 
-        drpMonth.SelectedText = Format(Now, "MMM")
+        drpMonth.SelectedItem = Format(Now, "MMM")
     End Sub
 
     Function GetMonthIndex(ByVal Month As String) As Integer

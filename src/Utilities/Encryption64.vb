@@ -41,7 +41,7 @@ Public Class Encryption64
 
         Try
 
-            key = System.Text.Encoding.UTF8.GetBytes(Left(sEncryptionKey, 8))
+            Dim key() As Byte = System.Text.Encoding.UTF8.GetBytes(Left(sEncryptionKey, 8))
 
             Dim des As New DESCryptoServiceProvider()
 
@@ -64,7 +64,7 @@ Public Class Encryption64
     End Function
     Public Shared Function Encrypt(ByVal stringToEncrypt As String, ByVal SEncryptionKey As String) As String
         Try
-            key = System.Text.Encoding.UTF8.GetBytes(Left(SEncryptionKey, 8))
+            Dim key() As Byte = System.Text.Encoding.UTF8.GetBytes(Left(SEncryptionKey, 8))
             Dim des As New DESCryptoServiceProvider()
             Dim inputByteArray() As Byte
             inputByteArray = Encoding.UTF8.GetBytes(stringToEncrypt)
@@ -74,7 +74,7 @@ Public Class Encryption64
             cs.FlushFinalBlock()
             Return Convert.ToBase64String(ms.ToArray())
         Catch e As System.Exception
-            Return e.Message
+            Return ""
         End Try
     End Function
 

@@ -18,7 +18,7 @@ Public Class URLEncodeDecode
         Dim querystringlist As String() = URL.Split("&")
         For Each querystring As String In querystringlist
             If querystring.Split("=")(0) = Name Then
-                Return querystring.Split("=")(1)
+                Return If(querystring.Contains("="), querystring.Substring(querystring.IndexOf("=") + 1), "")
             End If
 
         Next
