@@ -76,6 +76,7 @@ Public Class EmployeeTests
         Assert.Equal("Employee Code Can't be '0'.", Save(NewEmployee("0", "Vani", "EMT-VL")))
         Assert.Equal("Special characters are not allowed. [  ] ' ! @ % #", Save(NewEmployee("EMT-V#2", "Vani", "EMT-VL")))
         Assert.Equal("Employee Code or Device Code already exists.", Save(NewEmployee("EMT-V1", "Other", "EMT-VL")))
+        Assert.Equal("Please enter Code with less than 50 characters.", Save(NewEmployee("EMT-V2", "Vani", New String("L"c, 51))))
         Dim objNoPlace As Employee = NewEmployee("EMT-V2", "Vani", "EMT-VL")
         objNoPlace.AttendanceLocation = ""
         Assert.Equal("Invalid Location.", Save(objNoPlace, False))
@@ -162,7 +163,8 @@ Public Class EmployeeTests
             {"Invalid Weekly Off 2 Weeks", Sub(e) e.WeeklyOffDays = "1,6"},
             {"Invalid Work Status", Sub(e) e.WorkStatus = "x"},
             {"ReportingTo Manager code does'nt exists.", Sub(e) e.ReportingTo = "EMT-M1,EMT-NOBODY"},
-            {"Employee Code or Device Code already exists.", Sub(e) e.EmployeeCode = "EMT-M1"}}
+            {"Employee Code or Device Code already exists.", Sub(e) e.EmployeeCode = "EMT-M1"},
+            {"Please enter Code with less than 50 characters.", Sub(e) e.AttendanceLocation = New String("L"c, 51)}}
         For Each objCase In Cases
             Dim objEmployee As Employee = NewAttendanceEmployee("EMT-M3", "Third", "")
             objCase.Value.Invoke(objEmployee)

@@ -104,7 +104,9 @@ Namespace Manage
                     Dim objlocationdetails As New Data.Master.Location
                     objlocationdetails.Code = objEmployee.AttendanceLocation
                     LocationManagement.AddLocation(objlocationdetails, objErrorObj)
-                    ' The employee row takes whatever Id AddLocation leaves on objlocationdetails.
+                    ' An existing code gives back its Id; any other failure leaves none and stops
+                    ' the save.
+                    If objErrorObj.Message <> "" And objlocationdetails.Id Is Nothing Then Exit Sub
                     objEmployee.AttendanceLocationId = objlocationdetails.Id
                 End If
             End If
@@ -211,6 +213,7 @@ Namespace Manage
                     Dim objlocationdetails As New Data.Master.Location
                     objlocationdetails.Code = objEmployee.AttendanceLocation
                     LocationManagement.AddLocation(objlocationdetails, objErrorObj)
+                    If objErrorObj.Message <> "" And objlocationdetails.Id Is Nothing Then Exit Sub
                     objEmployee.AttendanceLocationId = objlocationdetails.Id
                 End If
             End If
