@@ -40,12 +40,12 @@ Public Class MemberTests
         Assert.Equal({"Mira", "EMM-L1,EMM-L2", "Normal User", "2000-01-01", "2031-01-31"}, {objRow("MemberName"), objRow("Location"), objRow("Role"), objRow("ExpiryFrom"), objRow("ExpiryTo")})
         Assert.Equal({"EMM-L1", "4321", "EMM-A", "1"}, DatabaseFixture.Query("select AttendanceLocation, MemberDevicePassword, StringCode, NumericCode from Members where MemberCode='EMM-A1'").Rows(0).ItemArray.Select(Function(v) v.ToString).ToArray())
 
-        Dim objUpdate As Member = NewMember("EMM-A1", "Mira S", "EMM-L2", objMira.MemberId)
+        Dim objUpdate As Member = NewMember("EMM-A3", "Mira S", "EMM-L2", objMira.MemberId)
         objUpdate.Role = "Admin User"
         Assert.Equal("", Save(objUpdate))
-        objRow = MemberManagement.GetMemberDetails("EMM-A1", objError).Rows(0)
+        objRow = MemberManagement.GetMemberDetails("EMM-A3", objError).Rows(0)
         Assert.Equal({"Mira S", "EMM-L2", "Admin User", "3000-01-01"}, {objRow("MemberName"), objRow("Location"), objRow("Role"), objRow("ExpiryTo")})
-        Assert.Equal("4321", DatabaseFixture.Query("select MemberDevicePassword from Members where MemberCode='EMM-A1'").Rows(0)(0))
+        Assert.Equal({"EMM-L2", "4321", "EMM-A", "3"}, DatabaseFixture.Query("select AttendanceLocation, MemberDevicePassword, StringCode, NumericCode from Members where MemberId=" & objMira.MemberId).Rows(0).ItemArray.Select(Function(v) v.ToString).ToArray())
         Assert.Equal("", objError.Message)
     End Sub
 
@@ -86,6 +86,15 @@ Public Class MemberTests
         Assert.Equal("", Save(NewMember("EMM-Q1", "Queued", "EMM-QP", Id)))
         Assert.Equal({"Delete/Pending"}, Queue(Id))
         Assert.Equal("5566", DatabaseFixture.Query("select MemberRFIDNumber from Members where MemberId=" & Id).Rows(0)(0))
+        ' A new code alone re-queues the devices with that code.
+        objCard.Location = "EMM-QP,EMM-QD"
+        Assert.Equal("", Save(objCard))
+        MarkTaken(Id)
+        objCard = NewMember("EMM-Q3", "Queued", "EMM-QP,EMM-QD", Id)
+        objCard.MemberRFIDNumber = "5566"
+        Assert.Equal("", Save(objCard))
+        Assert.Equal({"Add/Pending"}, Queue(Id))
+        Assert.Equal("EMM-Q3", DatabaseFixture.Query("select MemberCode from DeviceMembers where MemberId=" & Id).Rows(0)(0))
     End Sub
 
     <Fact>

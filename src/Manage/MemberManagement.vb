@@ -124,10 +124,11 @@ Namespace Manage
                 Dim DataTable = New DataTable
                 ' If no member has this id, Rows(0) throws. The message is then returned in
                 ' objErrorObj and nothing is updated.
-                Dim myCommand As New OleDbCommand("select MemberName,Location,VerificationType,Role,MemberRFIDNumber,MemberDevicePassword, ExpiryFrom, ExpiryTo, GroupId from Members where MemberId=? ")
+                Dim myCommand As New OleDbCommand("select MemberName,MemberCode,Location,VerificationType,Role,MemberRFIDNumber,MemberDevicePassword, ExpiryFrom, ExpiryTo, GroupId from Members where MemberId=? ")
                 AddParam(myCommand, objMember.MemberId)
                 dBConnect.MyTableFill(myCommand, DataTable)
                 Dim MemberName As String = IIf(IsDBNull(DataTable.Rows(0)("MemberName")), "", DataTable.Rows(0)("MemberName"))
+                Dim MemberCode As String = IIf(IsDBNull(DataTable.Rows(0)("MemberCode")), "", DataTable.Rows(0)("MemberCode"))
                 Dim Location As String = IIf(IsDBNull(DataTable.Rows(0)("Location")), "", DataTable.Rows(0)("Location"))
                 Dim VerificationType As String = IIf(IsDBNull(DataTable.Rows(0)("VerificationType")), "", DataTable.Rows(0)("VerificationType"))
                 Dim Role As String = IIf(IsDBNull(DataTable.Rows(0)("Role")), "", DataTable.Rows(0)("Role"))
@@ -140,6 +141,7 @@ Namespace Manage
                 Dim GroupId As String = IIf(IsDBNull(DataTable.Rows(0)("GroupId")), "1", DataTable.Rows(0)("GroupId"))
 
                 If MemberName <> objMember.MemberName Or _
+                        MemberCode <> objMember.MemberCode Or _
                         Location <> objMember.Location Or _
                         VerificationType <> objMember.VerificationType Or _
                         Role <> objMember.Role Or _
@@ -159,9 +161,13 @@ Namespace Manage
 
                 myCommand = New OleDbCommand()
                 Dim Query = "Update Members set   " & _
-                       " MemberName=?,Location=?,Role=?,VerificationType=?," & _
+                       " MemberName=?,MemberCode=?,StringCode=?,NumericCode=?,AttendanceLocation=?,Location=?,Role=?,VerificationType=?," & _
                        "ExpiryFrom=?, ExpiryTo=?, GroupId = ? "
                 AddParam(myCommand, Trim(objMember.MemberName))
+                AddParam(myCommand, Trim(objMember.MemberCode))
+                AddParam(myCommand, objMember.StringCode)
+                AddParam(myCommand, objMember.NumericCode)
+                AddParam(myCommand, objMember.AttendanceLocation)
                 AddParam(myCommand, Trim(objMember.Location))
                 AddParam(myCommand, objMember.Role)
                 AddParam(myCommand, objMember.VerificationType)
