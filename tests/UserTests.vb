@@ -63,6 +63,11 @@ Public Class UserTests
         Assert.Equal("User login blocked, Try after 24 Hours", Login("U4B-BLK", "x"))
         Assert.StartsWith("Login blocked till ", Login("U4B-BLK", "Pw-U4B-BLK", objUser))
         Assert.Equal(0, objUser.UserId)
+        ' Once the block has lapsed, a wrong password fails and counts as a first failure again.
+        DatabaseFixture.Execute("update Users set Blocked='" & Now.AddDays(-2).ToString("yyyy-MM-dd HH:mm", Globalization.CultureInfo.InvariantCulture) & "' where LoginName='U4B-BLK'")
+        Assert.Equal("Login Failed, 2 attempt left", Login("U4B-BLK", "x", objUser))
+        Assert.Equal(0, objUser.UserId)
+        Assert.Equal("1", DatabaseFixture.Query("select Blocked from Users where LoginName='U4B-BLK'").Rows(0)(0))
         For i As Integer = 1 To 3
             Assert.Equal("Invalid Login Details.", Login("U4B-OPEN", "x"))
         Next
@@ -82,6 +87,8 @@ Public Class UserTests
         Assert.Equal("", Login("U4B-EXP", "New-Pw", objUser))
         Assert.Equal("30|" & Today.ToString("yyyy-MM-dd"), objUser.Expiry)
 
+        Assert.Equal("", UserManagement.GetAuthToken(objUser.UserId, objError))
+        Assert.Equal("", objError.Message)
         UserManagement.SetAuthToken(objUser.UserId, "tok-4b", objError)
         Assert.Equal("tok-4b", UserManagement.GetAuthToken(objUser.UserId, objError))
         Assert.Equal("", objError.Message)

@@ -37,7 +37,8 @@ Namespace Manage
 
                 db.MyExecuteNonQuery(objcmd1)
 
-                Dim objcmdCheck As New OleDb.OleDbCommand("Select max(UserId) From Users")
+                Dim objcmdCheck As New OleDb.OleDbCommand("Select UserId From Users where LoginName=?")
+                AddTextParameter(objcmdCheck, Trim(objUser.Login))
                 Dim dtCheck As New DataTable
                 db.MyTableFill(objcmdCheck, dtCheck)
                 If dtCheck.Rows.Count > 0 Then
@@ -239,6 +240,10 @@ Namespace Manage
                     If Not IsDBNull(objDt.Rows(0)("Blocked")) Then
                         blockedTime = objDt.Rows(0)("Blocked")
                     End If
+                    ' A block older than 24 hours has lapsed: invalid attempts count again from 0.
+                    If blockedTime.Length > 1 AndAlso Math.Abs(DateDiff(DateInterval.Hour, CDate(blockedTime), Now)) >= 24 Then
+                        blockedTime = "0"
+                    End If
 
                     If ObjLoginUser.Password <> loginText Then
                         If blockInvalid = "0" Then
@@ -335,7 +340,7 @@ Namespace Manage
                 Dim objDt As New DataTable
                 db.MyTableFill(objcmd, objDt)
                 If objDt.Rows.Count > 0 Then
-                    GetAuthToken = objDt.Rows(0)("AuthToken")
+                    GetAuthToken = IIf(IsDBNull(objDt.Rows(0)("AuthToken")), "", objDt.Rows(0)("AuthToken"))
                 End If
             Catch ex As Exception
                 objError.Message = ex.Message
