@@ -20,6 +20,7 @@ Public Class VisitorTests
         Dim LocationId As String = AddLocation("V4B-C1"), LocationId2 As String = AddLocation("V4B-C2")
         Dim objB As VisitorCard = AddCard("V4B card B", "V4B-C1", LocationId)
         Dim objA As VisitorCard = AddCard("V4B card A", "V4B-C1", LocationId)
+        AddCard("V4B card D", "V4B-C2", LocationId2)
         Dim objError As New ErrorObj
         Dim objView As DataView = Nothing
         Assert.Equal("", VisitorCardManagement.GetVisitorCards(objView, LocationId, "", "", objError))
@@ -48,6 +49,8 @@ Public Class VisitorTests
         LocationManagement.AddUserLocations("9404", "V4B-C1", objError)
         Assert.Equal("", VisitorCardManagement.GetVisitorCards(objView, "0", "V4B-C1", "9404", objError))
         Assert.Equal(2, objView.Count)
+        Assert.Equal("", VisitorCardManagement.GetVisitorCards(objView, LocationId2, "V4B-C1", "9404", objError))
+        Assert.Equal(0, objView.Count)
         objA.Location = "V4B-C2"
         VisitorCardManagement.UpdateVisitorCardAccess(objA, "", "", objError)
         Assert.Equal("", objError.Message)
@@ -70,6 +73,10 @@ Public Class VisitorTests
         Dim objView As DataView = Nothing
         VisitorDeskManagement.GetVisitorDesks(objView, LocationId, "", "", objError)
         Assert.Equal({"V4B desk 1", "V4B desk 2"}, objView.Cast(Of DataRowView).Select(Function(r) CStr(r("Name"))).ToArray())
+        Dim Desk2Id As String = objView(1)("Id")
+        LocationManagement.AddUserLocations("9405", "V4B-D2", objError)
+        VisitorDeskManagement.GetVisitorDesks(objView, LocationId, "V4B-D2", "9405", objError)
+        Assert.Equal(0, objView.Count)
 
         Dim DeskId As String = "", DeskName As String = "", DeskLocationId As String = ""
         Assert.Equal("", VisitorDeskManagement.GetLoginDetails("V4B1", "v4b1", "pw1", DeskId, DeskName, DeskLocationId))
@@ -89,9 +96,15 @@ Public Class VisitorTests
         Assert.Equal("Please select Location.", objError.Message)
 
         objError = New ErrorObj
+        VisitorDeskManagement.DeleteVisitorDesk(DeskId, "V4B-D2", objError)
+        Assert.Equal("No Permission.", objError.Message)
+        objError = New ErrorObj
         VisitorDeskManagement.DeleteVisitorDesk(DeskId, "", objError)
         Assert.Equal("", objError.Message)
         Assert.Equal("Invalid Login Details.", VisitorDeskManagement.GetLoginDetails("V4B1", "v4b1", "pw1b", "", "", ""))
+        VisitorDeskManagement.DeleteVisitorDesk(Desk2Id, "V4B-D2,v4b-d1", objError)
+        Assert.Equal("", objError.Message)
+        Assert.Equal("Invalid Login Details.", VisitorDeskManagement.GetLoginDetails("V4B2", "v4b2", "pw2", "", "", ""))
     End Sub
 
     <Fact>
@@ -104,7 +117,7 @@ Public Class VisitorTests
         Dim Logs As New List(Of VisitorLog)
         For Each Day As String In {"2024-05-02", "2024-05-01"}
             Dim objLog As New VisitorLog With {.Name = "Guest " & Day, .ContactNumber = "555", .Email = "g@x.org", .Purpose = "Audit", .ToMeetCode = "V4B-H1",
-                .Photo = "photo-" & Day, .Company = "Acme", .Designation = "CPA", .VisitorCardId = "0", .InDate = Day & " 09:00", .OutDate = Day & " 17:00",
+                .Photo = "O'Brien-" & Day, .Company = "Acme", .Designation = "CPA", .VisitorCardId = "0", .InDate = Day & " 09:00", .OutDate = Day & " 17:00",
                 .Remarks = "", .Status = "IN", .VisitorDeskId = "0", .LocationId = LocationId}
             VisitorLogsManagement.AddVisitorLog(objLog, objError)
             Assert.Equal("", objError.Message)
@@ -121,11 +134,14 @@ Public Class VisitorTests
         objDt = New DataTable
         VisitorLogsManagement.GetVisitorLogs(objDt, "0", "V4B-G1", "9404", "2024-05-01", "2024-05-03", "", objError)
         Assert.Equal(0, objDt.Rows.Count)
+        LocationManagement.AddUserLocations("9406", "V4B-G2", objError)
+        VisitorLogsManagement.GetVisitorLogs(objDt, LocationId, "V4B-G2", "9406", "2024-05-01", "2024-05-03", "", objError)
+        Assert.Equal(0, objDt.Rows.Count)
         VisitorLogsManagement.GetVisitorLogDetails(Logs(0).Id, objDt)
         Assert.Equal({"OUT", "V4B-H1"}, {objDt.Rows(0)("Status"), objDt.Rows(0)("EmployeeCode")})
-        Assert.Equal("photo-2024-05-02", VisitorLogsManagement.GetVisitorLogPhoto(Logs(0).Id))
+        Assert.Equal("O'Brien-2024-05-02", VisitorLogsManagement.GetVisitorLogPhoto(Logs(0).Id))
 
-        Logs(1).ToMeetCode = "V4B-NONE"
+        Logs(1).ToMeetCode = "O'Brien"
         Assert.Equal("Invalid To Meet value.", VisitorLogsManagement.ValidateVisitorLog(Logs(1)))
         Logs(1).ToMeetCode = "V4B-H1"
         Logs(1).InDate = "2024-13-45"

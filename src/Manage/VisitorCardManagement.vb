@@ -7,9 +7,9 @@ Namespace Manage
         Inherits DatabaseConnection
 
         ''' <summary>
-        ''' Location "0" lists all sites unless UserLocation is set, which limits the list to the
-        ''' user's sites. Returns "" on success. On failure it returns the message and also sets
-        ''' objError.Message.
+        ''' Location "0" lists all sites, any other Location that site. A set UserLocation limits
+        ''' the list to the user's sites either way. Returns "" on success. On failure it returns
+        ''' the message and also sets objError.Message.
         ''' </summary>
         Public Shared Function GetVisitorCards(ByRef objdataview As DataView, ByVal Location As String, ByVal UserLocation As String, ByVal UserId As String, ByRef objError As Data.Common.ErrorObj)
             Dim myDB As New DBConnect
@@ -20,7 +20,10 @@ Namespace Manage
                 If Location <> "0" Then
                     objCMD.CommandText = objCMD.CommandText & " where VisitorCards.LocationId = ? "
                     AddParameter(objCMD, Location)
-
+                    If UserLocation <> "" Then
+                        objCMD.CommandText = objCMD.CommandText & " and VisitorCards.LocationId in ( select LocationId from UserLocations where UserId = ?) "
+                        AddParameter(objCMD, UserId)
+                    End If
                 ElseIf UserLocation <> "" Then
                     objCMD.CommandText = objCMD.CommandText & " where VisitorCards.LocationId in ( select LocationId from UserLocations where UserId = ?) "
                     AddParameter(objCMD, UserId)
@@ -270,6 +273,7 @@ Namespace Manage
 
             Catch ex As Exception
                 objErrorObj.Message = ex.Message
+                AccessDetailsChanged = False
             Finally
                 myDB.UnloadDB()
             End Try

@@ -11,9 +11,15 @@ Public Class VisitorDeskManagement : Inherits DatabaseConnection
             Dim objdatacommand As New OleDb.OleDbCommand
             objdatacommand.CommandText = "SELECT VisitorDesks.*, Locations.Code as VisitorDeskLocation from VisitorDesks inner join Locations on VisitorDesks.LocationId=Locations.Id "
             If Location <> "0" Then
-                objdatacommand.CommandText += " where VisitorDesks.LocationId ='" & Location & "' "
+                objdatacommand.CommandText += " where VisitorDesks.LocationId =? "
+                objdatacommand.Parameters.AddWithValue("?", Location)
+                If UserLocation <> "" Then
+                    objdatacommand.CommandText += " and VisitorDesks.LocationId in ( select LocationId from UserLocations where UserId=?) "
+                    objdatacommand.Parameters.AddWithValue("?", UserId)
+                End If
             ElseIf UserLocation <> "" Then
-                objdatacommand.CommandText += " where VisitorDesks.LocationId in ( select LocationId from UserLocations where UserId='" & UserId & "') "
+                objdatacommand.CommandText += " where VisitorDesks.LocationId in ( select LocationId from UserLocations where UserId=?) "
+                objdatacommand.Parameters.AddWithValue("?", UserId)
             Else
                 objdatacommand.CommandText += ""
             End If
@@ -48,16 +54,17 @@ Public Class VisitorDeskManagement : Inherits DatabaseConnection
             End If
             Try
                 Dim objdatacommand As New OleDb.OleDbCommand
+                For Each Value As String In {objVisitorDesk.UUID, objVisitorDesk.Name, objVisitorDesk.LoginName, objVisitorDesk.Password, objVisitorDesk.LocationId}
+                    objdatacommand.Parameters.AddWithValue("?", If(Value, ""))
+                Next
                 If (objDBConnect.DBType.Contains("MYSQL")) Then
-                    objdatacommand.CommandText = "Insert into VisitorDesks(UUID,Name,LoginName,Password,LocationId)   values('" & objVisitorDesk.UUID & "','" & objVisitorDesk.Name & "','" & objVisitorDesk.LoginName & "',?,'" & objVisitorDesk.LocationId & "') "
-                    objdatacommand.Parameters.AddWithValue("@Password", If(objVisitorDesk.Password, ""))
+                    objdatacommand.CommandText = "Insert into VisitorDesks(UUID,Name,LoginName,Password,LocationId)   values(?,?,?,?,?) "
                     objDBConnect.MyExecuteNonQuery(objdatacommand)
                     objdatacommand.Parameters.Clear()
                     objdatacommand.CommandText = "select last_insert_id() "
                     objVisitorDesk.Id = objDBConnect.MyExecuteScalar(objdatacommand)
                 Else
-                    objdatacommand.CommandText = "Insert into VisitorDesks(UUID,Name,LoginName,Password,LocationId)  output INSERTED.Id values('" & objVisitorDesk.UUID & "','" & objVisitorDesk.Name & "','" & objVisitorDesk.LoginName & "',?,'" & objVisitorDesk.LocationId & "')  "
-                    objdatacommand.Parameters.AddWithValue("@Password", If(objVisitorDesk.Password, ""))
+                    objdatacommand.CommandText = "Insert into VisitorDesks(UUID,Name,LoginName,Password,LocationId)  output INSERTED.Id values(?,?,?,?,?)  "
                     objVisitorDesk.Id = objDBConnect.MyExecuteScalar(objdatacommand)
                 End If
             Catch ex As Exception
@@ -82,15 +89,19 @@ Public Class VisitorDeskManagement : Inherits DatabaseConnection
             Dim objdatacommand As New OleDb.OleDbCommand
             Dim strSql As String
             If objVisitorDesk.Password <> "" Then
-                strSql = "Update VisitorDesks set UUID='" & objVisitorDesk.UUID & "',   Name='" & objVisitorDesk.Name + "',LocationId='" & objVisitorDesk.LocationId & "',LoginName='" & objVisitorDesk.LoginName & "', Password=? where (Id = " & objVisitorDesk.Id + ")"
+                strSql = "Update VisitorDesks set UUID=?,   Name=?,LocationId=?,LoginName=?, Password=? where (Id = ?)"
             Else
-                strSql = "Update VisitorDesks set  UUID='" & objVisitorDesk.UUID & "',    Name='" & objVisitorDesk.Name & "',LocationId='" & objVisitorDesk.LocationId & "',LoginName='" & objVisitorDesk.LoginName + "' where (Id = " & objVisitorDesk.Id + ")"
+                strSql = "Update VisitorDesks set  UUID=?,    Name=?,LocationId=?,LoginName=? where (Id = ?)"
             End If
 
             objdatacommand = New OleDb.OleDbCommand(strSql)
+            For Each Value As String In {objVisitorDesk.UUID, objVisitorDesk.Name, objVisitorDesk.LocationId, objVisitorDesk.LoginName}
+                objdatacommand.Parameters.AddWithValue("?", Value)
+            Next
             If objVisitorDesk.Password <> "" Then
                 objdatacommand.Parameters.AddWithValue("@Password", objVisitorDesk.Password)
             End If
+            objdatacommand.Parameters.AddWithValue("?", If(objVisitorDesk.Id, ""))
             objDBConnect.MyExecuteNonQuery(objdatacommand)
         Catch ex As Exception
             objErrorObj.Message = ex.Message
@@ -133,7 +144,10 @@ Public Class VisitorDeskManagement : Inherits DatabaseConnection
         Else
             Dim objDBConnect As New DBConnect
             Try
-                Dim objDataCommand As New OleDbCommand("Select Id From VisitorDesks Where Id <> '" & objVisitorDesk.Id & "' and LocationId ='" & objVisitorDesk.LocationId & "' and UUID=  '" & objVisitorDesk.UUID & "' and  Name='" & objVisitorDesk.Name & "' ")
+                Dim objDataCommand As New OleDbCommand("Select Id From VisitorDesks Where Id <> ? and LocationId =? and UUID=  ? and  Name=? ")
+                For Each Value As String In {objVisitorDesk.Id, objVisitorDesk.LocationId, objVisitorDesk.UUID, objVisitorDesk.Name}
+                    objDataCommand.Parameters.AddWithValue("?", If(Value, ""))
+                Next
                 Dim objdataTable As New DataTable
                 objDBConnect.MyTableFill(objDataCommand, objdataTable)
                 If (objdataTable.Rows.Count > 0) Then
@@ -154,10 +168,13 @@ Public Class VisitorDeskManagement : Inherits DatabaseConnection
             Dim objCommand As New OleDbCommand
             If userLocation <> "" Then
                 Dim objTable As New DataTable
-                objCommand.CommandText = "Select LocationId from VisitorDesks where Id= '" & VisitorDeskId & "'"
+                ' The desk's location code must be one of the user's location codes.
+                objCommand.CommandText = "Select Locations.Code from VisitorDesks left outer join Locations on VisitorDesks.LocationId=Locations.Id where VisitorDesks.Id= ?"
+                objCommand.Parameters.AddWithValue("?", VisitorDeskId)
                 objDBConnect.MyTableFill(objCommand, objTable)
+                objCommand.Parameters.Clear()
                 If objTable.Rows.Count > 0 Then
-                    If objTable.Rows(0).Item(0).ToString = "0" Then
+                    If Not userLocation.Replace("'", "").ToLower.Split(",").Contains(objTable.Rows(0).Item(0).ToString.ToLower) Then
                         objError.Message = "No Permission."
                         objDBConnect.UnloadDB()
                         Return
@@ -165,7 +182,8 @@ Public Class VisitorDeskManagement : Inherits DatabaseConnection
                 End If
             End If
 
-            objCommand.CommandText = "Delete from VisitorDesks where Id= '" & VisitorDeskId & "'"
+            objCommand.CommandText = "Delete from VisitorDesks where Id= ?"
+            objCommand.Parameters.AddWithValue("?", VisitorDeskId)
             objDBConnect.MyExecuteNonQuery(objCommand)
         Catch ex As Exception
             objError = New ErrorObj

@@ -9,14 +9,21 @@ Public Class VisitorLogsManagement : Inherits DatabaseConnection
         Dim objDBConnect As New DBConnect
         Try
             Dim objdatacommand As New OleDb.OleDbCommand
-            objdatacommand.CommandText = "select VisitorLogs.*, VisitorDesks.Name as VisitorDesk, Employees.EmployeeName as ToMeet, VisitorCards.Name as VisitorCard, Locations.Code as Location from VisitorLogs inner join Locations on VisitorLogs.LocationId=Locations.Id  left outer join VisitorDesks on VisitorLogs.VisitorDeskId = VisitorDesks.Id  left outer join VisitorCards on VisitorLogs.VisitorCardId = VisitorCards.Id  left outer join Employees on VisitorLogs.ToMeetId = Employees.EmployeeId where ( (InDate between '" & FromDate & "' and '" & ToDate & "')  or (OutDate between '" & FromDate & "' and '" & ToDate & "') ) "
+            objdatacommand.CommandText = "select VisitorLogs.*, VisitorDesks.Name as VisitorDesk, Employees.EmployeeName as ToMeet, VisitorCards.Name as VisitorCard, Locations.Code as Location from VisitorLogs inner join Locations on VisitorLogs.LocationId=Locations.Id  left outer join VisitorDesks on VisitorLogs.VisitorDeskId = VisitorDesks.Id  left outer join VisitorCards on VisitorLogs.VisitorCardId = VisitorCards.Id  left outer join Employees on VisitorLogs.ToMeetId = Employees.EmployeeId where ( (InDate between ? and ?)  or (OutDate between ? and ?) ) "
+            For Each Value As String In {FromDate, ToDate, FromDate, ToDate}
+                objdatacommand.Parameters.AddWithValue("?", Value)
+            Next
             If Status <> "" Then
-                objdatacommand.CommandText += " and VisitorLogs.Status='" & Status & "' "
+                objdatacommand.CommandText += " and VisitorLogs.Status=? "
+                objdatacommand.Parameters.AddWithValue("?", Status)
             End If
             If LocationId <> "0" Then
-                objdatacommand.CommandText += " and VisitorLogs.LocationId='" & LocationId & "' "
-            ElseIf UserLocation <> "" Then
-                objdatacommand.CommandText += " and VisitorLogs.LocationId in  (select LocationId from UserLocations where UserId='" & UserId & "') "
+                objdatacommand.CommandText += " and VisitorLogs.LocationId=? "
+                objdatacommand.Parameters.AddWithValue("?", LocationId)
+            End If
+            If UserLocation <> "" Then
+                objdatacommand.CommandText += " and VisitorLogs.LocationId in  (select LocationId from UserLocations where UserId=?) "
+                objdatacommand.Parameters.AddWithValue("?", UserId)
             End If
             objdatacommand.CommandText += " Order By VisitorLogs.InDate "
             objDBConnect.MyTableFill(objdatacommand, objdataTable)
@@ -33,7 +40,8 @@ Public Class VisitorLogsManagement : Inherits DatabaseConnection
         Dim objDBConnect As New DBConnect
         Try
             Dim objdatacommand As New OleDb.OleDbCommand
-            objdatacommand.CommandText = "select Photo from VisitorLogs where Id='" & Id & "' "
+            objdatacommand.CommandText = "select Photo from VisitorLogs where Id=? "
+            objdatacommand.Parameters.AddWithValue("?", Id)
             If (objDBConnect.DBType.Contains("MYSQL")) Then
                 objdatacommand.CommandText = objdatacommand.CommandText.Replace("with(nolock)", "")
             End If
@@ -50,7 +58,8 @@ Public Class VisitorLogsManagement : Inherits DatabaseConnection
         Dim objDBConnect As New DBConnect
         Try
             Dim objdatacommand As New OleDb.OleDbCommand
-            objdatacommand.CommandText = "select VisitorLogs.*, Employees.EmployeeName, Employees.EmployeeCode from VisitorLogs left outer join Employees on VisitorLogs.ToMeetId=Employees.EmployeeId where Id='" & Id & "' "
+            objdatacommand.CommandText = "select VisitorLogs.*, Employees.EmployeeName, Employees.EmployeeCode from VisitorLogs left outer join Employees on VisitorLogs.ToMeetId=Employees.EmployeeId where Id=? "
+            objdatacommand.Parameters.AddWithValue("?", Id)
             objDataTable = New DataTable
             objDBConnect.MyTableFill(objdatacommand, objDataTable)
         Catch ex As Exception
@@ -71,13 +80,17 @@ Public Class VisitorLogsManagement : Inherits DatabaseConnection
             End If
             Try
                 Dim objdatacommand As New OleDb.OleDbCommand
+                For Each Value As String In {objVisitorLog.Name, objVisitorLog.ContactNumber, objVisitorLog.Email, objVisitorLog.Purpose, objVisitorLog.ToMeetId, objVisitorLog.Photo, objVisitorLog.Company, objVisitorLog.Designation, objVisitorLog.VisitorCardId, objVisitorLog.InDate, objVisitorLog.OutDate, objVisitorLog.Remarks, objVisitorLog.Status, objVisitorLog.VisitorDeskId, objVisitorLog.LocationId}
+                    objdatacommand.Parameters.AddWithValue("?", If(Value, ""))
+                Next
                 If (objDBConnect.DBType.Contains("MYSQL")) Then
-                    objdatacommand.CommandText = "Insert into VisitorLogs(Name,ContactNumber,Email,Purpose,ToMeetId,Photo,Company,Designation,VisitorCardId,InDate,OutDate,Remarks,Status,VisitorDeskId,LocationId)   values('" & objVisitorLog.Name & "','" & objVisitorLog.ContactNumber & "','" & objVisitorLog.Email & "','" & objVisitorLog.Purpose & "','" & objVisitorLog.ToMeetId & "','" & objVisitorLog.Photo & "','" & objVisitorLog.Company & "','" & objVisitorLog.Designation & "','" & objVisitorLog.VisitorCardId & "','" & objVisitorLog.InDate & "','" & objVisitorLog.OutDate & "','" & objVisitorLog.Remarks & "','" & objVisitorLog.Status & "','" & objVisitorLog.VisitorDeskId & "','" & objVisitorLog.LocationId & "') "
+                    objdatacommand.CommandText = "Insert into VisitorLogs(Name,ContactNumber,Email,Purpose,ToMeetId,Photo,Company,Designation,VisitorCardId,InDate,OutDate,Remarks,Status,VisitorDeskId,LocationId)   values(?,?,?,?,?,?,?,?,?,?,?,?,?,?,?) "
                     objDBConnect.MyExecuteNonQuery(objdatacommand)
+                    objdatacommand.Parameters.Clear()
                     objdatacommand.CommandText = "select last_insert_id() "
                     objVisitorLog.Id = objDBConnect.MyExecuteScalar(objdatacommand)
                 Else
-                    objdatacommand.CommandText = "Insert into VisitorLogs(Name,ContactNumber,Email,Purpose,ToMeetId,Photo,Company,Designation,VisitorCardId,InDate,OutDate,Remarks,Status,VisitorDeskId,LocationId)  output INSERTED.Id values('" & objVisitorLog.Name & "','" & objVisitorLog.ContactNumber & "','" & objVisitorLog.Email & "','" & objVisitorLog.Purpose & "','" & objVisitorLog.ToMeetId & "','" & objVisitorLog.Photo & "','" & objVisitorLog.Company & "','" & objVisitorLog.Designation & "','" & objVisitorLog.VisitorCardId & "','" & objVisitorLog.InDate & "','" & objVisitorLog.OutDate & "','" & objVisitorLog.Remarks & "','" & objVisitorLog.Status & "','" & objVisitorLog.VisitorDeskId & "','" & objVisitorLog.LocationId & "')  "
+                    objdatacommand.CommandText = "Insert into VisitorLogs(Name,ContactNumber,Email,Purpose,ToMeetId,Photo,Company,Designation,VisitorCardId,InDate,OutDate,Remarks,Status,VisitorDeskId,LocationId)  output INSERTED.Id values(?,?,?,?,?,?,?,?,?,?,?,?,?,?,?)  "
                     objVisitorLog.Id = objDBConnect.MyExecuteScalar(objdatacommand)
                 End If
             Catch ex As Exception
@@ -101,9 +114,12 @@ Public Class VisitorLogsManagement : Inherits DatabaseConnection
 
             Dim objdatacommand As New OleDb.OleDbCommand
             Dim strSql As String
-            strSql = "Update VisitorLogs set  Name='" & objVisitorLog.Name & "',ContactNumber='" & objVisitorLog.ContactNumber & "',Email='" & objVisitorLog.Email & "',Purpose='" & objVisitorLog.Purpose & "',ToMeetId='" & objVisitorLog.ToMeetId & "',Photo='" & objVisitorLog.Photo & "',Company='" & objVisitorLog.Company & "',Designation='" & objVisitorLog.Designation & "',VisitorCardId='" & objVisitorLog.VisitorCardId & "',InDate='" & objVisitorLog.InDate & "',OutDate='" & objVisitorLog.OutDate & "',Remarks='" & objVisitorLog.Remarks & "',Status='" & objVisitorLog.Status & "',VisitorDeskId='" & objVisitorLog.VisitorDeskId & "',LocationId='" & objVisitorLog.LocationId & "' where Id='" & objVisitorLog.Id & "'"
+            strSql = "Update VisitorLogs set  Name=?,ContactNumber=?,Email=?,Purpose=?,ToMeetId=?,Photo=?,Company=?,Designation=?,VisitorCardId=?,InDate=?,OutDate=?,Remarks=?,Status=?,VisitorDeskId=?,LocationId=? where Id=?"
 
             objdatacommand = New OleDb.OleDbCommand(strSql)
+            For Each Value As String In {objVisitorLog.Name, objVisitorLog.ContactNumber, objVisitorLog.Email, objVisitorLog.Purpose, objVisitorLog.ToMeetId, objVisitorLog.Photo, objVisitorLog.Company, objVisitorLog.Designation, objVisitorLog.VisitorCardId, objVisitorLog.InDate, objVisitorLog.OutDate, objVisitorLog.Remarks, objVisitorLog.Status, objVisitorLog.VisitorDeskId, objVisitorLog.LocationId, objVisitorLog.Id}
+                objdatacommand.Parameters.AddWithValue("?", If(Value, ""))
+            Next
             objDBConnect.MyExecuteNonQuery(objdatacommand)
         Catch ex As Exception
             objErrorObj.Message = ex.Message
@@ -116,7 +132,8 @@ Public Class VisitorLogsManagement : Inherits DatabaseConnection
         Dim ErrorString As String = ""
         Dim objDBConnect As New DBConnect
         Try
-            Dim objdatacommand As New OleDbCommand("Select EmployeeId From Employees Where EmployeeCode ='" & objVisitorLog.ToMeetCode & "' ")
+            Dim objdatacommand As New OleDbCommand("Select EmployeeId From Employees Where EmployeeCode =? ")
+            objdatacommand.Parameters.AddWithValue("?", If(objVisitorLog.ToMeetCode, ""))
             Dim objDatatable As New DataTable
             objDBConnect.MyTableFill(objdatacommand, objDatatable)
             If objDatatable.Rows.Count = 0 Then
