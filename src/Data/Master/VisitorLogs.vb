@@ -121,7 +121,7 @@ Namespace Data.Master
 
         Public Property EmployeeWorkPlace() As String
             Get
-                If IsDBNull(mEmployeeWorkPlace) Then
+                If mEmployeeWorkPlace Is Nothing Then
                     Return ""
                 End If
                 Return mEmployeeWorkPlace
@@ -133,7 +133,7 @@ Namespace Data.Master
 
         Public Property EmployeeExtensionNo() As String
             Get
-                If IsDBNull(mEmployeeExtensionNo) Then
+                If mEmployeeExtensionNo Is Nothing Then
                     Return ""
                 End If
                 Return mEmployeeExtensionNo
