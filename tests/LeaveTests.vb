@@ -107,6 +107,10 @@ Public Class LeaveTests
         Dim Rows() As DataRow = objView.Table.Select("EmployeeCode='LV-E1'", "FromDate")
         Assert.Equal({"05/05/2031", "01/06/2031"}, Rows.Select(Function(r) CStr(r("FDate"))).ToArray())
         Assert.Equal("Earned", Rows(0)("LeaveType"))
+        ' A user kept to other locations gets none of LV-E1's leaves by naming LV-E1's location.
+        Dim LocationId As String = DatabaseFixture.Query("select AttendanceLocationId from Employees where EmployeeCode='LV-E1'").Rows(0)(0).ToString()
+        LeaveManagement.GetLeaves(objView, LocationId, "LV-ELSEWHERE", "4998", "2031", "Pending", objError)
+        Assert.Equal(0, objView.Count)
         Dim objEmployeeLeaves As New DataTable
         LeaveManagement.GetEmployeeLeaves(objEmployeeLeaves, objFirst.EmployeeId, "2031", "", objError)
         Assert.Equal({objSecond.Id, objFirst.Id}, objEmployeeLeaves.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Id"))).ToArray())

@@ -717,6 +717,10 @@ Namespace Manage
                 If Location <> "0" Then
                     objOleDbcommand.CommandText = objOleDbcommand.CommandText & " where Employees.AttendanceLocationId =? "
                     AddParameter(objOleDbcommand, Location)
+                    If UserLocation <> "" Then
+                        objOleDbcommand.CommandText = objOleDbcommand.CommandText & " and Employees.AttendanceLocationId in ( select LocationId from UserLocations where UserId=?) "
+                        AddParameter(objOleDbcommand, UserId)
+                    End If
                 ElseIf UserLocation <> "" Then
                     objOleDbcommand.CommandText = objOleDbcommand.CommandText & " where Employees.AttendanceLocationId in ( select LocationId from UserLocations where UserId=?) "
                     AddParameter(objOleDbcommand, UserId)
@@ -761,7 +765,8 @@ Namespace Manage
                         objOleDbcommand.CommandText = objOleDbcommand.CommandText & " where AttendanceLocationId=? "
                     End If
                     AddParameter(objOleDbcommand, LocationId)
-                ElseIf UserLocation <> "" Then
+                End If
+                If UserLocation <> "" Then
                     If objOleDbcommand.CommandText.Contains("where") Then
                         objOleDbcommand.CommandText = objOleDbcommand.CommandText & " and AttendanceLocationId  in ( select  LocationId from UserLocations where UserId=?) "
                     Else
@@ -798,6 +803,10 @@ Namespace Manage
                 If LocationId <> "0" Then
                     objOleDbcommand.CommandText = objOleDbcommand.CommandText & " where AttendanceLocationId=? "
                     AddParameter(objOleDbcommand, LocationId)
+                    If UserLocation <> "" Then
+                        objOleDbcommand.CommandText = objOleDbcommand.CommandText & " and AttendanceLocationId  in ( select  LocationId from UserLocations where UserId=?) "
+                        AddParameter(objOleDbcommand, UserId)
+                    End If
                 ElseIf UserLocation <> "" Then
                     objOleDbcommand.CommandText = objOleDbcommand.CommandText & " where AttendanceLocationId  in ( select  LocationId from UserLocations where UserId=?) "
                     AddParameter(objOleDbcommand, UserId)
@@ -1063,6 +1072,10 @@ Namespace Manage
                 If LocationId <> "0" Then
                     objOleDbcommand.CommandText = objOleDbcommand.CommandText & " where Employees.AttendanceLocationId =? "
                     AddParameter(objOleDbcommand, LocationId)
+                    If UserLocation <> "" Then
+                        objOleDbcommand.CommandText = objOleDbcommand.CommandText & " and Employees.AttendanceLocationId in ( select LocationId from UserLocations where UserId=?) "
+                        AddParameter(objOleDbcommand, UserId)
+                    End If
                 ElseIf UserLocation <> "" Then
                     objOleDbcommand.CommandText = objOleDbcommand.CommandText & " where Employees.AttendanceLocationId in ( select LocationId from UserLocations where UserId=?) "
                     AddParameter(objOleDbcommand, UserId)
@@ -1100,7 +1113,8 @@ Namespace Manage
                 If LocationId <> "0" Then
                     objOleDbcommand.CommandText = objOleDbcommand.CommandText & " and Employees.AttendanceLocationId =? "
                     AddParameter(objOleDbcommand, LocationId)
-                ElseIf UserLocation <> "" Then
+                End If
+                If UserLocation <> "" Then
                     objOleDbcommand.CommandText = objOleDbcommand.CommandText & " and Employees.AttendanceLocationId in ( select LocationId from UserLocations where UserId=?) "
                     AddParameter(objOleDbcommand, UserId)
                 End If

@@ -34,12 +34,13 @@ Public Class LeaveManagement
             AddParam(MyCom, Year & "-12-31")
 
 
-            ' LocationId "0" means all locations. A location-restricted user is then limited to
-            ' the locations listed for UserId.
+            ' LocationId "0" means all locations. A location-restricted user is limited to the
+            ' locations listed for UserId either way.
             If LocationId <> "0" Then
                 MyCom.CommandText += " and e.AttendanceLocationId =? "
                 AddParam(MyCom, LocationId)
-            ElseIf UserLocation <> "" Then
+            End If
+            If UserLocation <> "" Then
                 MyCom.CommandText += " and  e.AttendanceLocationId in (select LocationId from UserLocations where UserId=? ) "
                 AddParam(MyCom, UserId)
             End If
