@@ -6,7 +6,9 @@ Namespace Manage
 
         Public Shared Sub AddCompanyDepartmentShift(ByRef objCompanyDepartmentShift As CompanyDepartmentShift, ByRef objError As ErrorObj)
 
-            objError.Message = ValidateCompanyDepartmentShift(objCompanyDepartmentShift)
+            ' The validation leaves its changes to the other ranges in a transaction open on the
+            ' connection; the insert runs in it and commits them together.
+            objError.Message = ValidateCompanyDepartmentShift(objCompanyDepartmentShift, True)
             If objError.Message <> "" Then
                 Exit Sub
             End If
@@ -15,7 +17,6 @@ Namespace Manage
                 Dim cmd As OleDb.OleDbCommand
                 Dim MyReader As IDataReader
                 Dim cmdToExecute As OleDb.OleDbCommand
-                setupDB()
 
                 cmd = New OleDb.OleDbCommand("Insert into CompanyDepartmentShifts(CompanyId,DepartmentId,FromDate,ToDate,ShiftId,ShiftType,LastModifiedDate)" & _
                                             " values('" & objCompanyDepartmentShift.CompanyId & "','" & objCompanyDepartmentShift.DepartmentId & "','" & objCompanyDepartmentShift.FromDate.ToString("yyyy-MM-dd") & _
@@ -29,9 +30,11 @@ Namespace Manage
                 If MyReader.Read Then
                     objCompanyDepartmentShift.CompanyDepartmentShiftId = MyReader.Item(0)
                 End If
+                MyExecuteNonQuery(New OleDb.OleDbCommand("COMMIT"))
 
             Catch ex As Exception
                 objError.Message = ex.Message
+                RollbackShiftChanges()
             Finally
                 UnloadDB(False)
             End Try
@@ -40,22 +43,23 @@ Namespace Manage
 
         Public Shared Sub UpdateCompanyDepartmentShift(ByRef objCompanyDepartmentShift As CompanyDepartmentShift, ByRef objError As ErrorObj)
 
-            objError.Message = ValidateCompanyDepartmentShift(objCompanyDepartmentShift)
+            objError.Message = ValidateCompanyDepartmentShift(objCompanyDepartmentShift, True)
             If objError.Message <> "" Then
                 Exit Sub
             End If
 
             Try
                 Dim cmd As OleDb.OleDbCommand
-                setupDB()
                 cmd = New OleDb.OleDbCommand("Update CompanyDepartmentShifts set CompanyId='" & objCompanyDepartmentShift.CompanyId & "',DepartmentId='" & objCompanyDepartmentShift.DepartmentId & _
                                              "',FromDate='" & objCompanyDepartmentShift.FromDate.ToString("yyyy-MM-dd") & "',ToDate='" & objCompanyDepartmentShift.ToDate.ToString("yyyy-MM-dd") & _
                                              "',ShiftId='" & objCompanyDepartmentShift.ShiftId & "',ShiftType=?,LastModifiedDate='" & Now.ToString("yyyy-MM-dd HH:mm:ss") & _
                                              "' where CompanyDepartmentShiftId=  " & objCompanyDepartmentShift.CompanyDepartmentShiftId & "")
                 cmd.Parameters.AddWithValue("?", If(objCompanyDepartmentShift.ShiftType, ""))
                 MyExecuteNonQuery(cmd)
+                MyExecuteNonQuery(New OleDb.OleDbCommand("COMMIT"))
             Catch ex As Exception
                 objError.Message = ex.Message
+                RollbackShiftChanges()
             Finally
                 UnloadDB(False)
             End Try
@@ -144,15 +148,21 @@ Namespace Manage
             End Try
         End Sub
 
-        Public Shared Function ValidateCompanyDepartmentShift(ByVal objCompanyDepartmentShift As CompanyDepartmentShift) As String
+        Public Shared Function ValidateCompanyDepartmentShift(ByVal objCompanyDepartmentShift As CompanyDepartmentShift, Optional ByVal KeepTransaction As Boolean = False) As String
 
             If objCompanyDepartmentShift.ToDate < objCompanyDepartmentShift.FromDate Then
                 Return ("ToDate Should be greater than FromDate.")
             End If
-            Return CheckCompanyDepartmentShift(objCompanyDepartmentShift)
+            Return CheckCompanyDepartmentShift(objCompanyDepartmentShift, KeepTransaction)
         End Function
 
-        Public Shared Function CheckCompanyDepartmentShift(ByVal objCompanyDepartmentShift As CompanyDepartmentShift) As String
+        ''' <summary>
+        ''' Deletes, trims or splits the other ranges of the department that the given range
+        ''' overlaps, in one transaction. With KeepTransaction it succeeds with the transaction and
+        ''' the connection left open for the caller's own write, which commits it; on a failure it
+        ''' is rolled back here.
+        ''' </summary>
+        Public Shared Function CheckCompanyDepartmentShift(ByVal objCompanyDepartmentShift As CompanyDepartmentShift, Optional ByVal KeepTransaction As Boolean = False) As String
 
             Try
                 Dim DepartmentId As Integer
@@ -160,6 +170,7 @@ Namespace Manage
                 Dim MyReader, MyReader1, MyReader2, MyReader3 As IDataReader
                 Dim cmd, cmd1, cmd2, cmd3, cmd4, cmdInsert, cmdUpdate As OleDb.OleDbCommand
                 setupDB()
+                MyExecuteNonQuery(New OleDb.OleDbCommand(If(objConnection.DBType = "MYSQL", "START TRANSACTION", "BEGIN TRANSACTION")))
                 DepartmentId = 0
                 cmd = New OleDb.OleDbCommand("Select CompanyDepartmentShiftId From CompanyDepartmentShifts Where FromDate  >= #" & objCompanyDepartmentShift.FromDate.ToString("yyyy-MM-dd") & "# and ToDate  <=#" & objCompanyDepartmentShift.ToDate.ToString("yyyy-MM-dd") & "# and DepartmentId=" & objCompanyDepartmentShift.DepartmentId & " and CompanyId=" & objCompanyDepartmentShift.CompanyId & " and CompanyDepartmentShiftId<>" & objCompanyDepartmentShift.CompanyDepartmentShiftId & "")
                 MyReader = MyExecuteReader(cmd)
@@ -199,15 +210,26 @@ Namespace Manage
                     MyExecuteNonQuery(cmdUpdate)
 
                 End While
+                If Not KeepTransaction Then MyExecuteNonQuery(New OleDb.OleDbCommand("COMMIT"))
 
                 Return ("")
 
             Catch ex As Exception
+                RollbackShiftChanges()
+                KeepTransaction = False
                 Return ex.Message
             Finally
-                UnloadDB(False)
+                If Not KeepTransaction Then UnloadDB(False)
             End Try
         End Function
+
+        Private Shared Sub RollbackShiftChanges()
+            Try
+                MyExecuteNonQuery(New OleDb.OleDbCommand("ROLLBACK"))
+            Catch ex As Exception
+                ' A connection that failed has its transaction rolled back by the server.
+            End Try
+        End Sub
 
     End Class
 End Namespace
