@@ -145,10 +145,15 @@ Public Class ScheduleTests
 
         HolidayManagement.DeleteHoliday(objGlobal.Id, "HOL-L1", objError)
         Assert.Equal("No Permission.", objError.Message)
+        ' Nor may they delete a holiday of a location they are not bound to.
+        Dim objOther As New Holiday With {.Id = "0", .HolidayDate = "2031-03-08", .Name = "HOL Other", .LocationId = LocationTests.AddLocation("HOL-L2", "HOL-L2").Id}
+        HolidayManagement.AddUpdateHoliday(objOther, objError)
+        HolidayManagement.DeleteHoliday(objOther.Id, "HOL-L1", objError)
+        Assert.Equal("No Permission.", objError.Message)
         objError = New ErrorObj
         HolidayManagement.DeleteHoliday(objLocal.Id, "HOL-L1", objError)
         Assert.Equal("", objError.Message)
-        Assert.Equal({"HOL Global"}, DatabaseFixture.Query("select Name from Holidays where Name like 'HOL %'").Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))).ToArray())
+        Assert.Equal({"HOL Global", "HOL Other"}, DatabaseFixture.Query("select Name from Holidays where Name like 'HOL %' order by Name").Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))).ToArray())
     End Sub
 
     <Fact>

@@ -198,11 +198,13 @@ Namespace Manage
                 Dim objdbCommand As New OleDbCommand
                 If userLocation <> "" Then
                     Dim dt As New DataTable
-                    objdbCommand.CommandText = "Select LocationId from Holidays where Id= ?"
+                    ' A user bound to locations (userLocation lists their codes) may delete only the
+                    ' holidays of those locations.
+                    objdbCommand.CommandText = "Select Holidays.LocationId, Locations.Code from Holidays left outer join Locations on Holidays.LocationId=Locations.Id where Holidays.Id= ?"
                     objdbCommand.Parameters.AddWithValue("?", HolidayId)
                     objDBConnection.MyTableFill(objdbCommand, dt)
                     If dt.Rows.Count > 0 Then
-                        If dt.Rows(0)(0).ToString = "0" Then
+                        If dt.Rows(0)(0).ToString = "0" OrElse Array.IndexOf(userLocation.ToLower.Split(","), dt.Rows(0)(1).ToString.ToLower) < 0 Then
                             objError.Message = "No Permission."
                             objDBConnection.UnloadDB()
                             Exit Sub
