@@ -8,8 +8,7 @@ Imports System.Globalization
 Namespace Manage
     ''' <summary>
     ''' These are shared routines over the MasterSettings table, which stores one row per setting as
-    ''' Name and Value. Every method opens its own DBConnect and releases it in Finally, except the
-    ''' two webhook sync methods, which release it after their single query.
+    ''' Name and Value. Every method opens its own DBConnect and releases it in Finally.
     ''' </summary>
     Public Class CompanyManagement
         Inherits DatabaseConnection
@@ -569,8 +568,11 @@ Namespace Manage
             Else
                 cmd.CommandText = ("select Top 1 LogDate from DeviceLogs with(nolock)  where WebhookSyncStatus='1'  order by LogDate desc")
             End If
-            objdb.MyTableFill(cmd, dt)
-            objdb.UnloadDB()
+            Try
+                objdb.MyTableFill(cmd, dt)
+            Finally
+                objdb.UnloadDB()
+            End Try
             If dt.Rows.Count > 0 Then
                 ' Only the date part is kept. A latest sent log at 14:00 on 2000-01-01 returns
                 ' "2000-01-01", and passing that to SetLastWebhookSyncDate resets every log from
@@ -593,8 +595,11 @@ Namespace Manage
 
             Dim dt As New DataTable
             cmd.CommandText = "Update DeviceLogs set WebhookSyncStatus='0'  where LogDate >= '" & Replace(WebhookSyncDate, "'", "''") & "'"
-            objdb.MyExecuteNonQuery(cmd)
-            objdb.UnloadDB()
+            Try
+                objdb.MyExecuteNonQuery(cmd)
+            Finally
+                objdb.UnloadDB()
+            End Try
 
         End Sub
 
@@ -619,9 +624,10 @@ Namespace Manage
                 ' from the stored version up to 3.0. A version with no matching block, including
                 ' one already at 3, runs nothing. Comparing doubles with = is reliable because v
                 ' only ever holds the literals the blocks test, or a value parsed from text those
-                ' blocks wrote. A Version value that CDbl cannot read throws into the outer Catch,
-                ' and no step runs.
-                Dim v As Double = CDbl(Version.Replace("eBio ", ""))
+                ' blocks wrote. The text is read with the invariant culture, so a server whose
+                ' decimal separator is a comma reads 2.4 too. A Version value that cannot be read
+                ' throws into the outer Catch, and no step runs.
+                Dim v As Double = Double.Parse(Version.Replace("eBio ", ""), CultureInfo.InvariantCulture)
                 If v = 2.0 Then
                     If objdb.DBType.Contains("MYSQL") Then
                         ' Each schema statement has its own Try with an empty Catch. A statement
@@ -880,21 +886,20 @@ Namespace Manage
                         objdb.MyExecuteNonQuery(cmd)
 
 
-                        ' Parts are checked for blank only after trimming, but the untrimmed text
-                        ' is used as the Code. For example, "A, B" yields the codes "A" and " B",
-                        ' and " B" does not match an existing "B".
+                        ' Parts are trimmed, so "A, B" yields the codes "A" and "B". The same
+                        ' holds for the ReportingTo codes and the users' Locations below.
                         For Each str As String In LocationStr
                             If str.Trim <> "" Then
                                 furTable = New DataTable
-                                cmd.CommandText = "select Id from Locations where Code='" & Replace(str, "'", "''") & "'"
+                                cmd.CommandText = "select Id from Locations where Code='" & Replace(str.Trim, "'", "''") & "'"
 
                                 objdb.MyTableFill(cmd, furTable)
 
                                 If furTable.Rows.Count = 0 Then
-                                    cmd.CommandText = "insert into Locations (Code) values ('" & Replace(str, "'", "''") & "')"
+                                    cmd.CommandText = "insert into Locations (Code) values ('" & Replace(str.Trim, "'", "''") & "')"
                                     objdb.MyExecuteNonQuery(cmd)
                                     furTable = New DataTable
-                                    cmd.CommandText = "select Id from Locations where Code='" & Replace(str, "'", "''") & "'"
+                                    cmd.CommandText = "select Id from Locations where Code='" & Replace(str.Trim, "'", "''") & "'"
                                     objdb.MyTableFill(cmd, furTable)
                                 End If
 
@@ -924,7 +929,7 @@ Namespace Manage
                         For Each str As String In ReportingTo
                             If str.Trim <> "" Then
                                 Dim tblEmp As New DataTable
-                                cmd.CommandText = "select EmployeeId from Employees where EmployeeCode='" & Replace(str, "'", "''") & "'"
+                                cmd.CommandText = "select EmployeeId from Employees where EmployeeCode='" & Replace(str.Trim, "'", "''") & "'"
 
                                 objdb.MyTableFill(cmd, tblEmp)
 
@@ -1051,15 +1056,15 @@ Namespace Manage
                             If str.Trim <> "" Then
                                 Dim furTable As New DataTable
                                 Dim locationId As String
-                                cmd.CommandText = "select Id from Locations where Code='" & Replace(str, "'", "''") & "'"
+                                cmd.CommandText = "select Id from Locations where Code='" & Replace(str.Trim, "'", "''") & "'"
 
                                 objdb.MyTableFill(cmd, furTable)
 
                                 If furTable.Rows.Count = 0 Then
-                                    cmd.CommandText = "insert into Locations (Code) values ('" & Replace(str, "'", "''") & "')"
+                                    cmd.CommandText = "insert into Locations (Code) values ('" & Replace(str.Trim, "'", "''") & "')"
                                     objdb.MyExecuteNonQuery(cmd)
                                     furTable = New DataTable
-                                    cmd.CommandText = "select Id from Locations where Code='" & Replace(str, "'", "''") & "'"
+                                    cmd.CommandText = "select Id from Locations where Code='" & Replace(str.Trim, "'", "''") & "'"
                                     objdb.MyTableFill(cmd, furTable)
                                 End If
                                 locationId = furTable.Rows(0).Item("Id")
@@ -1430,7 +1435,7 @@ Namespace Manage
                         objdb.MyExecuteNonQuery(cmd)
                         cmd.CommandText = "INSERT INTO OPCodes (Code,Description) VALUES ('38','Restore data')"
                         objdb.MyExecuteNonQuery(cmd)
-                        cmd.CommandText = "INSERT INTO OPCodes (Code,Description) VALUES ('39 ','Backup data')"
+                        cmd.CommandText = "INSERT INTO OPCodes (Code,Description) VALUES ('39','Backup data')"
                         objdb.MyExecuteNonQuery(cmd)
                         cmd.CommandText = "INSERT INTO OPCodes (Code,Description) VALUES ('40','U-disk upload')"
                         objdb.MyExecuteNonQuery(cmd)
@@ -1841,8 +1846,7 @@ Namespace Manage
                     Catch ex As Exception
 
                     End Try
-                    ' This matches the text "eBio 3.0" written just above, because CDbl("3.0") is
-                    ' 3.
+                    ' This matches the text "eBio 3.0" written just above, which reads as 3.
                     v = 3
 
                 End If
