@@ -347,8 +347,8 @@ Public Class DBConnect
 
 
     ''' <summary>
-    ''' The scalar is converted to String. A query that returns no row gives Nothing, not the "0"
-    ''' default.
+    ''' The scalar is converted to String. A query that returns no row, or a database null such as
+    ''' an aggregate over no rows, gives Nothing, not the "0" default.
     ''' </summary>
     Public Function MyExecuteScalar(
     ByVal objOleDbCommand As System.Data.OleDb.OleDbCommand) As String
@@ -357,7 +357,7 @@ Public Class DBConnect
         '   value
         '------------------------------------------------------------
 
-        Dim ReturnVal As String = "0"
+        Dim ReturnVal As Object = "0"
 
         If DBType = "MYSQL" Then
 
@@ -405,7 +405,7 @@ Public Class DBConnect
 
         End If
 
-        Return ReturnVal
+        Return If(IsDBNull(ReturnVal), Nothing, ReturnVal)
 
 
     End Function
