@@ -38,7 +38,8 @@ Public Class ShiftManagement
 				objOleDbCommand.CommandText += " and  AttendanceLocationId in (select LocationId from UserLocations where UserId=? ) "
 				AddParameters(objOleDbCommand, UserId)
 			End If
-			objOleDbCommand.CommandText += "  order by StringCode,NumericCode"
+			Dim Direction As String = If(Trim(AscDesc).ToLower = "desc", " desc", "")
+			objOleDbCommand.CommandText += "  order by StringCode" & Direction & ",NumericCode" & Direction
 			Dim objDataSet As New DataSet
 			objDBConnect.MyFill(objOleDbCommand, objDataSet)
 			objdataview = objDataSet.Tables(0).DefaultView

@@ -22,7 +22,7 @@ Namespace Manage
 
 
                 objcmd.CommandText = "SELECT *  FROM VerificationType " &
-                                     " order by Code"
+                                     " order by Code" & If(Trim(AscDesc).ToLower = "desc", " desc", "")
 
 
                 db.MyTableFill(objcmd, objDt)

@@ -45,7 +45,7 @@ Public Class WorkCodeManagement
             command.Parameters.AddWithValue("@NewWorkCode", Trim(objWorkCode.WorkCode))
             command.Parameters.AddWithValue("@WorkCodeName", Trim(objWorkCode.WorkCodeName))
             command.Parameters.AddWithValue("@Description", Trim(objWorkCode.Description))
-            command.Parameters.AddWithValue("@WorkCode", objWorkCode.WorkCode)
+            command.Parameters.AddWithValue("@WorkCode", Trim(objWorkCode.WorkCode))
             MyExecuteNonQuery(command)
         Catch ex As Exception
             objError.Message = ex.Message

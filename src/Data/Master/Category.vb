@@ -150,8 +150,9 @@ Namespace Data.Master
         End Property
         Public Property EarlyGoingGraceTime() As String
             Get
-                If IsDBNull(mEarlyGoingGraceTime) Then
-                    Return mEarlyGoingGraceTime = 0
+                ' Unset or empty reads as "0", as MaxOT does.
+                If IsDBNull(mEarlyGoingGraceTime) Or mEarlyGoingGraceTime = "" Then
+                    Return 0
                 Else
                     Return mEarlyGoingGraceTime
                 End If
