@@ -78,6 +78,22 @@ Public Class CompOffTests
         Assert.NotEqual("", objError.Message)
         Assert.Equal(2, DatabaseFixture.Query("select count(*) from CompOffs c join Employees e on e.EmployeeId=c.EmployeeId where e.EmployeeCode='CO-E2'").Rows(0)(0))
     End Sub
+
+    <Fact>
+    Public Sub AUserChangesOnlyCompOffsOfTheEmployeeTheyMayReach()
+        AddEmployee("CO-E3")
+        AddEmployee("CO-F3", "", "CO-LOC3")
+        Dim objError As New ErrorObj
+        LocationManagement.AddUserLocations("990003", "LV-LOC", objError)
+        Dim objOther As CompOff = NewCompOff("CO-F3", "2031-09-01")
+        Assert.Equal("", Save(objOther))
+
+        ' The employee code is one the user may reach, the Id is the other location's record.
+        Dim objForged As CompOff = NewCompOff("CO-E3", "2031-09-01", "Rejected")
+        objForged.Id = objOther.Id
+        Save(objForged, "LV-LOC", "990003")
+        Assert.Equal("Pending", DatabaseFixture.Query("select Status from CompOffs where Id=" & objOther.Id).Rows(0)(0))
+    End Sub
 End Class
 
 <Collection("Database")>

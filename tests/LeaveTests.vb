@@ -1,6 +1,6 @@
 Friend Module LeaveTestData
-    Friend Function AddEmployee(ByVal Code As String, Optional ByVal Managers As String = "") As String
-        Dim objEmployee As New Employee With {.EmployeeCode = Code, .EmployeeName = "Name " & Code, .Location = "LV-LOC", .AttendanceLocation = "LV-LOC", .Department = "Ops", .Designation = "Staff", .ReportingTo = Managers, .DefaultShiftCode = "", .WeeklyOffDays = "", .WorkStatus = "w"}
+    Friend Function AddEmployee(ByVal Code As String, Optional ByVal Managers As String = "", Optional ByVal Location As String = "LV-LOC") As String
+        Dim objEmployee As New Employee With {.EmployeeCode = Code, .EmployeeName = "Name " & Code, .Location = Location, .AttendanceLocation = Location, .Department = "Ops", .Designation = "Staff", .ReportingTo = Managers, .DefaultShiftCode = "", .WeeklyOffDays = "", .WorkStatus = "w"}
         Dim objError As New ErrorObj
         EmployeeManagement.AddUpdateEmployeeForAttendance(objEmployee, True, "", "", objError)
         Assert.Equal("", objError.Message)

@@ -221,13 +221,14 @@ Namespace Manage
                 Dim ObjOleDbCommand As New OleDbCommand
                 ' Only the approval fields and Remarks change here. EmployeeId, Date, Duration and
                 ' AppliedDate keep their stored values, even though validation resolved EmployeeId
-                ' and AppliedDate.
+                ' and AppliedDate. The record must belong to the employee that validation checked,
+                ' so an Id of another employee's record changes nothing.
                 Dim sqlstr As String = "Update CompOffs set " & _
                                              " Status=?," & _
                                              "ApprovedById=?," & _
                                              "ApprovedDate=?," & _
                                              " Remarks=?" & _
-                                             " where (Id = ?)"
+                                             " where (Id = ?) and EmployeeId=?"
 
                 ObjOleDbCommand = New OleDbCommand(sqlstr)
                 ObjOleDbCommand.Parameters.AddWithValue("?", objCompOff.Status)
@@ -235,6 +236,7 @@ Namespace Manage
                 ObjOleDbCommand.Parameters.AddWithValue("?", objCompOff.ApprovedDate)
                 ObjOleDbCommand.Parameters.AddWithValue("?", objCompOff.Remarks)
                 ObjOleDbCommand.Parameters.AddWithValue("?", objCompOff.Id)
+                ObjOleDbCommand.Parameters.AddWithValue("?", objCompOff.EmployeeId)
                 objDBConnect.MyExecuteNonQuery(ObjOleDbCommand)
             Catch ex As Exception
                 objErrorObj.Message = ex.Message
