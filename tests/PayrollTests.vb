@@ -93,6 +93,10 @@ Public Class PayrollTests
         SalaryStructureManagement.UpdateSalaryStructureComponent(objOld.Id, objPf.Id, "650", objError)
         Dim objDt As DataTable = DatabaseFixture.Query("select GrossSalary, NetSalary from SalaryStructures where Id=" & objOld.Id)
         Assert.Equal({"6500", "5850"}, {objDt.Rows(0)(0), objDt.Rows(0)(1)})
+        ' A fraction in a component is kept in the totals.
+        SalaryStructureManagement.UpdateSalaryStructureComponent(objOld.Id, objHra.Id, "1500.5", objError)
+        objDt = DatabaseFixture.Query("select GrossSalary, NetSalary from SalaryStructures where Id=" & objOld.Id)
+        Assert.Equal({"6500.5", "5850.5"}, {objDt.Rows(0)(0), objDt.Rows(0)(1)})
 
         SalaryStructureManagement.GetSalaryStructureByEmployeeId(objDt, "2029-06-30", objEmployee.EmployeeId, objError)
         Assert.Equal(objOld.Id, CStr(objDt.Rows(0)("Id")))
@@ -117,6 +121,11 @@ Public Class PayrollTests
         Assert.Equal("Invalid EmployeeCode.", objError.Message)
         SalaryStructureManagement.AddUpdateSalaryStructure(New SalaryStructure With {.Id = "0", .EmployeeCode = "PAY-S1", .EffectiveDate = "2029-02-01", .Remarks = ""}, "PAY-OTHER", "9601", objError)
         Assert.Equal("No Access to Employee Code.", objError.Message)
+        ' A user's own employee code does not reach another location's structure by its Id.
+        AddEmployee("PAY-T1", "w")
+        LocationManagement.AddUserLocations("9602", "PAY-TLOC", objError)
+        SalaryStructureManagement.AddUpdateSalaryStructure(New SalaryStructure With {.Id = objOld.Id, .EmployeeCode = "PAY-T1", .EffectiveDate = "2029-02-01", .Remarks = "moved"}, "PAY-TLOC", "9602", objError)
+        Assert.Equal("from 2029-01-01", DatabaseFixture.Query("select Remarks from SalaryStructures where Id=" & objOld.Id).Rows(0)(0))
 
         objError = New ErrorObj
         SalaryStructureManagement.DeleteSalaryStructure(objNew.Id, objError)
@@ -184,6 +193,11 @@ Public Class PayrollTests
 
         PayCycleManagement.GetPayslipsByEmployeeId(objDt, "2031-01-01", "2031-12-31", objPaid.EmployeeId, objError)
         Assert.Equal({"5800"}, objDt.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("NetSalary"))).ToArray())
+        ' A fraction is kept in the totals, and a value that is no number is reported.
+        Assert.Equal("", PayCycleManagement.UpdatePayslipComponent(PayslipId, objPf.Id, "700.5", "arrears"))
+        objSlip = DatabaseFixture.Query("select GrossSalary, NetSalary from PaySlips where Id=" & PayslipId)
+        Assert.Equal({"6500", "5799.5"}, {objSlip.Rows(0)(0), objSlip.Rows(0)(1)})
+        Assert.NotEqual("", PayCycleManagement.UpdatePayslipComponent(PayslipId, objPf.Id, "7OO", "arrears"))
         PayCycleManagement.GetPayslipsByEmployeeId(objDt, "2031-01-01", "2031-12-31", objPaid.EmployeeId, objError, False)
         Assert.Equal(0, objDt.Rows.Count)
 

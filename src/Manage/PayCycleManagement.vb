@@ -470,8 +470,8 @@ Namespace Manage
                     Dim strSql As String
                     Dim dtPayComponent As New DataTable
                     Dim dtPaySlip As New DataTable
-                    Dim TotalDeduction As Int32 = 0
-                    Dim TotalAddition As Int32 = 0
+                    Dim TotalDeduction As Double = 0
+                    Dim TotalAddition As Double = 0
                     strSql = "select * from Payslips where Id=?"
                     objOleDbCommand = New OleDbCommand(strSql)
                     objOleDbCommand.Parameters.AddWithValue("?", PayslipId)
@@ -488,7 +488,7 @@ Namespace Manage
                         If ColValue <> "" Then
                             ' Any Type other than exactly "Addition" is summed as a deduction.
                             If CStr(drPC("Type")) = "Addition" Then
-                                ' The string is converted to Int32 by late binding, so text that
+                                ' The string is converted to Double by late binding, so text that
                                 ' is not numeric throws here.
                                 TotalAddition += ColValue
                             Else
@@ -509,6 +509,7 @@ Namespace Manage
                     objDBConnect.MyExecuteNonQuery(objOleDbCommand)
 
                 Catch ex As Exception
+                    Return ex.Message
                 Finally
                     objDBConnect.UnloadDB()
                 End Try

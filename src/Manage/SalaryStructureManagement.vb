@@ -150,12 +150,14 @@ Public Class SalaryStructureManagement
             Dim objcommand As New OleDbCommand
             Dim strSql As String
 
+            ' Only a structure of the employee that validation checked is changed.
             strSql = "Update SalaryStructures set  EffectiveDate= ?,Remarks= ?" &
-                " where (Id = ?)"
+                " where (Id = ?) and EmployeeId=?"
             objcommand = New OleDbCommand(strSql)
             objcommand.Parameters.AddWithValue("?", objSalaryStructure.EffectiveDate)
             objcommand.Parameters.AddWithValue("?", objSalaryStructure.Remarks)
             objcommand.Parameters.AddWithValue("?", objSalaryStructure.Id)
+            objcommand.Parameters.AddWithValue("?", objSalaryStructure.EmployeeId)
             objdbconnection.MyExecuteNonQuery(objcommand)
         Catch ex As Exception
             objErrorObj.Message = ex.Message
@@ -193,8 +195,8 @@ Public Class SalaryStructureManagement
 
             Dim dtComponents As New DataTable
             Dim dtSalaryStructure As New DataTable
-            Dim dedTotal As Integer = 0
-            Dim addTotal As Integer = 0
+            Dim dedTotal As Double = 0
+            Dim addTotal As Double = 0
             strSql = "select * from SalaryStructures where Id= ?"
             objcommand = New OleDbCommand(strSql)
             objcommand.Parameters.AddWithValue("?", Id)
