@@ -254,5 +254,17 @@ Public Class PayrollTests
         Assert.Equal({"1200"}, objView.Cast(Of DataRowView).Select(Function(r) CStr(r("TotalAmount"))).ToArray())
         LoanRepaymentManagement.GetLoanRepaymentsWithFilterExpression(objView, "LoanId=9901", objError)
         Assert.Equal({"1200"}, objView.Cast(Of DataRowView).Select(Function(r) CStr(r("TotalAmount"))).ToArray())
+
+        ' On a server whose culture writes a decimal comma the amount is stored the same.
+        Dim objCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Dim objThird As New LoanRepayment With {.LoanId = 9902, .RepaymentMonth = "5", .RepaymentYear = "2031", .TotalAmount = "1500,5", .Remarks = "third"}
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+            LoanRepaymentManagement.AddLoanRepayment(objThird, objError)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = objCulture
+        End Try
+        Assert.Equal("", objError.Message)
+        Assert.Equal({"1500.5"}, DatabaseFixture.Query("select TotalAmount from LoanRepayments where LoanId=9902").Rows.Cast(Of DataRow).Select(Function(r) CDbl(r(0)).ToString(Globalization.CultureInfo.InvariantCulture)).ToArray())
     End Sub
 End Class

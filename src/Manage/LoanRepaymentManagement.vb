@@ -22,13 +22,19 @@ Public Class LoanRepaymentManagement
                                              objLoanRepayment.LoanId & "," & _
                                              CInt(objLoanRepayment.RepaymentMonth) & "," & _
                                              CInt(objLoanRepayment.RepaymentYear) & "," & _
-                                             CDbl(objLoanRepayment.TotalAmount) & "," & _
+                                             CDbl(objLoanRepayment.TotalAmount).ToString(Globalization.CultureInfo.InvariantCulture) & "," & _
                                              CInt(objLoanRepayment.IsAutoDeduct) & ",'" & _
                                              Replace(objLoanRepayment.Remarks, "'", "''") & "')")
 
             MyExecuteNonQuery(Command)
 
-            Command = New OleDb.OleDbCommand("Select max(LoanRepaymentId) From LoanRepayments")
+            ' last_insert_id() is per connection, so another client's insert in between does not
+            ' change the id read back here.
+            If objConnection.DBType = "MYSQL" Then
+                Command = New OleDb.OleDbCommand("select last_insert_id()")
+            Else
+                Command = New OleDb.OleDbCommand("Select max(LoanRepaymentId) From LoanRepayments")
+            End If
             ObjReader = MyExecuteReader(Command)
 
             If ObjReader.Read Then
@@ -58,7 +64,7 @@ Public Class LoanRepaymentManagement
             Command = New OleDb.OleDbCommand("Update LoanRepayments set LoanId=  " & objLoanRepayment.LoanId & _
                                              ",RepaymentMonth=" & CInt(objLoanRepayment.RepaymentMonth) & _
                                              ",RepaymentYear=" & CInt(objLoanRepayment.RepaymentYear) & _
-                                             ",TotalAmount=" & CDbl(objLoanRepayment.TotalAmount) & _
+                                             ",TotalAmount=" & CDbl(objLoanRepayment.TotalAmount).ToString(Globalization.CultureInfo.InvariantCulture) & _
                                              ",IsAutoDeduct=" & CInt(objLoanRepayment.IsAutoDeduct) & _
                                              ",Remarks='" & Replace(objLoanRepayment.Remarks, "'", "''") & _
                                              "'where LoanRepaymentId=" & objLoanRepayment.LoanRepaymentId)
