@@ -158,8 +158,12 @@ Public Class AttendanceTests
         LeaveTypeManagement.AddUpdateLeaveType(objLeaveType, objError)
         Assert.Equal("", objError.Message)
         EmployeeManagement.UpdateEmployeeLeaveLimit(New EmployeeLeaveLimit With {.EmployeeId = EmployeeId, .LeaveTypeId = objLeaveType.Id, .Year = "2029", .AllowedLimit = "10"}, objError)
-        For Each Leave As String() In {({"2029-03-19", "Half Day"}), ({"2029-03-20", "Full Day"})}
-            LeaveManagement.AddUpdateLeave(New Leave With {.Id = "0", .EmployeeCode = "ATT-E7", .FromDate = Leave(0), .ToDate = Leave(0), .LeaveTypeId = objLeaveType.Id, .Duration = Leave(1), .Remarks = "", .ApprovedByCode = "", .ApprovedDate = "2029-03-01", .Status = "Approved"}, "", "", objError)
+        ' A leave type code may hold an A, as ZA does.
+        Dim objLeaveTypeA As New LeaveType With {.Id = "0", .Code = "ZA", .Name = "ATT leave A", .YearlyLimit = "10"}
+        LeaveTypeManagement.AddUpdateLeaveType(objLeaveTypeA, objError)
+        EmployeeManagement.UpdateEmployeeLeaveLimit(New EmployeeLeaveLimit With {.EmployeeId = EmployeeId, .LeaveTypeId = objLeaveTypeA.Id, .Year = "2029", .AllowedLimit = "10"}, objError)
+        For Each Leave As String() In {({"2029-03-19", "Half Day", objLeaveType.Id}), ({"2029-03-20", "Full Day", objLeaveType.Id}), ({"2029-03-24", "Full Day", objLeaveTypeA.Id}), ({"2029-03-26", "Half Day", objLeaveTypeA.Id})}
+            LeaveManagement.AddUpdateLeave(New Leave With {.Id = "0", .EmployeeCode = "ATT-E7", .FromDate = Leave(0), .ToDate = Leave(0), .LeaveTypeId = Leave(2), .Duration = Leave(1), .Remarks = "", .ApprovedByCode = "", .ApprovedDate = "2029-03-01", .Status = "Approved"}, "", "", objError)
             Assert.Equal("", objError.Message)
         Next
         OutDutyManagement.AddUpdateOutDuty(New OutDuty With {.Id = "0", .EmployeeCode = "ATT-E7", .OutDutyDate = "2029-03-21", .Duration = "240", .Remarks = "", .ApprovedByCode = "", .ApprovedDate = "2029-03-01", .Status = "Approved"}, "", "", objError)
@@ -180,13 +184,15 @@ Public Class AttendanceTests
         Assert.Equal("", objError.Message)
         Assert.Equal({"480", "30"}, DatabaseFixture.Query("select ApprovedDuration, ApprovedOverTime from AttendanceRegister where EmployeeId=" & EmployeeId).Rows.Cast(Of DataRow).SelectMany(Function(r) r.ItemArray.Select(Function(v) v.ToString)).ToArray())
 
-        Dim objTable As DataTable = Calculate(LocationId, "ATT-E7", "2029-03-19", "2029-03-23")
+        Dim objTable As DataTable = Calculate(LocationId, "ATT-E7", "2029-03-19", "2029-03-26")
         Dim Columns() As String = {"Status", "Present", "Absent", "Leave", "LeaveTypeCode", "OutDuty", "CompOff", "Duration", "ApprovedDuration", "ApprovedOverTime", "Punches"}
         Assert.Equal({"½P½ZQ", "0.5", "0", "0.5", "ZQ", "0", "0", "240", "", "", "09:00IN;13:00OUT;"}, Cells(objTable, "ATT-E7", "2029-03-19", Columns))
         Assert.Equal({"ZQ", "0", "0", "1", "ZQ", "0", "0", "0", "", "", ""}, Cells(objTable, "ATT-E7", "2029-03-20", Columns))
         Assert.Equal({"P", "1", "0", "0", "", "240", "0", "480", "", "", "09:00IN;13:00OUT;OD:240"}, Cells(objTable, "ATT-E7", "2029-03-21", Columns))
         Assert.Equal({"CO", "0", "0", "0", "", "0", "1", "0", "", "", ""}, Cells(objTable, "ATT-E7", "2029-03-22", Columns))
         Assert.Equal({"P", "1", "0", "0", "", "0", "0", "480", "480", "30", "09:00IN;14:00OUT;"}, Cells(objTable, "ATT-E7", "2029-03-23", Columns))
+        Assert.Equal({"ZA", "0", "0", "1", "ZA"}, Cells(objTable, "ATT-E7", "2029-03-24", "Status", "Present", "Absent", "Leave", "LeaveTypeCode"))
+        Assert.Equal({"½A½ZA", "0", "0.5", "0.5", "ZA"}, Cells(objTable, "ATT-E7", "2029-03-26", "Status", "Present", "Absent", "Leave", "LeaveTypeCode"))
     End Sub
 
     <Fact>
@@ -210,6 +216,14 @@ Public Class AttendanceTests
         ' 180 minutes of 200 reach half (100); 210 are a full period.
         Assert.Equal({"07:00", "10:00", "180", "0.5", "210", "1", "22:30", "01:30", "180", "0.5"}, Cells(objTable, "ATT-E8", "2029-03-26", Columns))
         Assert.Equal({"", "", "0", "0", "0", "0", "", "", "0", "0"}, Cells(objTable, "ATT-E9", "2029-03-26", Columns))
+
+        ' A location with one working employee loads that employee's punches without a code.
+        Dim SoleLocationId As String = LocationTests.AddLocation("ATT-L6", "ATT-L6").Id
+        AddEmployee("ATT-E10", "ATT-L6", SoleLocationId, "")
+        Punch(AddDevice("ATT-D7", "INOUT", SoleLocationId), "ATT-E10", "IN", "2029-03-26 07:00", "2029-03-26 10:00")
+        objDataSet = New DataSet
+        Assert.Equal("", AttendanceManagement.GetPeriodAttendanceDataSet(objDataSet, SoleLocationId, "", "2029-03-26", "2029-03-26", objError))
+        Assert.Equal(2, objDataSet.Tables("dtPunches").Rows.Count)
     End Sub
 
     <Fact>

@@ -376,6 +376,7 @@ Public Class AttendanceManagement
             DBCon.MyTableFill(cmd, objGlobalDataSet.Tables("dtEmployees"))
             If objGlobalDataSet.Tables("dtEmployees").Rows.Count = 1 Then
                 EmployeeId = objGlobalDataSet.Tables("dtEmployees").Rows(0)("EmployeeId")
+                EmployeeCode = objGlobalDataSet.Tables("dtEmployees").Rows(0)("EmployeeCode")
             End If
 
             cmd.Parameters.Clear()
@@ -753,7 +754,6 @@ Public Class AttendanceManagement
             DRAttendance("Shift") = objEmployee.DefaultShiftCode & " (" & ShiftBeginDateTime.ToString("HH:mm") & "-" & ShiftEndDateTime.ToString("HH:mm") & ")"
             DRAttendance("ShiftCode") = objEmployee.DefaultShiftCode
         End If
-        DRAttendance("ShiftCode") = objEmployee.DefaultShiftCode
         DRAttendance("InTime") = InTime
         DRAttendance("OutTime") = OutTime
         DRAttendance("Punches") = PunchList
@@ -821,7 +821,6 @@ Public Class AttendanceManagement
 
         'Leaves
         If LeaveDuration <> 0 Then
-            Statuss = Statuss & LeaveDuration & LeaveTypeCode
             If LeaveDuration = 1.0 Then
                 Statuss = Statuss.Replace("A", "")
                 DRAttendance("Absent") = 0
@@ -833,6 +832,8 @@ Public Class AttendanceManagement
                     Statuss = Statuss.Replace("0.5A", "")
                 End If
             End If
+            ' The code goes on after the absent marker is changed, so an A in it stays.
+            Statuss = Statuss & LeaveDuration & LeaveTypeCode
         End If
 
         'CompOff
