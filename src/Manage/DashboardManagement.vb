@@ -56,27 +56,27 @@ Public Class DashboardManagement
             If Location <> "0" Then
                 If DataConnect.DBType.Contains("MYSQL") Then
                     OnlineQuery = Query & "  where Devices.LocationId = '" & Location & "' and abs(timestampdiff(second, IFNULL(Devices.LastPing,'2000-01-01'), '" & Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "')) < 300 "
-                    OfflineQuery = Query & "  where Devices.LocationId = '" & Location & "' and abs(timestampdiff(second, IFNULL(Devices.LastPing,'2000-01-01'), '" & Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "')) > 300 "
+                    OfflineQuery = Query & "  where Devices.LocationId = '" & Location & "' and abs(timestampdiff(second, IFNULL(Devices.LastPing,'2000-01-01'), '" & Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "')) >= 300 "
                 Else
                     OnlineQuery = Query & "  where Devices.LocationId = '" & Location & "' and abs(DateDiff(second, ISNULL(Devices.LastPing,'2000-01-01'), '" & Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "')) < 300 "
-                    OfflineQuery = Query & "  where Devices.LocationId = '" & Location & "' and abs(DateDiff(second, ISNULL(Devices.LastPing,'2000-01-01'), '" & Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "')) > 300 "
+                    OfflineQuery = Query & "  where Devices.LocationId = '" & Location & "' and abs(DateDiff(second, ISNULL(Devices.LastPing,'2000-01-01'), '" & Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "')) >= 300 "
                 End If
             Else
                 If UserLocation = "" Then
                     If DataConnect.DBType.Contains("MYSQL") Then
                         OnlineQuery = Query & " where abs(timestampdiff(second, IFNULL(Devices.LastPing,'2000-01-01'), '" & Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "')) < 300  "
-                        OfflineQuery = Query & " where abs(timestampdiff(second, IFNULL(Devices.LastPing,'2000-01-01'), '" & Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "')) > 300  "
+                        OfflineQuery = Query & " where abs(timestampdiff(second, IFNULL(Devices.LastPing,'2000-01-01'), '" & Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "')) >= 300  "
                     Else
                         OnlineQuery = Query & " where abs(DateDiff(second, ISNULL(Devices.LastPing,'2000-01-01'), '" & Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "')) < 300  "
-                        OfflineQuery = Query & " where abs(DateDiff(second, ISNULL(Devices.LastPing,'2000-01-01'), '" & Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "')) > 300  "
+                        OfflineQuery = Query & " where abs(DateDiff(second, ISNULL(Devices.LastPing,'2000-01-01'), '" & Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "')) >= 300  "
                     End If
                 Else
                     If DataConnect.DBType.Contains("MYSQL") Then
                         OnlineQuery = Query & " where abs(timestampdiff(second, IFNULL(Devices.LastPing,'2000-01-01'), '" & Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "')) < 300     and (Devices.LocationId in (select LocationId from UserLocations where UserId='" & UserId & "') ) "
-                        OfflineQuery = Query & " where abs(timestampdiff(second, IFNULL(Devices.LastPing,'2000-01-01'), '" & Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "')) > 300     and (Devices.LocationId in (select LocationId from UserLocations where UserId='" & UserId & "') )"
+                        OfflineQuery = Query & " where abs(timestampdiff(second, IFNULL(Devices.LastPing,'2000-01-01'), '" & Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "')) >= 300     and (Devices.LocationId in (select LocationId from UserLocations where UserId='" & UserId & "') )"
                     Else
                         OnlineQuery = Query & " where abs(DateDiff(second, ISNULL(Devices.LastPing,'2000-01-01'), '" & Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "')) < 300   and (Devices.LocationId in (select LocationId from UserLocations where UserId='" & UserId & "') )"
-                        OfflineQuery = Query & " where abs(DateDiff(second, ISNULL(Devices.LastPing,'2000-01-01'), '" & Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "')) > 300    and (Devices.LocationId in (select LocationId from UserLocations where UserId='" & UserId & "') )"
+                        OfflineQuery = Query & " where abs(DateDiff(second, ISNULL(Devices.LastPing,'2000-01-01'), '" & Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "')) >= 300    and (Devices.LocationId in (select LocationId from UserLocations where UserId='" & UserId & "') )"
                     End If
                 End If
             End If
@@ -179,22 +179,22 @@ Public Class DashboardManagement
             Else
                 If Location <> "0" Then
                     If DataConnect.DBType.Contains("MYSQL") Then
-                        Query = Query & "  where Devices.LocationId  ='" & Location & "' and abs(timestampdiff(second, IFNULL(Devices.LastPing,'2000-01-01'), '" & Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "')) > 300 "
+                        Query = Query & "  where Devices.LocationId  ='" & Location & "' and abs(timestampdiff(second, IFNULL(Devices.LastPing,'2000-01-01'), '" & Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "')) >= 300 "
                     Else
-                        Query = Query & "  where Devices.LocationId  ='" & Location & "' and abs(DateDiff(second, ISNULL(Devices.LastPing,'2000-01-01'), '" & Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "')) > 300 "
+                        Query = Query & "  where Devices.LocationId  ='" & Location & "' and abs(DateDiff(second, ISNULL(Devices.LastPing,'2000-01-01'), '" & Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "')) >= 300 "
                     End If
                 Else
                     If UserLocation = "" Then
                         If DataConnect.DBType.Contains("MYSQL") Then
-                            Query = Query & " where abs(timestampdiff(second, IFNULL(Devices.LastPing,'2000-01-01'), '" & Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "')) > 300  "
+                            Query = Query & " where abs(timestampdiff(second, IFNULL(Devices.LastPing,'2000-01-01'), '" & Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "')) >= 300  "
                         Else
-                            Query = Query & " where abs(DateDiff(second, ISNULL(Devices.LastPing,'2000-01-01'), '" & Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "')) > 300  "
+                            Query = Query & " where abs(DateDiff(second, ISNULL(Devices.LastPing,'2000-01-01'), '" & Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "')) >= 300  "
                         End If
                     Else
                         If DataConnect.DBType.Contains("MYSQL") Then
-                            Query = Query & " where abs(timestampdiff(second, IFNULL(Devices.LastPing,'2000-01-01'), '" & Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "')) > 300     and (Devices.LocationId in (select LocationId from UserLocations where UserId='" & UserId & "') )"
+                            Query = Query & " where abs(timestampdiff(second, IFNULL(Devices.LastPing,'2000-01-01'), '" & Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "')) >= 300     and (Devices.LocationId in (select LocationId from UserLocations where UserId='" & UserId & "') )"
                         Else
-                            Query = Query & " where abs(DateDiff(second, ISNULL(Devices.LastPing,'2000-01-01'), '" & Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "')) > 300     and (Devices.LocationId in (select LocationId from UserLocations where UserId='" & UserId & "') )"
+                            Query = Query & " where abs(DateDiff(second, ISNULL(Devices.LastPing,'2000-01-01'), '" & Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "')) >= 300     and (Devices.LocationId in (select LocationId from UserLocations where UserId='" & UserId & "') )"
                         End If
                     End If
                 End If

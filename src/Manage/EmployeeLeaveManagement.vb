@@ -47,15 +47,16 @@ Public Class EmployeeLeaveManagement
             Dim DbReader As IDataReader = MyExecuteReader(Command)
 
             If DbReader.Read Then
-                Command = New OleDb.OleDbCommand("Update EmployeeLeaves set " & "AllowedLeaves=" & AllowedLeaves & _
+                Command = New OleDb.OleDbCommand("Update EmployeeLeaves set " & "AllowedLeaves=" & AllowedLeaves.ToString(Globalization.CultureInfo.InvariantCulture) & _
                                                     " where EmployeeLeavesId=" & DbReader("EmployeeLeavesId"))
 
             Else
 
                 Command = New OleDb.OleDbCommand("Insert into EmployeeLeaves(EmployeeId,LeaveTypeId,LeaveYear,AllowedLeaves) " & _
-                                                 "values(" & EmployeeId & "," & LeaveTypeId & "," & CInt(Year) & "," & AllowedLeaves & ")")
+                                                 "values(" & EmployeeId & "," & LeaveTypeId & "," & CInt(Year) & "," & AllowedLeaves.ToString(Globalization.CultureInfo.InvariantCulture) & ")")
 
             End If
+            DbReader.Close()
 
 
             MyExecuteNonQuery(Command)
@@ -85,11 +86,12 @@ Public Class EmployeeLeaveManagement
                 Dim DbReader As IDataReader = MyExecuteReader(Command)
 
                 If DbReader.Read Then
-                    Command = New OleDb.OleDbCommand("Update EmployeeLeaves set " & "AllowedLeaves=" & AllowedLeaves & " where EmployeeLeavesId=" & DbReader("EmployeeLeavesId"))
+                    Command = New OleDb.OleDbCommand("Update EmployeeLeaves set " & "AllowedLeaves=" & AllowedLeaves.ToString(Globalization.CultureInfo.InvariantCulture) & " where EmployeeLeavesId=" & DbReader("EmployeeLeavesId"))
                 Else
                     Command = New OleDb.OleDbCommand("Insert into EmployeeLeaves(EmployeeId,LeaveTypeId,LeaveYear,AllowedLeaves) " & _
-                                                    "values(" & arrEmployeeId(Helper) & "," & arrLeaveTypeId(Helper) & "," & CInt(Year) & "," & AllowedLeaves & ")")
+                                                    "values(" & arrEmployeeId(Helper) & "," & arrLeaveTypeId(Helper) & "," & CInt(Year) & "," & AllowedLeaves.ToString(Globalization.CultureInfo.InvariantCulture) & ")")
                 End If
+                DbReader.Close()
 
                 MyExecuteNonQuery(Command)
             Next
@@ -123,6 +125,7 @@ Public Class EmployeeLeaveManagement
                 .ToString("yyyy-MM-dd")
                 dDateTo = (DateAdd(DateInterval.Day, -1, DateAdd(DateInterval.Year, 1, CDate(dDateFrom)))).ToString("yyyy-MM-dd")
             End If
+            ObjReader1.Close()
 
             Dim DateRangeCriteria As String
             DateRangeCriteria = "EmployeeId =" & EmployeeId & " " & "and (FromDate Between #" & dDateFrom & "# And #" & dDateTo & "# or ToDate  between #" & dDateFrom & "# And #" & dDateTo & "#)"

@@ -13,7 +13,7 @@ Public Class LeaveTypeManagement
         Dim DBCon As New DBConnect
         Try
             Dim Cmd As New OleDbCommand
-            Cmd.CommandText = "SELECT *  FROM LeaveTypes  order by Code"
+            Cmd.CommandText = "SELECT *  FROM LeaveTypes  order by Code" & If(LCase(Trim(AscDesc)) = "desc", " desc", " asc")
             Dim objdataset As New DataSet
             DBCon.MyFill(Cmd, objdataset)
             objdataview = objdataset.Tables(0).DefaultView

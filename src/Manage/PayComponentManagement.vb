@@ -23,7 +23,8 @@ Public Class PayComponentManagement
         Try
             Dim myOleDbCommand As New OleDbCommand
 
-            myOleDbCommand.CommandText = "SELECT * " + " FROM PayComponents  where Name !='' order by SortOrder, Id"
+            Dim Direction As String = If(LCase(Trim(AscDesc)) = "desc", " desc", " asc")
+            myOleDbCommand.CommandText = "SELECT * " + " FROM PayComponents  where Name !='' order by SortOrder" & Direction & ", Id" & Direction
             DB.MyTableFill(myOleDbCommand, objDt)
         Catch ex As Exception
             objError.Message = ex.Message
