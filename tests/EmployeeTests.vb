@@ -64,6 +64,9 @@ Public Class EmployeeTests
         objRow = EmployeeManagement.GetEmployeeDetails("EMT-A1", objError).Rows(0)
         Assert.Equal({"Asha K", "EMT-L2", "2030-12-31T00:00:00"}, {objRow("EmployeeName"), objRow("Location"), objRow("ExpiryTo")})
         Assert.Equal("1234", DatabaseFixture.Query("select EmployeeDevicePassword from Employees where EmployeeCode='EMT-A1'").Rows(0)(0))
+        objRavi.EmployeeCode = "EMT-A12"
+        Assert.Equal("", Save(objRavi, False))
+        Assert.Equal({"EMT-A12", "EMT-A", "12"}, DatabaseFixture.Query("select EmployeeCode, StringCode, NumericCode from Employees where EmployeeId=" & objRavi.EmployeeId).Rows(0).ItemArray.Select(Function(v) v.ToString).ToArray())
         Assert.Equal("", objError.Message)
     End Sub
 
@@ -150,11 +153,12 @@ Public Class EmployeeTests
         objClerk.ReportingTo = ""
         objClerk.Designation = "Senior clerk"
         objClerk.Password = ""
+        objClerk.EmployeeCode = "EMT-M22"
         Assert.Equal("", SaveForAttendance(objClerk))
         objTeam = New DataTable
         EmployeeManagement.GetManagerEmployeeCodes(objTeam, objManager.EmployeeId, objError)
         Assert.Empty(objTeam.Rows)
-        Assert.Equal("Senior clerk", DatabaseFixture.Query("select Designation from Employees where EmployeeCode='EMT-M2'").Rows(0)(0))
+        Assert.Equal("Senior clerk", DatabaseFixture.Query("select Designation from Employees where EmployeeCode='EMT-M22'").Rows(0)(0))
 
         Dim Cases As New Dictionary(Of String, Action(Of Employee)) From {
             {"Please enter Department .", Sub(e) e.Department = ""},

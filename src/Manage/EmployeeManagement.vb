@@ -367,10 +367,11 @@ Namespace Manage
                 Dim datEmployee As New DataTable
                 ' Reads the stored device-relevant fields so devices are re-queued only when one
                 ' of them changes. Rows(0) throws for an unknown EmployeeId; the Catch reports it.
-                Dim OleDbCommand As OleDb.OleDbCommand = NewCommand("select EmployeeName,Location,VerificationType,Role,EmployeeRFIDNumber,EmployeeDevicePassword, ExpiryFrom, ExpiryTo, GroupId from Employees where EmployeeId=? ", objEmployee.EmployeeId)
+                Dim OleDbCommand As OleDb.OleDbCommand = NewCommand("select EmployeeName,EmployeeCode,Location,VerificationType,Role,EmployeeRFIDNumber,EmployeeDevicePassword, ExpiryFrom, ExpiryTo, GroupId from Employees where EmployeeId=? ", objEmployee.EmployeeId)
                 objDB.MyTableFill(OleDbCommand, datEmployee)
 
                 Dim EmployeeNameOld As String = IIf(IsDBNull(datEmployee.Rows(0).Item("EmployeeName")), "", datEmployee.Rows(0).Item("EmployeeName"))
+                Dim EmployeeCodeOld As String = IIf(IsDBNull(datEmployee.Rows(0).Item("EmployeeCode")), "", datEmployee.Rows(0).Item("EmployeeCode"))
                 Dim LocationOld As String = IIf(IsDBNull(datEmployee.Rows(0).Item("Location")), "", datEmployee.Rows(0).Item("Location"))
                 Dim VerificationTypeOld As String = IIf(IsDBNull(datEmployee.Rows(0).Item("VerificationType")), "", datEmployee.Rows(0).Item("VerificationType"))
                 Dim RoleOld As String = IIf(IsDBNull(datEmployee.Rows(0).Item("Role")), "", datEmployee.Rows(0).Item("Role"))
@@ -383,7 +384,7 @@ Namespace Manage
                 Dim GroupIdOld As String = IIf(IsDBNull(datEmployee.Rows(0).Item("GroupId")), "1", datEmployee.Rows(0).Item("GroupId"))
 
 
-                If EmployeeNameOld <> objEmployee.EmployeeName Or LocationOld <> objEmployee.Location Or VerificationTypeOld <> objEmployee.VerificationType Or RoleOld <> objEmployee.Role _
+                If EmployeeNameOld <> objEmployee.EmployeeName Or EmployeeCodeOld <> Trim(objEmployee.EmployeeCode) Or LocationOld <> objEmployee.Location Or VerificationTypeOld <> objEmployee.VerificationType Or RoleOld <> objEmployee.Role _
                    Or EmployeeRFIDNumberOld <> objEmployee.EmployeeRFIDNumber Or objEmployee.ExpiryFrom <> ExpiryFromOld Or objEmployee.ExpiryTo <> ExpiryToOld Or objEmployee.GroupId <> GroupIdOld Then
                     AccessDetasilsChanged = True
                 End If
@@ -396,8 +397,8 @@ Namespace Manage
                 End If
 
                 Dim strQuery As String
-                strQuery = "Update Employees set    EmployeeName=?,AttendanceLocationId=?,Location=?,Role=?,VerificationType=?,ExpiryFrom=?, ExpiryTo=?, GroupId = ? "
-                OleDbCommand = NewCommand(strQuery, Trim(objEmployee.EmployeeName), objEmployee.AttendanceLocationId, Trim(objEmployee.Location), objEmployee.Role, objEmployee.VerificationType, objEmployee.ExpiryFrom, objEmployee.ExpiryTo, objEmployee.GroupId)
+                strQuery = "Update Employees set    EmployeeName=?,EmployeeCode=?,StringCode=?,NumericCode=?,AttendanceLocationId=?,Location=?,Role=?,VerificationType=?,ExpiryFrom=?, ExpiryTo=?, GroupId = ? "
+                OleDbCommand = NewCommand(strQuery, Trim(objEmployee.EmployeeName), Trim(objEmployee.EmployeeCode), objEmployee.StringCode, objEmployee.NumericCode, objEmployee.AttendanceLocationId, Trim(objEmployee.Location), objEmployee.Role, objEmployee.VerificationType, objEmployee.ExpiryFrom, objEmployee.ExpiryTo, objEmployee.GroupId)
                 ' RFID and device password are written only when non-empty, so empty input keeps
                 ' the stored values.
                 If String.IsNullOrEmpty(objEmployee.EmployeeRFIDNumber) = False Then
@@ -422,7 +423,7 @@ Namespace Manage
 
         End Sub
         ''' <summary>
-        ''' Only a name change re-queues device access here. Location, role, expiry, RFID and device
+        ''' Only a name or code change re-queues device access here. Location, role, expiry, RFID and device
         ''' password are not touched by this update.
         ''' </summary>
         Public Shared Sub UpdateEmployeeByIdForAttendance(ByVal objEmployee As Data.Master.Employee, ByRef AccessDetasilsChanged As Boolean, ByRef objErrorObj As eBioServerLibrary.Data.Common.ErrorObj, Optional ByVal ForValidation As Boolean = False)
@@ -441,19 +442,19 @@ Namespace Manage
                 CommonFunctions.BreakStringIntoStringandNumber(objEmployee.EmployeeCode, objEmployee.StringCode, objEmployee.NumericCode)
 
                 Dim datEmployee As New DataTable
-                Dim OleDbCommand As OleDb.OleDbCommand = NewCommand("select EmployeeName from Employees where EmployeeId=? ", objEmployee.EmployeeId)
+                Dim OleDbCommand As OleDb.OleDbCommand = NewCommand("select EmployeeName,EmployeeCode from Employees where EmployeeId=? ", objEmployee.EmployeeId)
                 objDB.MyTableFill(OleDbCommand, datEmployee)
 
                 Dim EmployeeNameOld As String = IIf(IsDBNull(datEmployee.Rows(0).Item("EmployeeName")), "", datEmployee.Rows(0).Item("EmployeeName"))
 
-                If EmployeeNameOld <> objEmployee.EmployeeName Then
+                If EmployeeNameOld <> objEmployee.EmployeeName Or datEmployee.Rows(0).Item("EmployeeCode").ToString <> Trim(objEmployee.EmployeeCode) Then
                     AccessDetasilsChanged = True
                 End If
 
 
                 Dim strQuery As String
-                strQuery = "Update Employees set    EmployeeName=?,AttendanceLocationId=?,Department=?,Designation=?,DefaultShiftCode=?, ReportingTo=?, WeeklyOff1 = ?, WeeklyOff2 = ?, WeeklyOffDays = ?, AllPunchConsideration = ?, WorkStatus=?, OverTimeApplicable=? where (EmployeeId = ?)"
-                OleDbCommand = NewCommand(strQuery, Trim(objEmployee.EmployeeName), Trim(objEmployee.AttendanceLocationId), objEmployee.Department, objEmployee.Designation, objEmployee.DefaultShiftCode, objEmployee.ReportingTo, objEmployee.WeeklyOff1, objEmployee.WeeklyOff2, objEmployee.WeeklyOffDays, objEmployee.AllPunchConsideration, objEmployee.WorkStatus, objEmployee.OverTimeApplicable, objEmployee.EmployeeId)
+                strQuery = "Update Employees set    EmployeeName=?,EmployeeCode=?,StringCode=?,NumericCode=?,AttendanceLocationId=?,Department=?,Designation=?,DefaultShiftCode=?, ReportingTo=?, WeeklyOff1 = ?, WeeklyOff2 = ?, WeeklyOffDays = ?, AllPunchConsideration = ?, WorkStatus=?, OverTimeApplicable=? where (EmployeeId = ?)"
+                OleDbCommand = NewCommand(strQuery, Trim(objEmployee.EmployeeName), Trim(objEmployee.EmployeeCode), objEmployee.StringCode, objEmployee.NumericCode, Trim(objEmployee.AttendanceLocationId), objEmployee.Department, objEmployee.Designation, objEmployee.DefaultShiftCode, objEmployee.ReportingTo, objEmployee.WeeklyOff1, objEmployee.WeeklyOff2, objEmployee.WeeklyOffDays, objEmployee.AllPunchConsideration, objEmployee.WorkStatus, objEmployee.OverTimeApplicable, objEmployee.EmployeeId)
                 objDB.MyExecuteNonQuery(OleDbCommand)
                 If objEmployee.Password <> "" Then
                     objEmployee.Password = EncryptPassword.getEncryptedPassword(objEmployee.Password)
