@@ -71,6 +71,7 @@ Public Class UserTests
         For i As Integer = 1 To 3
             Assert.Equal("Invalid Login Details.", Login("U4B-OPEN", "x"))
         Next
+        Assert.Equal("Invalid Login Details.", Login("U4B-NOBODY", "x"))
         Assert.Equal("", Login("U4B-OPEN", "Pw-U4B-OPEN"))
     End Sub
 

@@ -316,6 +316,8 @@ Namespace Manage
                         End If
                     End If
 
+                Else
+                    GetLoginDetails = "Invalid Login Details."
                 End If
 
             Catch ex As Exception
