@@ -83,9 +83,10 @@ Public Class CategoryManagement
             MyExecuteNonQuery(cmdSelect)
 
             'To display the recently added Category
-            Dim cmdSelect1 As New OleDbCommand("Select max(CategoryId) From Categories")
-            ' CategoryId is set to the highest id in Categories. If the reader returns no row,
-            ' CategoryId keeps the value the caller passed in.
+            ' On MySQL last_insert_id() gives this connection's own new row, whatever other clients
+            ' add meanwhile; elsewhere CategoryId is set to the highest id in Categories. If the
+            ' reader returns no row, CategoryId keeps the value the caller passed in.
+            Dim cmdSelect1 As New OleDbCommand(If(objConnection.DBType = "MYSQL", "select last_insert_id()", "Select max(CategoryId) From Categories"))
             dtr = MyExecuteReader(cmdSelect1)
             If dtr.Read Then
                 objCategory.CategoryId = dtr(0)

@@ -25,7 +25,7 @@ Namespace Manage
                 cmd.Parameters.AddWithValue("?", If(objCompanyDepartmentShift.ShiftType, ""))
                 MyExecuteNonQuery(cmd)
 
-                cmdToExecute = New OleDb.OleDbCommand("Select max(CompanyDepartmentShiftId) From CompanyDepartmentShifts")
+                cmdToExecute = New OleDb.OleDbCommand(If(objConnection.DBType = "MYSQL", "select last_insert_id()", "Select max(CompanyDepartmentShiftId) From CompanyDepartmentShifts"))
                 MyReader = MyExecuteReader(cmdToExecute)
                 If MyReader.Read Then
                     objCompanyDepartmentShift.CompanyDepartmentShiftId = MyReader.Item(0)
