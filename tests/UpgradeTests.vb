@@ -7,6 +7,7 @@ Public Class UpgradeTests
         DatabaseFixture.CreateDatabase(Database)
         Dim objError As New ErrorObj
         SettingsManagement.SaveSqlDBSettings("MySQL", "localhost", Database, "3306", "ebio", "ebio", objError)
+        Dim Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
         Try
             ' What the device server had written at 2.0: a device at a location and a face template.
             DatabaseFixture.Execute("insert into Devices (DeviceName, Location) values ('Gate reader', 'GATE-A')", Database)
@@ -16,8 +17,11 @@ Public Class UpgradeTests
             DatabaseFixture.Execute("insert into Users (LoginName, Locations) values ('gate-admin', 'GATE-B, GATE-A')", Database)
             Assert.Equal("eBio 2.0", CompanyManagement.GetSoftwareVersion())
 
+            ' The fixture upgrades under the invariant culture; this one where the decimal separator is a comma.
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
             CompanyManagement.UpgradeSoftwareVersion()
             CompanyManagement.UpgradeSoftwareVersion()
+            Threading.Thread.CurrentThread.CurrentCulture = Culture
 
             Assert.Equal("eBio 3.0", CompanyManagement.GetSoftwareVersion())
             Dim Row As DataRow = DatabaseFixture.Query("select l.Code, b.Bio from " & Database & ".Devices d join " & Database & ".Locations l on l.Id = d.LocationId, " & Database & ".EmployeesBio b").Rows(0)
@@ -27,22 +31,6 @@ Public Class UpgradeTests
             Assert.Equal({"E GATE-A", "E GATE-B", "U GATE-A", "U GATE-B"}, DatabaseFixture.Query("select concat('E ', l.Code) from " & Database & ".LocationEmployees x join " & Database & ".Locations l on l.Id = x.LocationId union all select concat('U ', l.Code) from " & Database & ".UserLocations x join " & Database & ".Locations l on l.Id = x.LocationId order by 1").Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))).ToArray())
             Assert.Equal(50L, DatabaseFixture.Query("select count(*) from " & Database & ".PayComponents").Rows(0)(0))
             Assert.Equal(2L, DatabaseFixture.Query("select count(*) from information_schema.tables where table_schema='" & Database & "' and table_name in ('payslips','visitorlogs')").Rows(0)(0))
-        Finally
-            DatabaseFixture.WriteSettings()
-        End Try
-    End Sub
-
-    <Fact>
-    Public Sub UpgradeRunsWhereTheDecimalSeparatorIsAComma()
-        Dim Database As String = DatabaseFixture.Database & "_upgrade_de"
-        DatabaseFixture.CreateDatabase(Database)
-        Dim objError As New ErrorObj
-        SettingsManagement.SaveSqlDBSettings("MySQL", "localhost", Database, "3306", "ebio", "ebio", objError)
-        Dim Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
-        Try
-            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
-            CompanyManagement.UpgradeSoftwareVersion()
-            Assert.Equal("eBio 3.0", CompanyManagement.GetSoftwareVersion())
         Finally
             Threading.Thread.CurrentThread.CurrentCulture = Culture
             DatabaseFixture.WriteSettings()
