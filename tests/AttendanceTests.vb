@@ -170,6 +170,11 @@ Public Class AttendanceTests
         Assert.Equal("", objError.Message)
         CompOffManagement.AddUpdateCompOff(New CompOff With {.Id = "0", .EmployeeCode = "ATT-E7", .CompOffDate = "2029-03-22", .Duration = "Full Day", .Remarks = "", .ApprovedByCode = "", .ApprovedDate = "2029-03-01", .Status = "Approved"}, "", "", objError)
         Assert.Equal("", objError.Message)
+        ' A holiday on the Sunday and an empty roster, which the days checked below do not use.
+        HolidayManagement.AddUpdateHoliday(New Holiday With {.Id = "0", .HolidayDate = "2029-03-25", .Name = "ATT holiday", .LocationId = LocationId}, objError)
+        Dim objSchedule As New ShiftSchedule With {.ShiftDate = "2029-03-01", .EmployeeId = EmployeeId}
+        ShiftManagement.UpdateShiftSchedule(objSchedule, objError)
+        Assert.Equal("", objError.Message)
         Dim DeviceId As String = AddDevice("ATT-D5", "INOUT", LocationId)
         Punch(DeviceId, "ATT-E7", "IN", "2029-03-19 09:00", "2029-03-19 13:00", "2029-03-21 09:00", "2029-03-21 13:00", "2029-03-23 09:00", "2029-03-23 14:00")
 
@@ -193,6 +198,15 @@ Public Class AttendanceTests
         Assert.Equal({"P", "1", "0", "0", "", "0", "0", "480", "480", "30", "09:00IN;14:00OUT;"}, Cells(objTable, "ATT-E7", "2029-03-23", Columns))
         Assert.Equal({"ZA", "0", "0", "1", "ZA"}, Cells(objTable, "ATT-E7", "2029-03-24", "Status", "Present", "Absent", "Leave", "LeaveTypeCode"))
         Assert.Equal({"½A½ZA", "0", "0.5", "0.5", "ZA"}, Cells(objTable, "ATT-E7", "2029-03-26", "Status", "Present", "Absent", "Leave", "LeaveTypeCode"))
+
+        ' A user kept to another location who names ATT-L4 loads nothing of it: no employee,
+        ' roster, shift type, holiday, leave, out duty, comp off, punch or approved hours.
+        LocationManagement.AddUserLocations("952", "ATT-L7", objError)
+        Dim objDataSet As New DataSet
+        Assert.Equal("", AttendanceManagement.GetAttendanceDataSet(New Company, objDataSet, LocationId, "ATT-L7", "952", "", "2029-03-19", "2029-03-26", objError))
+        For Each objLoaded As DataTable In objDataSet.Tables
+            Assert.Equal(objLoaded.TableName & ": 0", objLoaded.TableName & ": " & If(objLoaded.Columns.Contains("LocationId"), objLoaded.Select("LocationId='" & LocationId & "'"), objLoaded.Select()).Length)
+        Next
     End Sub
 
     <Fact>

@@ -25,6 +25,10 @@ Public Class CompOffTests
         CompOffManagement.GetCompOffs(objView, "0", "", "", "2031", "Pending", objError)
         Assert.Equal("", objError.Message)
         Assert.Equal({"05/07/2031", "12/07/2031"}, objView.Table.Select("EmployeeCode='CO-E1'", "Date").Select(Function(r) CStr(r("FDate"))).ToArray())
+        ' A user kept to another location who names LV-LOC gets none of its comp offs.
+        LocationManagement.AddUserLocations("990004", "CO-LOC4", objError)
+        CompOffManagement.GetCompOffs(objView, LocationManagement.GetLocationId("LV-LOC", objError), "CO-LOC4", "990004", "2031", "Pending", objError)
+        Assert.Equal(0, objView.Count)
         Dim objTable As New DataTable
         CompOffManagement.GetEmployeeCompOffs(objTable, EmployeeId, "2031", "", objError)
         Assert.Equal({objSecond.Id, objFirst.Id}, objTable.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Id"))).ToArray())
@@ -123,6 +127,10 @@ Public Class OutDutyTests
         OutDutyManagement.GetOutDuties(objView, "0", "", "", "2031", "Pending", objError)
         Assert.Equal("", objError.Message)
         Assert.Equal({"02/09/2031", "09/09/2031"}, objView.Table.Select("EmployeeCode='OD-E1'", "Date").Select(Function(r) CStr(r("FDate"))).ToArray())
+        ' A user kept to another location who names LV-LOC gets none of its out duties.
+        LocationManagement.AddUserLocations("990005", "OD-LOC5", objError)
+        OutDutyManagement.GetOutDuties(objView, LocationManagement.GetLocationId("LV-LOC", objError), "OD-LOC5", "990005", "2031", "Pending", objError)
+        Assert.Equal(0, objView.Count)
         Dim objTable As New DataTable
         OutDutyManagement.GetEmployeeOutDuties(objTable, EmployeeId, "2031", "", objError)
         Assert.Equal({objSecond.Id, objFirst.Id}, objTable.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Id"))).ToArray())

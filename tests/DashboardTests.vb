@@ -52,6 +52,17 @@ Public Class DashboardTests
         objDevices = New DataTable
         DashboardManagement.GetDeviceByStatus("0", "961", "DSH-L1", "Offline", objDevices, objError)
         Assert.Equal({"DSH-D2"}, Column(objDevices, "DeviceName"))
+
+        ' A user kept to another location who names DSH-L1 counts and lists none of it.
+        LocationManagement.AddUserLocations("963", "DSH-L9", objError)
+        DashboardManagement.GetDashboard("2029-04-02 00:00:00", "2029-04-02 23:59:59", LocationId, "963", "DSH-L9", Present, Absent, Online, Offline, objError)
+        Assert.Equal({"0", "0", "0", "0"}, {Present, Absent, Online, Offline})
+        objEmployees = New DataTable
+        DashboardManagement.GetEmployeeByStatus("2029-04-02 00:00:00", "2029-04-02 23:59:59", LocationId, "963", "DSH-L9", "Absent", objEmployees, objError)
+        Assert.Empty(objEmployees.Rows)
+        objDevices = New DataTable
+        DashboardManagement.GetDeviceByStatus(LocationId, "963", "DSH-L9", "Online", objDevices, objError)
+        Assert.Empty(objDevices.Rows)
         Assert.Equal("", objError.Message)
     End Sub
 

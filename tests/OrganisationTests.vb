@@ -114,6 +114,9 @@ Public Class OrganisationTests
         LocationManagement.AddUserLocations("961", "OT-LOC1", objError)
         Assert.Equal({"O1@OT-LOC1", "O2@OT-LOC1", "O3@"}, ListShiftTypes("0", "OT-LOC1", "961"))
         Assert.Equal({"O3@"}, ListShiftTypes("0", "OT-LOC1", "962"))
+        ' A user kept to another location who names OT-LOC1 gets none of its shift types.
+        LocationManagement.AddUserLocations("964", "OT-LOC9", objError)
+        Assert.Empty(ListShiftTypes(objLocation.Id, "OT-LOC9", "964"))
 
         objMorning.EndTime = "18:00"
         ShiftTypeManagement.AddUpdateShiftType(objMorning, objError)

@@ -112,6 +112,10 @@ Public Class PayrollTests
         objView.Sort = "EffectiveDate"
         Assert.Equal({"01/01/2029", "01/08/2029"}, objView.Cast(Of DataRowView).Select(Function(r) CStr(r("EDate"))).ToArray())
         Assert.Equal("August rise", objView(1)("Remarks"))
+        ' A user kept to another location who names PAY-S1's location gets none of its structures.
+        LocationManagement.AddUserLocations("9603", "PAY-OLOC", objError)
+        SalaryStructureManagement.GetSalaryStructures(objView, objEmployee.AttendanceLocationId, "PAY-OLOC", "9603", "2029", objError)
+        Assert.Equal(0, objView.Count)
 
         SalaryStructureManagement.UpdateSalaryStructureComponent(objOld.Id, "Remarks2", "1", objError)
         Assert.Equal("Invalid Component.", objError.Message)
@@ -177,6 +181,11 @@ Public Class PayrollTests
 
         Dim objError As New ErrorObj
         Dim objDt As DataTable = Nothing
+        ' A user kept to another location who names this one gets no payslips, and none are made.
+        LocationManagement.AddUserLocations("9604", "PAY-OLOC", objError)
+        PayCycleManagement.GetPayslips(objDt, LocationId, "PAY-OLOC", "9604", objCycle.Id, objError)
+        Assert.Equal(0, objDt.Rows.Count)
+        Assert.Equal(0, DatabaseFixture.Query("select count(*) from PaySlips where PayCycleId=" & objCycle.Id).Rows(0)(0))
         PayCycleManagement.GetPayslips(objDt, LocationId, "", "", objCycle.Id, objError)
         PayCycleManagement.GetPayslips(objDt, LocationId, "", "", objCycle.Id, objError)
         Assert.Equal("", objError.Message)

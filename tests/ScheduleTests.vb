@@ -51,6 +51,8 @@ Public Class ScheduleTests
 
         LocationManagement.AddUserLocations("9511", "SCH-L2", objError)
         Assert.Equal({"SCH-E3"}, Roster("0", "SCH-L2", "9511", "3").Select(Function(r) CStr(r("EmployeeCode"))).ToArray())
+        ' Naming SCH-L1 gives that user none of its employees.
+        Assert.Empty(Roster(LocationId, "SCH-L2", "9511", "3"))
         Assert.Equal(3, Roster("0", "", "", "3").Length)
     End Sub
 
@@ -138,6 +140,10 @@ Public Class ScheduleTests
         LocationManagement.AddUserLocations("9512", "HOL-L1", objError)
         HolidayManagement.GetHolidays(objView, "0", "HOL-L1", "9512", "2031", objError)
         Assert.Equal({objLocal.Id, objGlobal.Id}, objView.Cast(Of DataRowView).Where(Function(r) CStr(r("Name")).StartsWith("HOL ")).Select(Function(r) CStr(r("Id"))).ToArray())
+        ' A user kept to another location who names HOL-L1 gets none of its holidays.
+        LocationManagement.AddUserLocations("9513", "HOL-L3", objError)
+        HolidayManagement.GetHolidays(objView, LocationId, "HOL-L3", "9513", "2031", objError)
+        Assert.Equal(0, objView.Count)
         Dim objTable As New DataTable
         HolidayManagement.GetEmployeeHolidays(objTable, LocationId, "2031", objError)
         Assert.Equal({"HOL Local Day", "HOL Global"}, objTable.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Name"))).Where(Function(n) n.StartsWith("HOL ")).ToArray())

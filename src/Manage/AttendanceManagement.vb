@@ -42,17 +42,16 @@ Public Class AttendanceManagement
                 cmd.CommandText = cmd.CommandText & " and EmployeeCode=?"
                 AddTextParameter(cmd, EmployeeCode)
             End If
-            ' A LocationId of "0" means no single location. The result is then limited to the
-            ' user's locations when UserLocation is non-empty, and not limited by location at all
-            ' when it is empty.
+            ' A LocationId of "0" means no single location. A non-empty UserLocation limits the
+            ' result to the user's locations either way; "0" with an empty UserLocation sets no
+            ' location limit at all.
             If LocationId <> "0" Then
                 cmd.CommandText = cmd.CommandText & " and AttendanceLocationId =?"
                 AddTextParameter(cmd, LocationId)
-            Else
-                If UserLocation <> "" Then
-                    cmd.CommandText = cmd.CommandText & " and  AttendanceLocationId in (select LocationId from UserLocations where UserId=? ) "
-                    AddTextParameter(cmd, UserId)
-                End If
+            End If
+            If UserLocation <> "" Then
+                cmd.CommandText = cmd.CommandText & " and  AttendanceLocationId in (select LocationId from UserLocations where UserId=? ) "
+                AddTextParameter(cmd, UserId)
             End If
             cmd.CommandText = cmd.CommandText & " order by StringCode" & AscDesc & " ,NumericCode " & AscDesc
 
@@ -77,11 +76,10 @@ Public Class AttendanceManagement
                 ' Holidays with LocationId '0' apply to every location.
                 cmd.CommandText = cmd.CommandText & " and (LocationId='0' or LocationId=?)"
                 AddTextParameter(cmd, LocationId)
-            Else
-                If UserLocation <> "" Then
-                    cmd.CommandText = cmd.CommandText & " and ( LocationId='0' or LocationId in (select LocationId from UserLocations where UserId=? ) )"
-                    AddTextParameter(cmd, UserId)
-                End If
+            End If
+            If UserLocation <> "" Then
+                cmd.CommandText = cmd.CommandText & " and ( LocationId='0' or LocationId in (select LocationId from UserLocations where UserId=? ) )"
+                AddTextParameter(cmd, UserId)
             End If
             DBCon.MyTableFill(cmd, objGlobalDataSet.Tables("dtHolidays"))
 
@@ -92,11 +90,10 @@ Public Class AttendanceManagement
             If LocationId <> "0" Then
                 cmd.CommandText = cmd.CommandText & " and Employees.AttendanceLocationId=? "
                 AddTextParameter(cmd, LocationId)
-            Else
-                If UserLocation <> "" Then
-                    cmd.CommandText = cmd.CommandText & " and  AttendanceLocationId in (select LocationId from UserLocations where UserId=? ) "
-                    AddTextParameter(cmd, UserId)
-                End If
+            End If
+            If UserLocation <> "" Then
+                cmd.CommandText = cmd.CommandText & " and  AttendanceLocationId in (select LocationId from UserLocations where UserId=? ) "
+                AddTextParameter(cmd, UserId)
             End If
             If EmployeeId <> "" Then
                 cmd.CommandText = cmd.CommandText & " and  ShiftSchedule.EmployeeId =? "
@@ -116,6 +113,11 @@ Public Class AttendanceManagement
             If LocationId <> "0" Then
                 cmd.CommandText = cmd.CommandText & " where LocationId='0' or LocationId=? "
                 AddTextParameter(cmd, LocationId)
+                If UserLocation <> "" Then
+                    ' "and" binds first: shared types stay, the named location's only if it is the user's.
+                    cmd.CommandText = cmd.CommandText & " and LocationId in (select LocationId from UserLocations where UserId=? ) "
+                    AddTextParameter(cmd, UserId)
+                End If
             Else
                 If UserLocation <> "" Then
                     cmd.CommandText = cmd.CommandText & " where  LocationId='0' or LocationId in (select LocationId from UserLocations where UserId=? ) "
@@ -141,11 +143,10 @@ Public Class AttendanceManagement
             If LocationId <> "0" Then
                 cmd.CommandText = cmd.CommandText & " and e.AttendanceLocationId=? "
                 AddTextParameter(cmd, LocationId)
-            Else
-                If UserLocation <> "" Then
-                    cmd.CommandText = cmd.CommandText & " and  e.AttendanceLocationId in (select LocationId from UserLocations where UserId=? ) "
-                    AddTextParameter(cmd, UserId)
-                End If
+            End If
+            If UserLocation <> "" Then
+                cmd.CommandText = cmd.CommandText & " and  e.AttendanceLocationId in (select LocationId from UserLocations where UserId=? ) "
+                AddTextParameter(cmd, UserId)
             End If
             If EmployeeId <> "" Then
                 cmd.CommandText = cmd.CommandText & " and  Leaves.EmployeeId =? "
@@ -160,11 +161,10 @@ Public Class AttendanceManagement
             If LocationId <> "0" Then
                 cmd.CommandText = cmd.CommandText & " and e.AttendanceLocationId=? "
                 AddTextParameter(cmd, LocationId)
-            Else
-                If UserLocation <> "" Then
-                    cmd.CommandText = cmd.CommandText & " and  e.AttendanceLocationId in (select LocationId from UserLocations where UserId=? ) "
-                    AddTextParameter(cmd, UserId)
-                End If
+            End If
+            If UserLocation <> "" Then
+                cmd.CommandText = cmd.CommandText & " and  e.AttendanceLocationId in (select LocationId from UserLocations where UserId=? ) "
+                AddTextParameter(cmd, UserId)
             End If
             If EmployeeId <> "" Then
                 cmd.CommandText = cmd.CommandText & " and  OutDuties.EmployeeId =? "
@@ -179,11 +179,10 @@ Public Class AttendanceManagement
             If LocationId <> "0" Then
                 cmd.CommandText = cmd.CommandText & "  and e.AttendanceLocationId=? "
                 AddTextParameter(cmd, LocationId)
-            Else
-                If UserLocation <> "" Then
-                    cmd.CommandText = cmd.CommandText & " and  e.AttendanceLocationId in (select LocationId from UserLocations where UserId=? ) "
-                    AddTextParameter(cmd, UserId)
-                End If
+            End If
+            If UserLocation <> "" Then
+                cmd.CommandText = cmd.CommandText & " and  e.AttendanceLocationId in (select LocationId from UserLocations where UserId=? ) "
+                AddTextParameter(cmd, UserId)
             End If
             If EmployeeId <> "" Then
                 cmd.CommandText = cmd.CommandText & " and  CompOffs.EmployeeId =? "
@@ -200,11 +199,10 @@ Public Class AttendanceManagement
             If LocationId <> "0" Then
                 cmd.CommandText = cmd.CommandText & "  and e.AttendanceLocationId=? "
                 AddTextParameter(cmd, LocationId)
-            Else
-                If UserLocation <> "" Then
-                    cmd.CommandText = cmd.CommandText & " and  e.AttendanceLocationId in (select LocationId from UserLocations where UserId=? ) "
-                    AddTextParameter(cmd, UserId)
-                End If
+            End If
+            If UserLocation <> "" Then
+                cmd.CommandText = cmd.CommandText & " and  e.AttendanceLocationId in (select LocationId from UserLocations where UserId=? ) "
+                AddTextParameter(cmd, UserId)
             End If
             If EmployeeId <> "" Then
                 ' DeviceLogs identifies employees by code, so the employee code is used here
@@ -228,11 +226,10 @@ Public Class AttendanceManagement
             If LocationId <> "0" Then
                 cmd.CommandText = cmd.CommandText & "  and e.AttendanceLocationId=? "
                 AddTextParameter(cmd, LocationId)
-            Else
-                If UserLocation <> "" Then
-                    cmd.CommandText = cmd.CommandText & " and  e.AttendanceLocationId in (select LocationId from UserLocations where UserId=? ) "
-                    AddTextParameter(cmd, UserId)
-                End If
+            End If
+            If UserLocation <> "" Then
+                cmd.CommandText = cmd.CommandText & " and  e.AttendanceLocationId in (select LocationId from UserLocations where UserId=? ) "
+                AddTextParameter(cmd, UserId)
             End If
             If EmployeeId <> "" Then
                 cmd.CommandText = cmd.CommandText & " and  AttendanceRegister.EmployeeId =? "

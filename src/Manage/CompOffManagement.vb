@@ -46,13 +46,14 @@ Namespace Manage
                 ObjOleDbCommand.Parameters.AddWithValue("?", Year & "-12-31")
 
 
-                ' A LocationId of "0" means every location. Then, only if UserLocation is
+                ' A LocationId of "0" means every location. Either way, if UserLocation is
                 ' non-empty, the rows are limited to the locations linked to UserId in
-                ' UserLocations. A specific LocationId is used as given, without that check.
+                ' UserLocations.
                 If LocationId <> "0" Then
                     ObjOleDbCommand.CommandText += " and e.AttendanceLocationId =? "
                     ObjOleDbCommand.Parameters.AddWithValue("?", LocationId)
-                ElseIf UserLocation <> "" Then
+                End If
+                If UserLocation <> "" Then
                     ObjOleDbCommand.CommandText += " and  e.AttendanceLocationId in (select LocationId from UserLocations where UserId=? ) "
                     ObjOleDbCommand.Parameters.AddWithValue("?", UserId)
 

@@ -39,6 +39,10 @@ Public Class DashboardManagement
             Else
                 EmployeeQuery = "select count(1) from Employees where EmployeeCode in (" & Query & ") and AttendanceLocationId = '" & Location & "'"
                 AbsentQuery = "select count(1) from Employees  left outer join (" & Query & ")  as a on Employees.EmployeeCode = a.EmployeeCode where a.EmployeeCode is null and AttendanceLocationId = '" & Location & "' "
+                If UserLocation <> "" Then
+                    EmployeeQuery = EmployeeQuery & " and (AttendanceLocationId in (select LocationId from UserLocations where UserId='" & UserId & "') )"
+                    AbsentQuery = AbsentQuery & " and (AttendanceLocationId in (select LocationId from UserLocations where UserId='" & UserId & "') )"
+                End If
             End If
 
             Dim Cmd As New OleDbCommand
@@ -60,6 +64,10 @@ Public Class DashboardManagement
                 Else
                     OnlineQuery = Query & "  where Devices.LocationId = '" & Location & "' and abs(DateDiff(second, ISNULL(Devices.LastPing,'2000-01-01'), '" & Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "')) < 300 "
                     OfflineQuery = Query & "  where Devices.LocationId = '" & Location & "' and abs(DateDiff(second, ISNULL(Devices.LastPing,'2000-01-01'), '" & Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "')) >= 300 "
+                End If
+                If UserLocation <> "" Then
+                    OnlineQuery = OnlineQuery & " and (Devices.LocationId in (select LocationId from UserLocations where UserId='" & UserId & "') )"
+                    OfflineQuery = OfflineQuery & " and (Devices.LocationId in (select LocationId from UserLocations where UserId='" & UserId & "') )"
                 End If
             Else
                 If UserLocation = "" Then
@@ -128,6 +136,10 @@ Public Class DashboardManagement
                         " where EmployeeCode in (" & Query & ") and Employees.AttendanceLocationId = '" & Location & "'"
                 AbsentQuery = "select " & SelectFields & " from Employees inner join Locations on Locations.Id=Employees.AttendanceLocationId   left outer join Devices on Employees.LastPunchDeviceId=Devices.DeviceId    left outer join (" & Query & ")  as a on Employees.EmployeeCode = " &
                     "a.EmployeeCode where a.EmployeeCode is null and Employees.AttendanceLocationId = '" & Location & "' "
+                If UserLocation <> "" Then
+                    EmployeeQuery = EmployeeQuery & " and (AttendanceLocationId in (select LocationId from UserLocations where UserId='" & UserId & "') )"
+                    AbsentQuery = AbsentQuery & " and (AttendanceLocationId in (select LocationId from UserLocations where UserId='" & UserId & "') )"
+                End If
             End If
             If Status = "Present" Then
                 Query = EmployeeQuery
@@ -198,6 +210,10 @@ Public Class DashboardManagement
                         End If
                     End If
                 End If
+            End If
+            ' A named location is still kept to the user's own locations.
+            If Location <> "0" And UserLocation <> "" Then
+                Query = Query & " and (Devices.LocationId in (select LocationId from UserLocations where UserId='" & UserId & "') )"
             End If
 
             Dim Cmd As New OleDbCommand

@@ -22,7 +22,8 @@ Namespace Manage
                 If LocationId <> "0" Then
                     objSQLCommand.CommandText = objSQLCommand.CommandText & "  LocationId =? and "
                     objSQLCommand.Parameters.AddWithValue("?", LocationId)
-                ElseIf UserLocation <> "" Then
+                End If
+                If UserLocation <> "" Then
                     objSQLCommand.CommandText = objSQLCommand.CommandText & " ( LocationId in ( select locationId from UserLocations where UserId=?)  or LocationId='0' ) and "
                     objSQLCommand.Parameters.AddWithValue("?", UserId)
                 End If

@@ -42,19 +42,18 @@ Public Class OutDutyManagement
             AddParameter(myOleDbCommand, Year + "-01-01")
             AddParameter(myOleDbCommand, Year + "-12-31")
 
-            ' A LocationId of "0" means every location. In that case, a non-empty UserLocation
+            ' A LocationId of "0" means every location. Either way, a non-empty UserLocation
             ' limits rows to the locations listed for UserId in UserLocations.
             If LocationId <> "0" Then
                 myOleDbCommand.CommandText = myOleDbCommand.CommandText + " and e.AttendanceLocationId =? "
                 AddParameter(myOleDbCommand, LocationId)
-            Else
+            End If
 
             If UserLocation <> "" Then
                 myOleDbCommand.CommandText = myOleDbCommand.CommandText + " and  e.AttendanceLocationId in (select LocationId from UserLocations where UserId=? ) "
                 AddParameter(myOleDbCommand, UserId)
             End If
 
-            End If
             ' An empty Status returns records of every status.
             If Status <> "" Then
                 myOleDbCommand.CommandText = myOleDbCommand.CommandText + " and OutDuties.Status=? "

@@ -275,12 +275,16 @@ Namespace Manage
                     Dim dtEmployees As New DataTable
                     objOleDbCommand.Parameters.Clear()
                     objOleDbCommand.CommandText = "SELECT EmployeeId,WorkStatus from Employees "
-                    ' A specific LocationId wins. Otherwise a non-empty UserLocation limits
-                    ' employees to the user's locations, and with neither, every employee is
-                    ' taken. The listing query below repeats this filter, so keep both in step.
+                    ' A specific LocationId limits employees to it, and a non-empty UserLocation
+                    ' to the user's locations as well; with neither, every employee is taken.
+                    ' The listing query below repeats this filter, so keep both in step.
                     If LocationId <> "0" Then
                         objOleDbCommand.CommandText = objOleDbCommand.CommandText & " where AttendanceLocationId=? "
                         objOleDbCommand.Parameters.AddWithValue("?", LocationId)
+                        If UserLocation <> "" Then
+                            objOleDbCommand.CommandText = objOleDbCommand.CommandText & " and AttendanceLocationId  in ( select  LocationId from UserLocations where UserId=?) "
+                            objOleDbCommand.Parameters.AddWithValue("?", UserId)
+                        End If
                     ElseIf UserLocation <> "" Then
                         objOleDbCommand.CommandText = objOleDbCommand.CommandText & " where AttendanceLocationId  in ( select  LocationId from UserLocations where UserId=?) "
                         objOleDbCommand.Parameters.AddWithValue("?", UserId)
@@ -374,7 +378,8 @@ Namespace Manage
                 If LocationId <> "0" Then
                     objOleDbCommand.CommandText = objOleDbCommand.CommandText & "  and Employees.AttendanceLocationId=? "
                     objOleDbCommand.Parameters.AddWithValue("?", LocationId)
-                ElseIf UserLocation <> "" Then
+                End If
+                If UserLocation <> "" Then
                     objOleDbCommand.CommandText = objOleDbCommand.CommandText & " and Employees.AttendanceLocationId  in ( select  LocationId from UserLocations where UserId=?) "
                     objOleDbCommand.Parameters.AddWithValue("?", UserId)
                 End If

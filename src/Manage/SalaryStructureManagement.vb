@@ -28,7 +28,8 @@ Public Class SalaryStructureManagement
             If LocationId <> "0" Then
                 objcommand.CommandText += " and e.AttendanceLocationId = ? "
                 objcommand.Parameters.AddWithValue("?", LocationId)
-            ElseIf UserLocation <> "" Then
+            End If
+            If UserLocation <> "" Then
                 objcommand.CommandText += " and  e.AttendanceLocationId in (select LocationId from UserLocations where UserId= ? ) "
                 objcommand.Parameters.AddWithValue("?", UserId)
             End If

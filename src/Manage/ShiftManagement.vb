@@ -28,13 +28,14 @@ Public Class ShiftManagement
 			' not by name. Month is used exactly as passed: "3" gives "-3-01", while "03" gives
 			' "-03-01".
 			AddParameters(objOleDbCommand, Year & "-" & Month & "-01")
-			' LocationId "0" means no single location. In that case a non-empty UserLocation
+			' LocationId "0" means no single location. Either way a non-empty UserLocation
 			' limits rows to the locations listed for UserId. When neither is set, every working
 			' employee is returned.
 			If LocationId <> "0" Then
 				objOleDbCommand.CommandText += " and  AttendanceLocationId =? "
 				AddParameters(objOleDbCommand, LocationId)
-			ElseIf UserLocation <> "" Then
+			End If
+			If UserLocation <> "" Then
 				objOleDbCommand.CommandText += " and  AttendanceLocationId in (select LocationId from UserLocations where UserId=? ) "
 				AddParameters(objOleDbCommand, UserId)
 			End If

@@ -24,11 +24,16 @@ Public Class ShiftTypeManagement
 
             MyCommand.CommandText = "SELECT ShiftTypes.Id,ShiftTypes.Code,ShiftTypes.Name,Locations.Code as Location,ShiftTypes.BeginTime,ShiftTypes.EndTime,ShiftTypes.PartialDay,ShiftTypes.PartialDayBeginTime,ShiftTypes.PartialDayEndTime,ShiftTypes.FullDayDuration,ShiftTypes.PartialDayDuration,ShiftTypes.PunchBeginBefore,ShiftTypes.PunchEndAfter,ShiftTypes.LocationId  FROM ShiftTypes left outer join Locations on ShiftTypes.LocationId=Locations.Id "
 
-            ' A LocationId of "0" means no single site is chosen. The user's sites are then
-            ' applied, and when UserLocation is empty no filter is added at all.
+            ' A LocationId of "0" means no single site is chosen: the user's sites then apply, and
+            ' when UserLocation is empty no filter is added at all. A named site is listed only
+            ' when UserLocation is empty or the site is one of the user's.
             If LocationId <> "0" Then
                 MyCommand.CommandText = MyCommand.CommandText + " where ShiftTypes.LocationId=?"
                 AddParameter(MyCommand, LocationId)
+                If UserLocation <> "" Then
+                    MyCommand.CommandText = MyCommand.CommandText + " and ShiftTypes.LocationId in ( select locationId from UserLocations where UserId=?) "
+                    AddParameter(MyCommand, UserId)
+                End If
             Else
                 If UserLocation <> "" Then
                     ' Shift types with LocationId '0' are shared and listed for every user, in
