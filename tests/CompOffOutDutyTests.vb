@@ -180,4 +180,20 @@ Public Class OutDutyTests
         Assert.Equal("", Save(NewOutDuty("OD-E2", "2031-10-01")))
         Assert.Equal(2, DatabaseFixture.Query("select count(*) from OutDuties o join Employees e on e.EmployeeId=o.EmployeeId where e.EmployeeCode='OD-E2'").Rows(0)(0))
     End Sub
+
+    <Fact>
+    Public Sub AUserChangesOnlyOutDutiesOfTheEmployeeTheyMayReach()
+        AddEmployee("OD-E3")
+        AddEmployee("OD-F3", "", "OD-LOC3")
+        Dim objError As New ErrorObj
+        LocationManagement.AddUserLocations("990006", "LV-LOC", objError)
+        Dim objOther As OutDuty = NewOutDuty("OD-F3", "2031-11-01")
+        Assert.Equal("", Save(objOther))
+
+        ' The employee code is one the user may reach, the Id is the other location's record.
+        Dim objForged As OutDuty = NewOutDuty("OD-E3", "2031-11-01", "240", "Rejected")
+        objForged.Id = objOther.Id
+        Save(objForged, "LV-LOC", "990006")
+        Assert.Equal("Pending", DatabaseFixture.Query("select Status from OutDuties where Id=" & objOther.Id).Rows(0)(0))
+    End Sub
 End Class

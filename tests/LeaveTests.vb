@@ -186,6 +186,23 @@ Public Class LeaveTests
         Assert.Equal("Allowed Limit (0 Days > 1 Days) Exceeded for Year 2031", ApplyLeave(NewLeave("LV-E3", TypeId, "2031-01-01", "2031-01-01", "Approved", "LV-M3")))
         Assert.Equal(0, DatabaseFixture.Query("select count(*) from Leaves l join Employees e on e.EmployeeId=l.EmployeeId where e.EmployeeCode='LV-E3'").Rows(0)(0))
     End Sub
+
+    <Fact>
+    Public Sub AUserChangesOnlyLeavesOfTheEmployeeTheyMayReach()
+        AddEmployee("LV-E5")
+        AddEmployee("LV-F5", "", "LV-LOC5")
+        Dim TypeId As String = AddLeaveType("QJ", "Journey", "3").Id
+        Dim objError As New ErrorObj
+        LocationManagement.AddUserLocations("990007", "LV-LOC", objError)
+        Dim objOther As Leave = NewLeave("LV-F5", TypeId, "2031-11-03", "2031-11-03", "Pending")
+        Assert.Equal("", ApplyLeave(objOther))
+
+        ' The employee code is one the user may reach, the Id is the other location's record.
+        Dim objForged As Leave = NewLeave("LV-E5", TypeId, "2031-11-03", "2031-11-03", "Rejected")
+        objForged.Id = objOther.Id
+        ApplyLeave(objForged, "LV-LOC", "990007")
+        Assert.Equal("Pending", DatabaseFixture.Query("select Status from Leaves where Id=" & objOther.Id).Rows(0)(0))
+    End Sub
 End Class
 
 <Collection("Database")>

@@ -206,8 +206,8 @@ Public Class LeaveManagement
             Dim StrQuery As String
 
             ' Only status, approval and remarks change on update; dates, type and duration keep
-            ' their stored values.
-            StrQuery = "Update Leaves set  Status=?,ApprovedById=?,ApprovedDate=?, Remarks=? where (Id = ?)"
+            ' their stored values. The leave must belong to the employee that validation checked.
+            StrQuery = "Update Leaves set  Status=?,ApprovedById=?,ApprovedDate=?, Remarks=? where (Id = ?) and EmployeeId=?"
 
             MyCom = New OleDbCommand(StrQuery)
             AddParam(MyCom, objLeave.Status)
@@ -215,6 +215,7 @@ Public Class LeaveManagement
             AddParam(MyCom, objLeave.ApprovedDate)
             AddParam(MyCom, objLeave.Remarks)
             AddParam(MyCom, objLeave.Id)
+            AddParam(MyCom, objLeave.EmployeeId)
             DBCon.MyExecuteNonQuery(MyCom)
 
         Catch ex As Exception

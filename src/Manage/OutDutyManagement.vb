@@ -225,16 +225,18 @@ Public Class OutDutyManagement
             Dim myOleDbCommand As New OleDbCommand
 
             ' Only the approval fields and Remarks change. EmployeeId, Date, Duration and
-            ' AppliedDate keep their stored values, even though validation checked them.
+            ' AppliedDate keep their stored values, even though validation checked them. The
+            ' record must belong to the employee that validation checked.
             Dim mySql As String = "Update OutDuties set  Status=?,ApprovedById=?,ApprovedDate=?," + _
                                 " Remarks=?" + _
-                                " where (Id = ?)"
+                                " where (Id = ?) and EmployeeId=?"
             myOleDbCommand = New OleDbCommand(mySql)
             AddParameter(myOleDbCommand, objOutDuty.Status)
             AddParameter(myOleDbCommand, objOutDuty.ApprovedById)
             AddParameter(myOleDbCommand, objOutDuty.ApprovedDate)
             AddParameter(myOleDbCommand, objOutDuty.Remarks)
             AddParameter(myOleDbCommand, objOutDuty.Id)
+            AddParameter(myOleDbCommand, objOutDuty.EmployeeId)
             DB.MyExecuteNonQuery(myOleDbCommand)
 
         Catch ex As Exception
