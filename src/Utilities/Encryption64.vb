@@ -5,7 +5,6 @@ Imports System.Text
 Namespace Utilities
 Public Class Encryption64
 
-    Private Shared key() As Byte = {}
     Private Shared IV() As Byte = {&H12, &H34, &H56, &H78, &H90, &HAB, &HCD, &HEF}
 
 
