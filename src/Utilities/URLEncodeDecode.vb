@@ -1,5 +1,3 @@
-Imports System.Web.UI.Page
-
 Namespace Utilities
 Public Class URLEncodeDecode
 
