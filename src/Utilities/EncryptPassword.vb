@@ -44,7 +44,7 @@ Public Class EncryptPassword
             Next
         End If
 
-        If minimumChars And hasDigit And hasUpperCase And hasLowerCase And hasDigit And hasSpecialChar Then
+        If minimumChars And hasDigit And hasUpperCase And hasLowerCase And hasSpecialChar Then
             message = "" 'Strong Password
         End If
 
