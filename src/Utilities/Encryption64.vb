@@ -83,13 +83,13 @@ Public Class Encryption64
         Dim cipherText() As Byte
         Dim iv(15) As Byte
 
-        Using rijAlg As Aes = Aes.Create()
-            rijAlg.Key = System.Text.Encoding.UTF8.GetBytes(key)
-            rijAlg.IV = iv
+        Using aes As Aes = Aes.Create()
+            aes.Key = System.Text.Encoding.UTF8.GetBytes(key)
+            aes.IV = iv
 
-            Dim encrpytor As ICryptoTransform = rijAlg.CreateEncryptor(rijAlg.Key, rijAlg.IV)
+            Dim encryptor As ICryptoTransform = aes.CreateEncryptor(aes.Key, aes.IV)
             Using msEncrypt As New MemoryStream()
-                Using csEncrypt As New CryptoStream(msEncrypt, encrpytor, CryptoStreamMode.Write)
+                Using csEncrypt As New CryptoStream(msEncrypt, encryptor, CryptoStreamMode.Write)
                     Using swEncrypt As New StreamWriter(csEncrypt)
                         swEncrypt.Write(plainText)
                     End Using
