@@ -9,8 +9,6 @@ Public Class Encryption64
 
 
     Public Shared Function DecryptLogs_XORCipher(ByVal szPlainText As String) As String
-        'Create a new instance of StringBuilder which contains the PlainText data
-        Dim szPlainTextStringBuilder As New StringBuilder(szPlainText)
         'Create a new instance of a StringBuilder class to hold the cipher text data
         Dim szCipherTextStringBuilder As New StringBuilder(szPlainText.Length)
 
@@ -21,8 +19,8 @@ Public Class Encryption64
         'Then start the "for loop" which processes each letter of the Plain Text
         Dim szKey As String = "J"
         For nLoopIndex As Integer = 0 To szPlainText.Length - 1
-            'Convert the character type of the Plain Text from the StringBuilder
-            cConvertedLetter = szPlainTextStringBuilder.Chars(nLoopIndex)
+            'Convert the character type of the Plain Text
+            cConvertedLetter = szPlainText(nLoopIndex)
             'Convert the letter
 
             cConvertedLetter = ChrW(AscW(cConvertedLetter) Xor AscW(szKey(nLoopIndex Mod szKey.Length)))
