@@ -9,8 +9,8 @@ Public Class Register
 
 #Region "Attributes"
     Private mEmployeeId As Integer
-    Private mEmployeeName As String
     Private mEmployeeCode As String
+    Private mEmployeeName As String
     ''' <summary>
     ''' Day slots start as Nothing. In a month shorter than 31 days, the slots past its last day
     ''' stay Nothing unless a caller sets them, so readers must handle Nothing.
@@ -74,19 +74,19 @@ Public Class Register
 
     Public Property EmployeeCode() As String
         Get
-            Return mEmployeeName
+            Return mEmployeeCode
         End Get
         Set(ByVal value As String)
-            mEmployeeName = value
+            mEmployeeCode = value
         End Set
     End Property
 
     Public Property EmployeeName() As String
         Get
-            Return mEmployeeCode
+            Return mEmployeeName
         End Get
         Set(ByVal value As String)
-            mEmployeeCode = value
+            mEmployeeName = value
         End Set
     End Property
 
