@@ -7,8 +7,8 @@ Public Class ShiftGroup
 
 #Region "Attributes"
     Private mShiftGroupId As Integer
-    Private mShiftFName As String
-    Private mShiftSName As String
+    Private mShiftGroupFName As String
+    Private mShiftGroupSName As String
     Private mShiftList As ArrayList
 #End Region
 
@@ -24,18 +24,18 @@ Public Class ShiftGroup
 
     Public Property ShiftGroupFName() As String
         Get
-            Return mShiftFName
+            Return mShiftGroupFName
         End Get
         Set(ByVal value As String)
-            mShiftFName = value
+            mShiftGroupFName = value
         End Set
     End Property
     Public Property ShiftGroupSName() As String
         Get
-            Return mShiftSName
+            Return mShiftGroupSName
         End Get
         Set(ByVal value As String)
-            mShiftSName = value
+            mShiftGroupSName = value
         End Set
     End Property
     Public Property ShiftList() As ArrayList
