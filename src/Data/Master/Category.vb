@@ -15,8 +15,8 @@ Namespace Data.Master
         Dim mEarlyGoingGraceTime As String
         Dim mMarkWOandHAsAbsent As String
         Dim mMarkWOandHAsBothDayAbsent As String
-        Dim mMarkHalfDayLate As String
-        Dim mMarkEarlyHalfDayGoing As String
+        Dim mMarkHalfDayLateMins As String
+        Dim mMarkHalfDayEarlyGoingMins As String
         Dim mChkMarkHalfDayLate As String
         Dim mChkMarkEarlyGoing As String
         Dim mMarkWOandHAsPreDayAbsent As String
@@ -191,18 +191,18 @@ Namespace Data.Master
         ''' </summary>
         Public Property MarkHalfDayLateMins() As String
             Get
-                Return mMarkHalfDayLate
+                Return mMarkHalfDayLateMins
             End Get
             Set(ByVal Value As String)
-                mMarkHalfDayLate = Value
+                mMarkHalfDayLateMins = Value
             End Set
         End Property
         Public Property MarkHalfDayEarlyGoingMins() As String
             Get
-                Return mMarkEarlyHalfDayGoing
+                Return mMarkHalfDayEarlyGoingMins
             End Get
             Set(ByVal Value As String)
-                mMarkEarlyHalfDayGoing = Value
+                mMarkHalfDayEarlyGoingMins = Value
             End Set
         End Property
 
