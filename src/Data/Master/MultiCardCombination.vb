@@ -24,11 +24,7 @@ Public Class MultiCardCombination
         End Set
     End Property
 
-    ''' <summary>
-    ''' The backing field is a String while the property is Integer. The setter stores the number's
-    ''' text and the getter converts it back, so a value set here reads back unchanged.
-    ''' </summary>
-    Private mControllerId As String
+    Private mControllerId As Integer
     Public Property ControllerId() As Integer
         Get
             Return mControllerId
