@@ -37,11 +37,7 @@ Public Class MailDetails
         End Set
     End Property
 
-    ''' <summary>
-    ''' The backing field is an Integer. VB converts True to -1 and False to 0 on set, and turns any
-    ''' nonzero value back into True on get.
-    ''' </summary>
-    Private mEnableSSL As Integer
+    Private mEnableSSL As Boolean
     Public Property EnableSSL() As Boolean
         Get
             Return mEnableSSL
