@@ -1,4 +1,3 @@
-Imports eBioServerLibrary.Utility
 Namespace Data.Master
     ''' <summary>
     ''' Employee record held for the server and its devices. Every value is a string, ids and dates

@@ -1,4 +1,3 @@
-Imports eBioServerLibrary.Utility
 Namespace Data.Master
     ''' <summary>
     ''' Allowed leave of one type for one employee in one year, all as strings.

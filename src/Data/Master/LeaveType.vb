@@ -1,4 +1,3 @@
-Imports eBioServerLibrary.Utility
 
 Namespace Data.Master
     ''' <summary>

@@ -1,4 +1,3 @@
-Imports eBioServerLibrary.Utility
 Namespace Data.Master
     ''' <summary>
     ''' One device log entry: the device, the time, the direction text and a device short name.

@@ -1,4 +1,3 @@
-Imports eBioServerLibrary.Utility
 Namespace Data.Master
     ''' <summary>
     ''' Member record, a parallel of Employee with Member-named code, id, RFID and password

@@ -1,4 +1,3 @@
-Imports eBioServerLibrary.Utility
 Namespace Data.Master
     ''' <summary>
     ''' A named pay component. SortOrder is a string, so a text sort puts "10" before "2".

@@ -1,4 +1,3 @@
-Imports eBioServerLibrary.Utility
 Namespace Data.Master
     ''' <summary>
     ''' One pay period from FromDate to ToDate, with its PayDate; all as text.

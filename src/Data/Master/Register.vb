@@ -1,5 +1,3 @@
-Imports eBioServerLibrary.DBConnectionDAL
-Imports eBioServerLibrary.Data.Miscellaneous
 Namespace Data.Master
 ''' <summary>
 ''' One employee's attendance row: an id, two text identity fields, and 31 day values d1 to d31.

@@ -1,4 +1,3 @@
-Imports eBioServerLibrary.DBConnectionDAL
 Imports eBioServerLibrary.Data.Master
 Namespace Data.Master
 ''' <summary>

@@ -1,5 +1,4 @@
 Imports eBioServerLibrary.Data.Master
-Imports eBioServerLibrary.DBConnectionDAL
 Namespace Data.Master
     ''' <summary>
     ''' Plain holder for a shift rotation: its identity, the date range it spans, its weekly-off

@@ -1,4 +1,3 @@
-Imports eBioServerLibrary.Utility
 Namespace Data.Master
     ''' <summary>
     ''' Schedule row for one employee: a value for each of Day1 to Day31, plus ShiftDate. The days

@@ -1,4 +1,3 @@
-Imports eBioServerLibrary.Utility
 Namespace Data.Master
     Public Class VisitorCard
         Public Id As String = "0"

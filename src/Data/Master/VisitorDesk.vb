@@ -1,4 +1,3 @@
-Imports eBioServerLibrary.Utility
 Namespace Data.Master
     ''' <summary>
     ''' A visitor desk login at one location; Id starts as "0".

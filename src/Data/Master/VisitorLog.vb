@@ -1,4 +1,3 @@
-Imports eBioServerLibrary.Utility
 Namespace Data.Master
     ''' <summary>
     ''' One visitor's visit through a desk. Id starts as "0"; InDate and OutDate are plain strings

@@ -1,4 +1,3 @@
-Imports eBioServerLibrary.Utility
 Namespace Data.Master
     ''' <summary>
     ''' Webhook settings kept entirely as strings, including the enabled flag, the encryption flag
