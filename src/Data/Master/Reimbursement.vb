@@ -1,4 +1,3 @@
-Imports eBioServerLibrary.Data.Master
 Namespace Data.Master
 ''' <summary>
 ''' One expense claim for an employee. The date and amount are stored as strings, and the class does

@@ -1,4 +1,3 @@
-Imports eBioServerLibrary.Data.Master
 Namespace Data.Master
 ''' <summary>
 ''' Plain holder for one shift definition. Every property is a direct get/set over its field.

@@ -1,4 +1,3 @@
-Imports eBioServerLibrary.Data.Master
 Namespace Data.Master
     ''' <summary>
     ''' Plain holder for a shift rotation: its identity, the date range it spans, its weekly-off
