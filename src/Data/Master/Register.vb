@@ -1,5 +1,3 @@
-Imports eBioServerLibrary.DBConnectionDAL
-Imports eBioServerLibrary.Data.Miscellaneous
 Namespace Data.Master
 ''' <summary>
 ''' One employee's attendance row: an id, two text identity fields, and 31 day values d1 to d31.
@@ -9,8 +7,8 @@ Public Class Register
 
 #Region "Attributes"
     Private mEmployeeId As Integer
-    Private mEmployeeName As String
     Private mEmployeeCode As String
+    Private mEmployeeName As String
     ''' <summary>
     ''' Day slots start as Nothing. In a month shorter than 31 days, the slots past its last day
     ''' stay Nothing unless a caller sets them, so readers must handle Nothing.
@@ -74,19 +72,19 @@ Public Class Register
 
     Public Property EmployeeCode() As String
         Get
-            Return mEmployeeName
+            Return mEmployeeCode
         End Get
         Set(ByVal value As String)
-            mEmployeeName = value
+            mEmployeeCode = value
         End Set
     End Property
 
     Public Property EmployeeName() As String
         Get
-            Return mEmployeeCode
+            Return mEmployeeName
         End Get
         Set(ByVal value As String)
-            mEmployeeCode = value
+            mEmployeeName = value
         End Set
     End Property
 
