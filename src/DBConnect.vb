@@ -1,5 +1,3 @@
-Imports System.Web
-
 Public Class DBConnect
     Public objOLEConnection As System.Data.OleDb.OleDbConnection
     Public objODBCConnection As System.Data.Odbc.OdbcConnection
@@ -9,7 +7,6 @@ Public Class DBConnect
     ''' objOLEConnection.
     ''' </summary>
     Public DBType As String = "MSSQL"
-    Private hh As IHttpHandler
 
     Public Sub New()
 
@@ -51,7 +48,6 @@ Public Class DBConnect
             DBDatabase = sr.ReadLine()
             DBPort = sr.ReadLine()
             DBUser = sr.ReadLine()
-            Dim objEncryption As New Utilities.Encryption64
             DBPassword = Utilities.Encryption64.Decrypt(sr.ReadLine(), "<encryption-key>")
             sr.Close()
         End Using
@@ -164,12 +160,7 @@ Public Class DBConnect
     ''' </summary>
     Private Function RefineQuery(ByVal SQLString As String) As String
 
-        Dim NewSQLString As String
-
-        NewSQLString = SQLString
-
-
-        Return NewSQLString
+        Return SQLString
 
     End Function
 
