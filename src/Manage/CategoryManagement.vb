@@ -2,7 +2,6 @@ Imports System
 Imports System.Data
 Imports System.Data.OleDb
 Imports eBioServerLibrary.Data
-Imports eBioServerLibrary.Data.Transactions
 Imports eBioServerLibrary.Data.Master
 Imports eBioServerLibrary.Data.Common
 Imports eBioServerLibrary.Manage

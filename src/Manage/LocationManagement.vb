@@ -1,6 +1,5 @@
 Imports eBioServerLibrary.Utilities
 Imports eBioServerLibrary.Data.Common
-Imports eBioServerLibrary.Data.General
 Imports eBioServerLibrary.Data.Master
 Imports System.Data.OleDb
 
