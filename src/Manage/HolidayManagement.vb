@@ -93,9 +93,9 @@ Namespace Manage
 
                         If objDBConnection.DBType.Contains("MYSQL") Then
                             objSQLCommand.CommandText = "Insert into Holidays(Date,Name,LocationId)   values(?,?,?) "
-                            objSQLCommand.Parameters.AddWithValue("?", CStr(objHoliday.HolidayDate))
-                            objSQLCommand.Parameters.AddWithValue("?", CStr(objHoliday.Name))
-                            objSQLCommand.Parameters.AddWithValue("?", CStr(objHoliday.LocationId))
+                            objSQLCommand.Parameters.AddWithValue("?", objHoliday.HolidayDate)
+                            objSQLCommand.Parameters.AddWithValue("?", objHoliday.Name)
+                            objSQLCommand.Parameters.AddWithValue("?", objHoliday.LocationId)
 
                             Call objDBConnection.MyExecuteNonQuery(objSQLCommand)
                             objSQLCommand.Parameters.Clear()
@@ -104,9 +104,9 @@ Namespace Manage
                             objHoliday.Id = objDBConnection.MyExecuteScalar(objSQLCommand)
                         Else
                             objSQLCommand.CommandText = "Insert into Holidays(Date,Name,LocationId)  output INSERTED.Id values(?,?,?)  "
-                            objSQLCommand.Parameters.AddWithValue("?", CStr(objHoliday.HolidayDate))
-                            objSQLCommand.Parameters.AddWithValue("?", CStr(objHoliday.Name))
-                            objSQLCommand.Parameters.AddWithValue("?", CStr(objHoliday.LocationId))
+                            objSQLCommand.Parameters.AddWithValue("?", objHoliday.HolidayDate)
+                            objSQLCommand.Parameters.AddWithValue("?", objHoliday.Name)
+                            objSQLCommand.Parameters.AddWithValue("?", objHoliday.LocationId)
                             objHoliday.Id = objDBConnection.MyExecuteScalar(objSQLCommand)
                         End If
                     Catch onErr As Exception
@@ -140,10 +140,10 @@ Namespace Manage
                     ",Name=?" & _
                     " where (Id = ?)"
                 objdbCommand = New OleDbCommand(strSql)
-                objdbCommand.Parameters.AddWithValue("?", CStr(objHoliday.HolidayDate))
-                objdbCommand.Parameters.AddWithValue("?", CStr(objHoliday.LocationId))
-                objdbCommand.Parameters.AddWithValue("?", CStr(objHoliday.Name))
-                objdbCommand.Parameters.AddWithValue("?", CStr(objHoliday.Id))
+                objdbCommand.Parameters.AddWithValue("?", objHoliday.HolidayDate)
+                objdbCommand.Parameters.AddWithValue("?", objHoliday.LocationId)
+                objdbCommand.Parameters.AddWithValue("?", objHoliday.Name)
+                objdbCommand.Parameters.AddWithValue("?", objHoliday.Id)
                 Call objDBConnection.MyExecuteNonQuery(objdbCommand)
             Catch onErr As Exception
                 objErrorObj.Message = onErr.Message
@@ -177,9 +177,9 @@ Namespace Manage
             Try
                 'check holiday already exists or not
                 Dim objdbCommand As New OleDbCommand("Select Id From Holidays Where Id <> ? and LocationId =? and Date=  ? ")
-                objdbCommand.Parameters.AddWithValue("?", CStr(objHoliday.Id))
-                objdbCommand.Parameters.AddWithValue("?", CStr(objHoliday.LocationId))
-                objdbCommand.Parameters.AddWithValue("?", CStr(objHoliday.HolidayDate))
+                objdbCommand.Parameters.AddWithValue("?", objHoliday.Id)
+                objdbCommand.Parameters.AddWithValue("?", objHoliday.LocationId)
+                objdbCommand.Parameters.AddWithValue("?", objHoliday.HolidayDate)
                 Dim objdataTable As New DataTable
                 Call objDBConnection.MyTableFill(objdbCommand, objdataTable)
                 If objdataTable.Rows.Count > 0 Then

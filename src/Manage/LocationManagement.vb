@@ -51,7 +51,7 @@ Namespace Manage
             Cmd.CommandText = Sql
             Cmd.Parameters.Clear()
             For Each Value As Object In Values
-                Cmd.Parameters.AddWithValue("?", If(Value, CObj(String.Empty)))
+                Cmd.Parameters.AddWithValue("?", If(Value, String.Empty))
             Next
         End Sub
 
