@@ -593,7 +593,6 @@ Namespace Manage
             Dim objdb As New eBioServerLibrary.DBConnect
             Dim cmd As New OleDb.OleDbCommand
 
-            Dim dt As New DataTable
             cmd.CommandText = "Update DeviceLogs set WebhookSyncStatus='0'  where LogDate >= '" & Replace(WebhookSyncDate, "'", "''") & "'"
             Try
                 objdb.MyExecuteNonQuery(cmd)

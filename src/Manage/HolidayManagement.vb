@@ -133,7 +133,7 @@ Namespace Manage
                     objDBConnection.UnloadDB()
                     Exit Sub
                 End If
-                Dim objdbCommand As New OleDbCommand
+                Dim objdbCommand As OleDbCommand
                 Dim strSql As String = "Update Holidays set " & _
                     "   Date=?" & _
                     ",LocationId=?" & _

@@ -68,7 +68,7 @@ Public Class ShiftManagement
 			If objErrorObj.Message <> "" Then objDBConnect.UnloadDB() : Exit Sub
 			If ForValidation = True Then objDBConnect.UnloadDB() : Exit Sub
 
-			Dim objOleDbCommand = New OleDbCommand
+			Dim objOleDbCommand As OleDbCommand
 			Dim objDataTable = New DataTable
 			' Decides between insert and update by checking whether a row for this employee and
 			' month already exists.

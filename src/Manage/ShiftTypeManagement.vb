@@ -152,7 +152,6 @@ Public Class ShiftTypeManagement
                 Exit Sub
             End If
             Dim objCommand As OleDbCommand
-            objCommand = New OleDbCommand()
             Dim qry As String
 
             qry = "Update ShiftTypes set " _
