@@ -45,10 +45,10 @@ Public Class ShiftTypeManagement
 
             MyCommand.CommandText = MyCommand.CommandText + " order by ShiftTypes.Code "
 
-            Dim dsGelAllLeaveTypes As New DataSet()
-            DB.MyFill(MyCommand, dsGelAllLeaveTypes)
+            Dim dsShiftTypes As New DataSet()
+            DB.MyFill(MyCommand, dsShiftTypes)
             'Assign DataSet to the MastersDataView object
-            objdataview = dsGelAllLeaveTypes.Tables(0).DefaultView
+            objdataview = dsShiftTypes.Tables(0).DefaultView
         Catch ex As Exception
             objError.Message = ex.Message
             Return False
@@ -218,7 +218,7 @@ Public Class ShiftTypeManagement
 
         Dim st As DateTime
         Dim et As DateTime
-        Dim dt As Integer
+        Dim Minutes As Integer
 
         Try
             ' The fixed date is prepended so only the time of day is compared. For example,
@@ -252,12 +252,12 @@ Public Class ShiftTypeManagement
         Try
             ' CInt rounds decimal text instead of failing, so "90.5" passes as 90. Durations have
             ' an upper bound of 1440 but no lower bound.
-            dt = CInt(objShiftType.FullDayDuration)
+            Minutes = CInt(objShiftType.FullDayDuration)
         Catch ex As Exception
             Return "Please enter valid Duration."
         End Try
 
-        If (dt > 1440) Then
+        If (Minutes > 1440) Then
             Return "Please enter valid Duration."
         End If
 
@@ -288,12 +288,12 @@ Public Class ShiftTypeManagement
             End If
 
             Try
-                dt = CInt(objShiftType.PartialDayDuration)
+                Minutes = CInt(objShiftType.PartialDayDuration)
             Catch ex As Exception
                 Return "Please enter valid Partial Day Duration."
             End Try
 
-            If (dt > 1440) Then
+            If (Minutes > 1440) Then
                 Return "Please enter valid Partial Day Duration."
             End If
         Else
@@ -303,22 +303,22 @@ Public Class ShiftTypeManagement
         End If
 
         Try
-            dt = CInt(objShiftType.PunchBeginBefore)
+            Minutes = CInt(objShiftType.PunchBeginBefore)
         Catch ex As Exception
             Return "Please enter valid Punch Begin Before."
         End Try
 
-        If dt > 1440 Or dt < 0 Then
+        If Minutes > 1440 Or Minutes < 0 Then
             Return "Please enter valid Punch Begin Before."
         End If
 
         Try
-            dt = CInt(objShiftType.PunchEndAfter)
+            Minutes = CInt(objShiftType.PunchEndAfter)
         Catch ex As Exception
             Return "Please enter valid Punch End After."
         End Try
 
-        If dt > 1440 Or dt < 0 Then
+        If Minutes > 1440 Or Minutes < 0 Then
             Return "Please enter valid Punch End After."
         End If
 
