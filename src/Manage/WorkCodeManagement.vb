@@ -167,12 +167,11 @@ Public Class WorkCodeManagement
                 Dim Tablemonth As Integer
                 Dim tableyear As Integer
                 Dim tableSurfix As String
-                SourceTableName = vw_DevicelogsWorkcodeWise
 
                 DeviceLogs = New DataTable
-                Tablemonth = Convert.ToDateTime(CurrentDate).Month
+                Tablemonth = CurrentDate.Month
 
-                tableyear = Convert.ToDateTime(CurrentDate).Year
+                tableyear = CurrentDate.Year
                 tableSurfix = Tablemonth & "_" & tableyear
                 tableSurfix = "DeviceLogs_" & tableSurfix
                 SourceTableName = vw_DevicelogsWorkcodeWise.Replace("DeviceLogs", tableSurfix)
@@ -222,9 +221,7 @@ Public Class WorkCodeManagement
 
 
     Public Shared Function GetDuplicateLogDetail(ByVal LogDate As String, ByVal dt_Logs As DataTable, ByVal UserId As String) As DataRow
-        Dim dr As DataRow
-        dr = dt_Logs.Rows.Find(New Object() {UserId, LogDate})
-        Return dr
+        Return dt_Logs.Rows.Find(New Object() {UserId, LogDate})
     End Function
 
 
@@ -261,13 +258,12 @@ Public Class WorkCodeManagement
                 Dim Tablemonth As Integer
                 Dim tableyear As Integer
                 Dim tableSurfix As String
-                SourceTableName = vw_DevicelogsWorkcodeWise
 
                 Dim DeviceLogs As DataTable
                 DeviceLogs = New DataTable
-                Tablemonth = Convert.ToDateTime(CurrentDate).Month
+                Tablemonth = CurrentDate.Month
 
-                tableyear = Convert.ToDateTime(CurrentDate).Year
+                tableyear = CurrentDate.Year
                 tableSurfix = Tablemonth & "_" & tableyear
                 tableSurfix = "DeviceLogs_" & tableSurfix
                 SourceTableName = vw_DevicelogsWorkcodeWise.Replace("DeviceLogs", tableSurfix)
