@@ -232,17 +232,17 @@ Public Class WorkCodeManagement
             Dim cmd As New OleDbCommand
             cmd.CommandText = "select distinct WorkCode from  ( " & vw_DevicelogsWorkcodeWise & " )  a  where " & FilterExperession
             drWorkCode = MyExecuteReader(cmd)
-            Dim IsZeroFound As Boolean = True
+            Dim IsZeroPending As Boolean = True
             While drWorkCode.Read()
 
-                If (IsDBNull(drWorkCode.Item("WorkCode")) And IsZeroFound = True) Then
+                If (IsDBNull(drWorkCode.Item("WorkCode")) And IsZeroPending = True) Then
                     WorkCodeList.Add(0)
-                    IsZeroFound = False
+                    IsZeroPending = False
                 Else
                     If IsDBNull(drWorkCode.Item("WorkCode")) OrElse CInt(drWorkCode.Item("WorkCode")) = 0 Then
-                        If IsZeroFound = True Then
+                        If IsZeroPending = True Then
                             WorkCodeList.Add(0)
-                            IsZeroFound = False
+                            IsZeroPending = False
                         End If
                     Else
                         WorkCodeList.Add(drWorkCode.Item("WorkCode"))
@@ -273,24 +273,24 @@ Public Class WorkCodeManagement
                 Try
                     drWorkCode = MyExecuteReader(cmd)
 
-                    IsZeroFound = True
+                    IsZeroPending = True
                     While drWorkCode.Read()
 
 
-                        If (IsDBNull(drWorkCode.Item("WorkCode")) And IsZeroFound = True) Then
+                        If (IsDBNull(drWorkCode.Item("WorkCode")) And IsZeroPending = True) Then
                             If (Not WorkCodeList.Contains(0)) Then
                                 WorkCodeList.Add(0)
                             End If
 
-                            IsZeroFound = False
+                            IsZeroPending = False
                         Else
                             If IsDBNull(drWorkCode.Item("WorkCode")) OrElse CInt(drWorkCode.Item("WorkCode")) = 0 Then
-                                If IsZeroFound = True Then
+                                If IsZeroPending = True Then
                                     If (Not WorkCodeList.Contains(drWorkCode.Item("WorkCode"))) Then
                                         WorkCodeList.Add(0)
                                     End If
 
-                                    IsZeroFound = False
+                                    IsZeroPending = False
                                 End If
                             Else
                                 If (Not WorkCodeList.Contains(drWorkCode.Item("WorkCode"))) Then
