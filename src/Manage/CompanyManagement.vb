@@ -863,24 +863,24 @@ Namespace Manage
                         ' then stops with the version still at 2.1, and the step repeats on the
                         ' next call.
                         Dim attLoc As String = dr("AttendanceLocation")
-                        Dim furTable As New DataTable
+                        Dim tblLocation As New DataTable
                         Dim attLocationId As String
-                        furTable = New DataTable
+                        tblLocation = New DataTable
                         ' This is the find-or-create pattern used for every location text below.
                         ' Code is matched exactly. When no row exists, one is inserted, and then
                         ' the select runs again to read the Id the database generated.
                         cmd.CommandText = "select Id from Locations where Code='" & Replace(attLoc, "'", "''") & "'"
 
-                        objdb.MyTableFill(cmd, furTable)
+                        objdb.MyTableFill(cmd, tblLocation)
 
-                        If furTable.Rows.Count = 0 Then
+                        If tblLocation.Rows.Count = 0 Then
                             cmd.CommandText = "insert into Locations (Code) values ('" & Replace(attLoc, "'", "''") & "')"
                             objdb.MyExecuteNonQuery(cmd)
-                            furTable = New DataTable
+                            tblLocation = New DataTable
                             cmd.CommandText = "select Id from Locations where Code='" & Replace(attLoc, "'", "''") & "'"
-                            objdb.MyTableFill(cmd, furTable)
+                            objdb.MyTableFill(cmd, tblLocation)
                         End If
-                        attLocationId = furTable.Rows(0).Item("Id")
+                        attLocationId = tblLocation.Rows(0).Item("Id")
                         cmd.CommandText = "Update Employees set AttendanceLocationId='" & attLocationId & "' where EmployeeId='" & EmployeeCode & "'"
                         objdb.MyExecuteNonQuery(cmd)
 
@@ -889,20 +889,20 @@ Namespace Manage
                         ' holds for the ReportingTo codes and the users' Locations below.
                         For Each str As String In LocationStr
                             If str.Trim <> "" Then
-                                furTable = New DataTable
+                                tblLocation = New DataTable
                                 cmd.CommandText = "select Id from Locations where Code='" & Replace(str.Trim, "'", "''") & "'"
 
-                                objdb.MyTableFill(cmd, furTable)
+                                objdb.MyTableFill(cmd, tblLocation)
 
-                                If furTable.Rows.Count = 0 Then
+                                If tblLocation.Rows.Count = 0 Then
                                     cmd.CommandText = "insert into Locations (Code) values ('" & Replace(str.Trim, "'", "''") & "')"
                                     objdb.MyExecuteNonQuery(cmd)
-                                    furTable = New DataTable
+                                    tblLocation = New DataTable
                                     cmd.CommandText = "select Id from Locations where Code='" & Replace(str.Trim, "'", "''") & "'"
-                                    objdb.MyTableFill(cmd, furTable)
+                                    objdb.MyTableFill(cmd, tblLocation)
                                 End If
 
-                                attLocationId = furTable.Rows(0).Item("Id")
+                                attLocationId = tblLocation.Rows(0).Item("Id")
 
                                 Dim tbl As New DataTable
                                 ' The composite primary key on LocationEmployees would reject a
@@ -964,20 +964,20 @@ Namespace Manage
                         Dim DeviceLoc As String = dr("Location")
                         Dim DeviceId As String = dr("DeviceId")
 
-                        Dim furTable As New DataTable
+                        Dim tblLocation As New DataTable
                         Dim locationId As String
                         cmd.CommandText = "select Id from Locations where Code='" & Replace(DeviceLoc, "'", "''") & "'"
 
-                        objdb.MyTableFill(cmd, furTable)
+                        objdb.MyTableFill(cmd, tblLocation)
 
-                        If furTable.Rows.Count = 0 Then
+                        If tblLocation.Rows.Count = 0 Then
                             cmd.CommandText = "insert into Locations (Code) values ('" & Replace(DeviceLoc, "'", "''") & "')"
                             objdb.MyExecuteNonQuery(cmd)
-                            furTable = New DataTable
+                            tblLocation = New DataTable
                             cmd.CommandText = "select Id from Locations where Code='" & Replace(DeviceLoc, "'", "''") & "'"
-                            objdb.MyTableFill(cmd, furTable)
+                            objdb.MyTableFill(cmd, tblLocation)
                         End If
-                        locationId = furTable.Rows(0).Item("Id")
+                        locationId = tblLocation.Rows(0).Item("Id")
 
                         cmd.CommandText = "Update Devices set LocationId='" & locationId & "' where DeviceId='" & DeviceId & "'"
                         objdb.MyExecuteNonQuery(cmd)
@@ -993,20 +993,20 @@ Namespace Manage
                         ' A blank Location is skipped, which leaves LocationId NULL for now. The
                         ' update after the loops turns it into 0.
                         If DeviceLoc.Trim <> "" Then
-                            Dim furTable As New DataTable
+                            Dim tblLocation As New DataTable
                             Dim locationId As String
                             cmd.CommandText = "select Id from Locations where Code='" & Replace(DeviceLoc, "'", "''") & "'"
 
-                            objdb.MyTableFill(cmd, furTable)
+                            objdb.MyTableFill(cmd, tblLocation)
 
-                            If furTable.Rows.Count = 0 Then
+                            If tblLocation.Rows.Count = 0 Then
                                 cmd.CommandText = "insert into Locations (Code) values ('" & Replace(DeviceLoc, "'", "''") & "')"
                                 objdb.MyExecuteNonQuery(cmd)
-                                furTable = New DataTable
+                                tblLocation = New DataTable
                                 cmd.CommandText = "select Id from Locations where Code='" & Replace(DeviceLoc, "'", "''") & "'"
-                                objdb.MyTableFill(cmd, furTable)
+                                objdb.MyTableFill(cmd, tblLocation)
                             End If
-                            locationId = furTable.Rows(0).Item("Id")
+                            locationId = tblLocation.Rows(0).Item("Id")
 
                             cmd.CommandText = "Update Holidays set LocationId='" & locationId & "' where Id='" & DeviceId & "'"
                             objdb.MyExecuteNonQuery(cmd)
@@ -1022,20 +1022,20 @@ Namespace Manage
                         If DeviceLoc.Trim <> "" Then
 
 
-                            Dim furTable As New DataTable
+                            Dim tblLocation As New DataTable
                             Dim locationId As String
                             cmd.CommandText = "select Id from Locations where Code='" & Replace(DeviceLoc, "'", "''") & "'"
 
-                            objdb.MyTableFill(cmd, furTable)
+                            objdb.MyTableFill(cmd, tblLocation)
 
-                            If furTable.Rows.Count = 0 Then
+                            If tblLocation.Rows.Count = 0 Then
                                 cmd.CommandText = "insert into Locations (Code) values ('" & Replace(DeviceLoc, "'", "''") & "')"
                                 objdb.MyExecuteNonQuery(cmd)
-                                furTable = New DataTable
+                                tblLocation = New DataTable
                                 cmd.CommandText = "select Id from Locations where Code='" & Replace(DeviceLoc, "'", "''") & "'"
-                                objdb.MyTableFill(cmd, furTable)
+                                objdb.MyTableFill(cmd, tblLocation)
                             End If
-                            locationId = furTable.Rows(0).Item("Id")
+                            locationId = tblLocation.Rows(0).Item("Id")
 
                             cmd.CommandText = "Update ShiftTypes set LocationId='" & locationId & "' where Id='" & DeviceId & "'"
                             objdb.MyExecuteNonQuery(cmd)
@@ -1053,20 +1053,20 @@ Namespace Manage
 
                         For Each str As String In UserLocationStr
                             If str.Trim <> "" Then
-                                Dim furTable As New DataTable
+                                Dim tblLocation As New DataTable
                                 Dim locationId As String
                                 cmd.CommandText = "select Id from Locations where Code='" & Replace(str.Trim, "'", "''") & "'"
 
-                                objdb.MyTableFill(cmd, furTable)
+                                objdb.MyTableFill(cmd, tblLocation)
 
-                                If furTable.Rows.Count = 0 Then
+                                If tblLocation.Rows.Count = 0 Then
                                     cmd.CommandText = "insert into Locations (Code) values ('" & Replace(str.Trim, "'", "''") & "')"
                                     objdb.MyExecuteNonQuery(cmd)
-                                    furTable = New DataTable
+                                    tblLocation = New DataTable
                                     cmd.CommandText = "select Id from Locations where Code='" & Replace(str.Trim, "'", "''") & "'"
-                                    objdb.MyTableFill(cmd, furTable)
+                                    objdb.MyTableFill(cmd, tblLocation)
                                 End If
-                                locationId = furTable.Rows(0).Item("Id")
+                                locationId = tblLocation.Rows(0).Item("Id")
 
                                 Dim tbl As New DataTable
                                 cmd.CommandText = "select 1 from UserLocations where LocationId='" & locationId & "' and UserId='" & UserId & "'"
@@ -1809,9 +1809,9 @@ Namespace Manage
                         ' are already encrypted. Only the version write after it keeps it to a
                         ' single run.
                         cmd.CommandText = "select EmployeeBioId  FROM EmployeesBio  where BioName='AI' "
-                        Dim dtFur As New DataTable
-                        objdb.MyTableFill(cmd, dtFur)
-                        For Each dr As DataRow In dtFur.Rows
+                        Dim dtBioIds As New DataTable
+                        objdb.MyTableFill(cmd, dtBioIds)
+                        For Each dr As DataRow In dtBioIds.Rows
                             Dim EmpBioId As String = dr("EmployeeBioId")
                             Dim dtBio As New DataTable
                             cmd.CommandText = "select Bio  FROM EmployeesBio  where EmployeeBioId='" & EmpBioId & "' "
