@@ -215,8 +215,8 @@ Namespace Manage
         ''' string means the company settings can be saved. Logo is not checked.
         ''' </summary>
         Public Shared Function ValidateCompany(ByVal ObjCompany As eBioServerLibrary.Data.Master.Company) As String
-            Dim Err As Integer
-            Dim Err1 As Integer
+            Dim Minutes As Integer
+            Dim Seconds As Integer
             If Trim(ObjCompany.Name) = "" Then
                 ValidateCompany = "Please enter Company Name."
             ElseIf Len(ObjCompany.Name) > 50 Then
@@ -249,14 +249,14 @@ Namespace Manage
                         ValidateCompany = "Please enter valid Work Begin Time."
                     Else
                         Try
-                            Err = CInt(ObjCompany.PunchBeginBefore)
+                            Minutes = CInt(ObjCompany.PunchBeginBefore)
                         Catch ex As Exception
                             ValidateCompany = "Please enter valid Punch Begin Before."
                             Exit Function
                         End Try
                         ' The accepted range is 0 to 1440 inclusive. CInt rounds fractions, so
                         ' "90.6" is checked as 91, but the text "90.6" is what gets stored.
-                        If Err > 1440 Or Err < 0 Then
+                        If Minutes > 1440 Or Minutes < 0 Then
                             ValidateCompany = "Please enter valid Punch Begin Before."
                         Else
                             Try
@@ -272,27 +272,27 @@ Namespace Manage
                                 ValidateCompany = "Please enter valid Work End Time."
                             Else
                                 Try
-                                    Err = CInt(ObjCompany.PunchEndAfter)
+                                    Minutes = CInt(ObjCompany.PunchEndAfter)
                                 Catch ex As Exception
                                     ValidateCompany = "Please enter valid Punch End After."
                                     Exit Function
                                 End Try
-                                If Err > 1440 Or Err < 0 Then
+                                If Minutes > 1440 Or Minutes < 0 Then
                                     ValidateCompany = "Please enter valid Punch End After."
                                 Else
                                     Try
-                                        Err = CInt(ObjCompany.FullDayDuration)
+                                        Minutes = CInt(ObjCompany.FullDayDuration)
                                     Catch ex As Exception
                                         ValidateCompany = "Please enter valid FullDay Duration."
                                         Exit Function
                                     End Try
                                     ' FullDayDuration uses the same 0 to 1440 bounds as the punch
                                     ' windows.
-                                    If Err > 1440 Or Err < 0 Then
+                                    If Minutes > 1440 Or Minutes < 0 Then
                                         ValidateCompany = "Please enter valid FullDay Duration."
                                     Else
                                         Try
-                                            Err1 = CInt(ObjCompany.DuplicatePunchSeconds)
+                                            Seconds = CInt(ObjCompany.DuplicatePunchSeconds)
                                         Catch ex As Exception
                                             ValidateCompany = "Please enter valid Min Punch Difference."
                                             Exit Function
@@ -300,7 +300,7 @@ Namespace Manage
                                         ' There is only a lower bound here. A value above
                                         ' 2147483647 overflows CInt in the Try above and is
                                         ' reported with the same message.
-                                        If Err1 < 0 Then
+                                        If Seconds < 0 Then
                                             ValidateCompany = "Please enter valid Min Punch Difference."
                                         Else
                                             ValidateCompany = ""
