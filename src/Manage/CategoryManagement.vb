@@ -2,7 +2,6 @@ Imports System
 Imports System.Data
 Imports System.Data.OleDb
 Imports eBioServerLibrary.Data
-Imports eBioServerLibrary.Data.Transactions
 Imports eBioServerLibrary.Data.Master
 Imports eBioServerLibrary.Data.Common
 Imports eBioServerLibrary.Manage
@@ -38,56 +37,56 @@ Public Class CategoryManagement
 
             ' OleDb binds "?" placeholders by position, not by name. The AddWithValue calls below
             ' must follow this column list exactly, and the "@" names are only labels.
-            Dim cmdSelect As New OleDbCommand("Insert into Categories (CategoryFName,CategorySName,OTFormula,MinOT,MaxOT,GraceTime,EarlyGoingGraceTime,ConsiderFirstLastPunch,ConsiderEarlyPunch,ConsiderLatePunch,SundayWeeklyOff,SaturdayWeeklyOff,WhichSaturday,CalculateHalfDay,HalfDayMins,CalculateAbsentDay,AbsentDayMins,PCalculateHalfDay,PHalfDayMins,PCalculateAbsentDay,PAbsentDayMins,DeductBreakHours,TransferHPintoCompOff,TransferWOPintoCompOff,ForMissedPunch,WeeklyOff1,WeeklyOff2,MarkWOandHAsAbsent,MarkAsAbsentForLate,ContiousLateDay,AbsentDayType,MarkWOandHAsPreDayAbsent,MarkWOandHAsBothDayAbsent,MarkHalfDayForLate,MarkHalfDayForEarlyGoing,HalfDayLateByMins,HalfDayEarlyGoingMins) values(?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?)")
+            Dim cmdInsert As New OleDbCommand("Insert into Categories (CategoryFName,CategorySName,OTFormula,MinOT,MaxOT,GraceTime,EarlyGoingGraceTime,ConsiderFirstLastPunch,ConsiderEarlyPunch,ConsiderLatePunch,SundayWeeklyOff,SaturdayWeeklyOff,WhichSaturday,CalculateHalfDay,HalfDayMins,CalculateAbsentDay,AbsentDayMins,PCalculateHalfDay,PHalfDayMins,PCalculateAbsentDay,PAbsentDayMins,DeductBreakHours,TransferHPintoCompOff,TransferWOPintoCompOff,ForMissedPunch,WeeklyOff1,WeeklyOff2,MarkWOandHAsAbsent,MarkAsAbsentForLate,ContiousLateDay,AbsentDayType,MarkWOandHAsPreDayAbsent,MarkWOandHAsBothDayAbsent,MarkHalfDayForLate,MarkHalfDayForEarlyGoing,HalfDayLateByMins,HalfDayEarlyGoingMins) values(?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?)")
             ' Names are stored trimmed, matching the trimmed values the duplicate check in
             ' ValidateCategory compares against.
-            cmdSelect.Parameters.AddWithValue("@CategoryFName", Trim(objCategory.CategoryFName))
-            cmdSelect.Parameters.AddWithValue("@CategorySName", Trim(objCategory.CategorySName))
-            cmdSelect.Parameters.AddWithValue("@OTFormula", ToText(objCategory.OvertimeFormula))
-            cmdSelect.Parameters.AddWithValue("@MinOT", ToText(objCategory.MinOT))
-            cmdSelect.Parameters.AddWithValue("@MaxOT", ToText(objCategory.MaxOT))
-            cmdSelect.Parameters.AddWithValue("@GraceTime", ToText(objCategory.GraceTime))
-            cmdSelect.Parameters.AddWithValue("@EarlyGoingGraceTime", ToText(objCategory.EarlyGoingGraceTime))
-            cmdSelect.Parameters.AddWithValue("@ConsiderFirstLastPunch", ToText(objCategory.ConsiderFirstLastPunch))
-            cmdSelect.Parameters.AddWithValue("@ConsiderEarlyPunch", ToText(objCategory.ConsiderEarlyPunch))
-            cmdSelect.Parameters.AddWithValue("@ConsiderLatePunch", ToText(objCategory.ConsiderLatePunch))
-            cmdSelect.Parameters.AddWithValue("@SundayWeeklyOff", ToText(objCategory.SundayWeeklyOff))
-            cmdSelect.Parameters.AddWithValue("@SaturdayWeeklyOff", ToText(objCategory.SaturdayWeeklyOff))
-            cmdSelect.Parameters.AddWithValue("@WhichSaturday", ToText(objCategory.WhichSaturday))
-            cmdSelect.Parameters.AddWithValue("@CalculateHalfDay", ToText(objCategory.CalculateHalfDay))
-            cmdSelect.Parameters.AddWithValue("@HalfDayMins", ToText(objCategory.HalfDayMins))
-            cmdSelect.Parameters.AddWithValue("@CalculateAbsentDay", ToText(objCategory.CalculateAbsentDay))
-            cmdSelect.Parameters.AddWithValue("@AbsentDayMins", ToText(objCategory.AbsentDayMins))
-            cmdSelect.Parameters.AddWithValue("@PCalculateHalfDay", ToText(objCategory.PCalculateHalfDay))
-            cmdSelect.Parameters.AddWithValue("@PHalfDayMins", ToText(objCategory.PHalfDayMins))
-            cmdSelect.Parameters.AddWithValue("@PCalculateAbsentDay", ToText(objCategory.PCalculateAbsentDay))
-            cmdSelect.Parameters.AddWithValue("@PAbsentDayMins", ToText(objCategory.PAbsentDayMins))
-            cmdSelect.Parameters.AddWithValue("@DeductBreakHours", ToText(objCategory.DeductBreakHours))
-            cmdSelect.Parameters.AddWithValue("@TransferHPintoCompOff", ToText(objCategory.TransferHPintoCompOff))
-            cmdSelect.Parameters.AddWithValue("@TransferWOPintoCompOff", ToText(objCategory.TransferWOPintoCompOff))
-            cmdSelect.Parameters.AddWithValue("@ForMissedPunch", ToText(objCategory.ForMissedPunch))
-            cmdSelect.Parameters.AddWithValue("@WeeklyOff1", ToText(objCategory.WeeklyOff1))
-            cmdSelect.Parameters.AddWithValue("@WeeklyOff2", ToText(objCategory.WeeklyOff2))
+            cmdInsert.Parameters.AddWithValue("@CategoryFName", Trim(objCategory.CategoryFName))
+            cmdInsert.Parameters.AddWithValue("@CategorySName", Trim(objCategory.CategorySName))
+            cmdInsert.Parameters.AddWithValue("@OTFormula", ToText(objCategory.OvertimeFormula))
+            cmdInsert.Parameters.AddWithValue("@MinOT", ToText(objCategory.MinOT))
+            cmdInsert.Parameters.AddWithValue("@MaxOT", ToText(objCategory.MaxOT))
+            cmdInsert.Parameters.AddWithValue("@GraceTime", ToText(objCategory.GraceTime))
+            cmdInsert.Parameters.AddWithValue("@EarlyGoingGraceTime", ToText(objCategory.EarlyGoingGraceTime))
+            cmdInsert.Parameters.AddWithValue("@ConsiderFirstLastPunch", ToText(objCategory.ConsiderFirstLastPunch))
+            cmdInsert.Parameters.AddWithValue("@ConsiderEarlyPunch", ToText(objCategory.ConsiderEarlyPunch))
+            cmdInsert.Parameters.AddWithValue("@ConsiderLatePunch", ToText(objCategory.ConsiderLatePunch))
+            cmdInsert.Parameters.AddWithValue("@SundayWeeklyOff", ToText(objCategory.SundayWeeklyOff))
+            cmdInsert.Parameters.AddWithValue("@SaturdayWeeklyOff", ToText(objCategory.SaturdayWeeklyOff))
+            cmdInsert.Parameters.AddWithValue("@WhichSaturday", ToText(objCategory.WhichSaturday))
+            cmdInsert.Parameters.AddWithValue("@CalculateHalfDay", ToText(objCategory.CalculateHalfDay))
+            cmdInsert.Parameters.AddWithValue("@HalfDayMins", ToText(objCategory.HalfDayMins))
+            cmdInsert.Parameters.AddWithValue("@CalculateAbsentDay", ToText(objCategory.CalculateAbsentDay))
+            cmdInsert.Parameters.AddWithValue("@AbsentDayMins", ToText(objCategory.AbsentDayMins))
+            cmdInsert.Parameters.AddWithValue("@PCalculateHalfDay", ToText(objCategory.PCalculateHalfDay))
+            cmdInsert.Parameters.AddWithValue("@PHalfDayMins", ToText(objCategory.PHalfDayMins))
+            cmdInsert.Parameters.AddWithValue("@PCalculateAbsentDay", ToText(objCategory.PCalculateAbsentDay))
+            cmdInsert.Parameters.AddWithValue("@PAbsentDayMins", ToText(objCategory.PAbsentDayMins))
+            cmdInsert.Parameters.AddWithValue("@DeductBreakHours", ToText(objCategory.DeductBreakHours))
+            cmdInsert.Parameters.AddWithValue("@TransferHPintoCompOff", ToText(objCategory.TransferHPintoCompOff))
+            cmdInsert.Parameters.AddWithValue("@TransferWOPintoCompOff", ToText(objCategory.TransferWOPintoCompOff))
+            cmdInsert.Parameters.AddWithValue("@ForMissedPunch", ToText(objCategory.ForMissedPunch))
+            cmdInsert.Parameters.AddWithValue("@WeeklyOff1", ToText(objCategory.WeeklyOff1))
+            cmdInsert.Parameters.AddWithValue("@WeeklyOff2", ToText(objCategory.WeeklyOff2))
             ' These four flags are sent through CInt rather than ToText. For a Boolean, CInt gives
             ' -1 for True and 0 for False, not "True" or "False".
-            cmdSelect.Parameters.AddWithValue("@MarkWOandHAsAbsent", CInt(objCategory.MarkWOandHAsAbsent))
-            cmdSelect.Parameters.AddWithValue("@MarkAsAbsentForLate", CInt(objCategory.MarkAsAbsentForLate))
-            cmdSelect.Parameters.AddWithValue("@ContiousLateDay", CInt(objCategory.ContiousLateDay))
-            cmdSelect.Parameters.AddWithValue("@AbsentDayType", ToText(objCategory.AbsentDayType))
-            cmdSelect.Parameters.AddWithValue("@MarkWOandHAsPreDayAbsent", CInt(objCategory.MarkWOandHAsPreDayAbsent))
-            cmdSelect.Parameters.AddWithValue("@MarkWOandHAsBothDayAbsent", CInt(objCategory.MarkWOandHAsBothDayAbsent))
-            cmdSelect.Parameters.AddWithValue("@MarkHalfDayForLate", ToText(objCategory.ChkMarkHalfDayLate))
-            cmdSelect.Parameters.AddWithValue("@MarkHalfDayForEarlyGoing", ToText(objCategory.ChkMarkEarlyGoing))
-            cmdSelect.Parameters.AddWithValue("@HalfDayLateByMins", ToText(objCategory.MarkHalfDayLateMins))
-            cmdSelect.Parameters.AddWithValue("@HalfDayEarlyGoingMins", ToText(objCategory.MarkHalfDayEarlyGoingMins))
-            MyExecuteNonQuery(cmdSelect)
+            cmdInsert.Parameters.AddWithValue("@MarkWOandHAsAbsent", CInt(objCategory.MarkWOandHAsAbsent))
+            cmdInsert.Parameters.AddWithValue("@MarkAsAbsentForLate", CInt(objCategory.MarkAsAbsentForLate))
+            cmdInsert.Parameters.AddWithValue("@ContiousLateDay", CInt(objCategory.ContiousLateDay))
+            cmdInsert.Parameters.AddWithValue("@AbsentDayType", ToText(objCategory.AbsentDayType))
+            cmdInsert.Parameters.AddWithValue("@MarkWOandHAsPreDayAbsent", CInt(objCategory.MarkWOandHAsPreDayAbsent))
+            cmdInsert.Parameters.AddWithValue("@MarkWOandHAsBothDayAbsent", CInt(objCategory.MarkWOandHAsBothDayAbsent))
+            cmdInsert.Parameters.AddWithValue("@MarkHalfDayForLate", ToText(objCategory.ChkMarkHalfDayLate))
+            cmdInsert.Parameters.AddWithValue("@MarkHalfDayForEarlyGoing", ToText(objCategory.ChkMarkEarlyGoing))
+            cmdInsert.Parameters.AddWithValue("@HalfDayLateByMins", ToText(objCategory.MarkHalfDayLateMins))
+            cmdInsert.Parameters.AddWithValue("@HalfDayEarlyGoingMins", ToText(objCategory.MarkHalfDayEarlyGoingMins))
+            MyExecuteNonQuery(cmdInsert)
 
             'To display the recently added Category
             ' On MySQL last_insert_id() gives this connection's own new row, whatever other clients
             ' add meanwhile; elsewhere CategoryId is set to the highest id in Categories. If the
             ' reader returns no row, CategoryId keeps the value the caller passed in.
-            Dim cmdSelect1 As New OleDbCommand(If(objConnection.DBType = "MYSQL", "select last_insert_id()", "Select max(CategoryId) From Categories"))
-            dtr = MyExecuteReader(cmdSelect1)
+            Dim cmdSelect As New OleDbCommand(If(objConnection.DBType = "MYSQL", "select last_insert_id()", "Select max(CategoryId) From Categories"))
+            dtr = MyExecuteReader(cmdSelect)
             If dtr.Read Then
                 objCategory.CategoryId = dtr(0)
             End If

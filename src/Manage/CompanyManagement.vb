@@ -215,8 +215,8 @@ Namespace Manage
         ''' string means the company settings can be saved. Logo is not checked.
         ''' </summary>
         Public Shared Function ValidateCompany(ByVal ObjCompany As eBioServerLibrary.Data.Master.Company) As String
-            Dim Err As Integer
-            Dim Err1 As Integer
+            Dim Minutes As Integer
+            Dim Seconds As Integer
             If Trim(ObjCompany.Name) = "" Then
                 ValidateCompany = "Please enter Company Name."
             ElseIf Len(ObjCompany.Name) > 50 Then
@@ -249,14 +249,14 @@ Namespace Manage
                         ValidateCompany = "Please enter valid Work Begin Time."
                     Else
                         Try
-                            Err = CInt(ObjCompany.PunchBeginBefore)
+                            Minutes = CInt(ObjCompany.PunchBeginBefore)
                         Catch ex As Exception
                             ValidateCompany = "Please enter valid Punch Begin Before."
                             Exit Function
                         End Try
                         ' The accepted range is 0 to 1440 inclusive. CInt rounds fractions, so
                         ' "90.6" is checked as 91, but the text "90.6" is what gets stored.
-                        If Err > 1440 Or Err < 0 Then
+                        If Minutes > 1440 Or Minutes < 0 Then
                             ValidateCompany = "Please enter valid Punch Begin Before."
                         Else
                             Try
@@ -272,27 +272,27 @@ Namespace Manage
                                 ValidateCompany = "Please enter valid Work End Time."
                             Else
                                 Try
-                                    Err = CInt(ObjCompany.PunchEndAfter)
+                                    Minutes = CInt(ObjCompany.PunchEndAfter)
                                 Catch ex As Exception
                                     ValidateCompany = "Please enter valid Punch End After."
                                     Exit Function
                                 End Try
-                                If Err > 1440 Or Err < 0 Then
+                                If Minutes > 1440 Or Minutes < 0 Then
                                     ValidateCompany = "Please enter valid Punch End After."
                                 Else
                                     Try
-                                        Err = CInt(ObjCompany.FullDayDuration)
+                                        Minutes = CInt(ObjCompany.FullDayDuration)
                                     Catch ex As Exception
                                         ValidateCompany = "Please enter valid FullDay Duration."
                                         Exit Function
                                     End Try
                                     ' FullDayDuration uses the same 0 to 1440 bounds as the punch
                                     ' windows.
-                                    If Err > 1440 Or Err < 0 Then
+                                    If Minutes > 1440 Or Minutes < 0 Then
                                         ValidateCompany = "Please enter valid FullDay Duration."
                                     Else
                                         Try
-                                            Err1 = CInt(ObjCompany.DuplicatePunchSeconds)
+                                            Seconds = CInt(ObjCompany.DuplicatePunchSeconds)
                                         Catch ex As Exception
                                             ValidateCompany = "Please enter valid Min Punch Difference."
                                             Exit Function
@@ -300,7 +300,7 @@ Namespace Manage
                                         ' There is only a lower bound here. A value above
                                         ' 2147483647 overflows CInt in the Try above and is
                                         ' reported with the same message.
-                                        If Err1 < 0 Then
+                                        If Seconds < 0 Then
                                             ValidateCompany = "Please enter valid Min Punch Difference."
                                         Else
                                             ValidateCompany = ""
@@ -593,7 +593,6 @@ Namespace Manage
             Dim objdb As New eBioServerLibrary.DBConnect
             Dim cmd As New OleDb.OleDbCommand
 
-            Dim dt As New DataTable
             cmd.CommandText = "Update DeviceLogs set WebhookSyncStatus='0'  where LogDate >= '" & Replace(WebhookSyncDate, "'", "''") & "'"
             Try
                 objdb.MyExecuteNonQuery(cmd)
@@ -864,24 +863,24 @@ Namespace Manage
                         ' then stops with the version still at 2.1, and the step repeats on the
                         ' next call.
                         Dim attLoc As String = dr("AttendanceLocation")
-                        Dim furTable As New DataTable
+                        Dim tblLocation As New DataTable
                         Dim attLocationId As String
-                        furTable = New DataTable
+                        tblLocation = New DataTable
                         ' This is the find-or-create pattern used for every location text below.
                         ' Code is matched exactly. When no row exists, one is inserted, and then
                         ' the select runs again to read the Id the database generated.
                         cmd.CommandText = "select Id from Locations where Code='" & Replace(attLoc, "'", "''") & "'"
 
-                        objdb.MyTableFill(cmd, furTable)
+                        objdb.MyTableFill(cmd, tblLocation)
 
-                        If furTable.Rows.Count = 0 Then
+                        If tblLocation.Rows.Count = 0 Then
                             cmd.CommandText = "insert into Locations (Code) values ('" & Replace(attLoc, "'", "''") & "')"
                             objdb.MyExecuteNonQuery(cmd)
-                            furTable = New DataTable
+                            tblLocation = New DataTable
                             cmd.CommandText = "select Id from Locations where Code='" & Replace(attLoc, "'", "''") & "'"
-                            objdb.MyTableFill(cmd, furTable)
+                            objdb.MyTableFill(cmd, tblLocation)
                         End If
-                        attLocationId = furTable.Rows(0).Item("Id")
+                        attLocationId = tblLocation.Rows(0).Item("Id")
                         cmd.CommandText = "Update Employees set AttendanceLocationId='" & attLocationId & "' where EmployeeId='" & EmployeeCode & "'"
                         objdb.MyExecuteNonQuery(cmd)
 
@@ -890,20 +889,20 @@ Namespace Manage
                         ' holds for the ReportingTo codes and the users' Locations below.
                         For Each str As String In LocationStr
                             If str.Trim <> "" Then
-                                furTable = New DataTable
+                                tblLocation = New DataTable
                                 cmd.CommandText = "select Id from Locations where Code='" & Replace(str.Trim, "'", "''") & "'"
 
-                                objdb.MyTableFill(cmd, furTable)
+                                objdb.MyTableFill(cmd, tblLocation)
 
-                                If furTable.Rows.Count = 0 Then
+                                If tblLocation.Rows.Count = 0 Then
                                     cmd.CommandText = "insert into Locations (Code) values ('" & Replace(str.Trim, "'", "''") & "')"
                                     objdb.MyExecuteNonQuery(cmd)
-                                    furTable = New DataTable
+                                    tblLocation = New DataTable
                                     cmd.CommandText = "select Id from Locations where Code='" & Replace(str.Trim, "'", "''") & "'"
-                                    objdb.MyTableFill(cmd, furTable)
+                                    objdb.MyTableFill(cmd, tblLocation)
                                 End If
 
-                                attLocationId = furTable.Rows(0).Item("Id")
+                                attLocationId = tblLocation.Rows(0).Item("Id")
 
                                 Dim tbl As New DataTable
                                 ' The composite primary key on LocationEmployees would reject a
@@ -965,20 +964,20 @@ Namespace Manage
                         Dim DeviceLoc As String = dr("Location")
                         Dim DeviceId As String = dr("DeviceId")
 
-                        Dim furTable As New DataTable
+                        Dim tblLocation As New DataTable
                         Dim locationId As String
                         cmd.CommandText = "select Id from Locations where Code='" & Replace(DeviceLoc, "'", "''") & "'"
 
-                        objdb.MyTableFill(cmd, furTable)
+                        objdb.MyTableFill(cmd, tblLocation)
 
-                        If furTable.Rows.Count = 0 Then
+                        If tblLocation.Rows.Count = 0 Then
                             cmd.CommandText = "insert into Locations (Code) values ('" & Replace(DeviceLoc, "'", "''") & "')"
                             objdb.MyExecuteNonQuery(cmd)
-                            furTable = New DataTable
+                            tblLocation = New DataTable
                             cmd.CommandText = "select Id from Locations where Code='" & Replace(DeviceLoc, "'", "''") & "'"
-                            objdb.MyTableFill(cmd, furTable)
+                            objdb.MyTableFill(cmd, tblLocation)
                         End If
-                        locationId = furTable.Rows(0).Item("Id")
+                        locationId = tblLocation.Rows(0).Item("Id")
 
                         cmd.CommandText = "Update Devices set LocationId='" & locationId & "' where DeviceId='" & DeviceId & "'"
                         objdb.MyExecuteNonQuery(cmd)
@@ -994,20 +993,20 @@ Namespace Manage
                         ' A blank Location is skipped, which leaves LocationId NULL for now. The
                         ' update after the loops turns it into 0.
                         If DeviceLoc.Trim <> "" Then
-                            Dim furTable As New DataTable
+                            Dim tblLocation As New DataTable
                             Dim locationId As String
                             cmd.CommandText = "select Id from Locations where Code='" & Replace(DeviceLoc, "'", "''") & "'"
 
-                            objdb.MyTableFill(cmd, furTable)
+                            objdb.MyTableFill(cmd, tblLocation)
 
-                            If furTable.Rows.Count = 0 Then
+                            If tblLocation.Rows.Count = 0 Then
                                 cmd.CommandText = "insert into Locations (Code) values ('" & Replace(DeviceLoc, "'", "''") & "')"
                                 objdb.MyExecuteNonQuery(cmd)
-                                furTable = New DataTable
+                                tblLocation = New DataTable
                                 cmd.CommandText = "select Id from Locations where Code='" & Replace(DeviceLoc, "'", "''") & "'"
-                                objdb.MyTableFill(cmd, furTable)
+                                objdb.MyTableFill(cmd, tblLocation)
                             End If
-                            locationId = furTable.Rows(0).Item("Id")
+                            locationId = tblLocation.Rows(0).Item("Id")
 
                             cmd.CommandText = "Update Holidays set LocationId='" & locationId & "' where Id='" & DeviceId & "'"
                             objdb.MyExecuteNonQuery(cmd)
@@ -1023,20 +1022,20 @@ Namespace Manage
                         If DeviceLoc.Trim <> "" Then
 
 
-                            Dim furTable As New DataTable
+                            Dim tblLocation As New DataTable
                             Dim locationId As String
                             cmd.CommandText = "select Id from Locations where Code='" & Replace(DeviceLoc, "'", "''") & "'"
 
-                            objdb.MyTableFill(cmd, furTable)
+                            objdb.MyTableFill(cmd, tblLocation)
 
-                            If furTable.Rows.Count = 0 Then
+                            If tblLocation.Rows.Count = 0 Then
                                 cmd.CommandText = "insert into Locations (Code) values ('" & Replace(DeviceLoc, "'", "''") & "')"
                                 objdb.MyExecuteNonQuery(cmd)
-                                furTable = New DataTable
+                                tblLocation = New DataTable
                                 cmd.CommandText = "select Id from Locations where Code='" & Replace(DeviceLoc, "'", "''") & "'"
-                                objdb.MyTableFill(cmd, furTable)
+                                objdb.MyTableFill(cmd, tblLocation)
                             End If
-                            locationId = furTable.Rows(0).Item("Id")
+                            locationId = tblLocation.Rows(0).Item("Id")
 
                             cmd.CommandText = "Update ShiftTypes set LocationId='" & locationId & "' where Id='" & DeviceId & "'"
                             objdb.MyExecuteNonQuery(cmd)
@@ -1054,20 +1053,20 @@ Namespace Manage
 
                         For Each str As String In UserLocationStr
                             If str.Trim <> "" Then
-                                Dim furTable As New DataTable
+                                Dim tblLocation As New DataTable
                                 Dim locationId As String
                                 cmd.CommandText = "select Id from Locations where Code='" & Replace(str.Trim, "'", "''") & "'"
 
-                                objdb.MyTableFill(cmd, furTable)
+                                objdb.MyTableFill(cmd, tblLocation)
 
-                                If furTable.Rows.Count = 0 Then
+                                If tblLocation.Rows.Count = 0 Then
                                     cmd.CommandText = "insert into Locations (Code) values ('" & Replace(str.Trim, "'", "''") & "')"
                                     objdb.MyExecuteNonQuery(cmd)
-                                    furTable = New DataTable
+                                    tblLocation = New DataTable
                                     cmd.CommandText = "select Id from Locations where Code='" & Replace(str.Trim, "'", "''") & "'"
-                                    objdb.MyTableFill(cmd, furTable)
+                                    objdb.MyTableFill(cmd, tblLocation)
                                 End If
-                                locationId = furTable.Rows(0).Item("Id")
+                                locationId = tblLocation.Rows(0).Item("Id")
 
                                 Dim tbl As New DataTable
                                 cmd.CommandText = "select 1 from UserLocations where LocationId='" & locationId & "' and UserId='" & UserId & "'"
@@ -1810,9 +1809,9 @@ Namespace Manage
                         ' are already encrypted. Only the version write after it keeps it to a
                         ' single run.
                         cmd.CommandText = "select EmployeeBioId  FROM EmployeesBio  where BioName='AI' "
-                        Dim dtFur As New DataTable
-                        objdb.MyTableFill(cmd, dtFur)
-                        For Each dr As DataRow In dtFur.Rows
+                        Dim dtBioIds As New DataTable
+                        objdb.MyTableFill(cmd, dtBioIds)
+                        For Each dr As DataRow In dtBioIds.Rows
                             Dim EmpBioId As String = dr("EmployeeBioId")
                             Dim dtBio As New DataTable
                             cmd.CommandText = "select Bio  FROM EmployeesBio  where EmployeeBioId='" & EmpBioId & "' "

@@ -167,12 +167,11 @@ Public Class WorkCodeManagement
                 Dim Tablemonth As Integer
                 Dim tableyear As Integer
                 Dim tableSurfix As String
-                SourceTableName = vw_DevicelogsWorkcodeWise
 
                 DeviceLogs = New DataTable
-                Tablemonth = Convert.ToDateTime(CurrentDate).Month
+                Tablemonth = CurrentDate.Month
 
-                tableyear = Convert.ToDateTime(CurrentDate).Year
+                tableyear = CurrentDate.Year
                 tableSurfix = Tablemonth & "_" & tableyear
                 tableSurfix = "DeviceLogs_" & tableSurfix
                 SourceTableName = vw_DevicelogsWorkcodeWise.Replace("DeviceLogs", tableSurfix)
@@ -222,9 +221,7 @@ Public Class WorkCodeManagement
 
 
     Public Shared Function GetDuplicateLogDetail(ByVal LogDate As String, ByVal dt_Logs As DataTable, ByVal UserId As String) As DataRow
-        Dim dr As DataRow
-        dr = dt_Logs.Rows.Find(New Object() {UserId, LogDate})
-        Return dr
+        Return dt_Logs.Rows.Find(New Object() {UserId, LogDate})
     End Function
 
 
@@ -235,17 +232,17 @@ Public Class WorkCodeManagement
             Dim cmd As New OleDbCommand
             cmd.CommandText = "select distinct WorkCode from  ( " & vw_DevicelogsWorkcodeWise & " )  a  where " & FilterExperession
             drWorkCode = MyExecuteReader(cmd)
-            Dim IsZeroFound As Boolean = True
+            Dim IsZeroPending As Boolean = True
             While drWorkCode.Read()
 
-                If (IsDBNull(drWorkCode.Item("WorkCode")) And IsZeroFound = True) Then
+                If (IsDBNull(drWorkCode.Item("WorkCode")) And IsZeroPending = True) Then
                     WorkCodeList.Add(0)
-                    IsZeroFound = False
+                    IsZeroPending = False
                 Else
                     If IsDBNull(drWorkCode.Item("WorkCode")) OrElse CInt(drWorkCode.Item("WorkCode")) = 0 Then
-                        If IsZeroFound = True Then
+                        If IsZeroPending = True Then
                             WorkCodeList.Add(0)
-                            IsZeroFound = False
+                            IsZeroPending = False
                         End If
                     Else
                         WorkCodeList.Add(drWorkCode.Item("WorkCode"))
@@ -261,13 +258,12 @@ Public Class WorkCodeManagement
                 Dim Tablemonth As Integer
                 Dim tableyear As Integer
                 Dim tableSurfix As String
-                SourceTableName = vw_DevicelogsWorkcodeWise
 
                 Dim DeviceLogs As DataTable
                 DeviceLogs = New DataTable
-                Tablemonth = Convert.ToDateTime(CurrentDate).Month
+                Tablemonth = CurrentDate.Month
 
-                tableyear = Convert.ToDateTime(CurrentDate).Year
+                tableyear = CurrentDate.Year
                 tableSurfix = Tablemonth & "_" & tableyear
                 tableSurfix = "DeviceLogs_" & tableSurfix
                 SourceTableName = vw_DevicelogsWorkcodeWise.Replace("DeviceLogs", tableSurfix)
@@ -277,24 +273,24 @@ Public Class WorkCodeManagement
                 Try
                     drWorkCode = MyExecuteReader(cmd)
 
-                    IsZeroFound = True
+                    IsZeroPending = True
                     While drWorkCode.Read()
 
 
-                        If (IsDBNull(drWorkCode.Item("WorkCode")) And IsZeroFound = True) Then
+                        If (IsDBNull(drWorkCode.Item("WorkCode")) And IsZeroPending = True) Then
                             If (Not WorkCodeList.Contains(0)) Then
                                 WorkCodeList.Add(0)
                             End If
 
-                            IsZeroFound = False
+                            IsZeroPending = False
                         Else
                             If IsDBNull(drWorkCode.Item("WorkCode")) OrElse CInt(drWorkCode.Item("WorkCode")) = 0 Then
-                                If IsZeroFound = True Then
+                                If IsZeroPending = True Then
                                     If (Not WorkCodeList.Contains(drWorkCode.Item("WorkCode"))) Then
                                         WorkCodeList.Add(0)
                                     End If
 
-                                    IsZeroFound = False
+                                    IsZeroPending = False
                                 End If
                             Else
                                 If (Not WorkCodeList.Contains(drWorkCode.Item("WorkCode"))) Then
