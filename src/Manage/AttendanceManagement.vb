@@ -1,6 +1,5 @@
 Imports eBioServerLibrary.Data.Master
 Imports eBioServerLibrary.Data.Common
-Imports eBioServerLibrary.Database
 
 Namespace Manage
 Public Class AttendanceManagement

@@ -2,7 +2,6 @@ Imports System.Data.OleDb
 Imports System.Globalization
 Imports eBioServerLibrary.Data.Common
 Imports eBioServerLibrary.Data.Master
-Imports eBioServerLibrary.Data.Reports
 Imports eBioServerLibrary.Utilities
 
 Namespace Manage

@@ -2,7 +2,6 @@ Imports eBioServerLibrary.Utilities
 Imports eBioServerLibrary.Data
 Imports eBioServerLibrary.Data.Common
 Imports eBioServerLibrary.Data.Master
-Imports eBioServerLibrary.Data.Transaction
 Imports System.Data.OleDb
 Imports System.Globalization
 
