@@ -445,7 +445,7 @@ Public Class AttendanceManagement
         Dim LateBy As Integer = 0
         Dim EarlyBy As Integer = 0
         Dim Status As Decimal = 0
-        Dim WorkDuration As Integer = 0
+        Dim OutDutyDuration As Integer = 0
         Dim OverTime As Integer = 0
         Dim CompOfDuration As Decimal = 0
 
@@ -509,7 +509,7 @@ Public Class AttendanceManagement
         If OutDutyRows.Count > 0 Then
             ' Approved out-duty minutes are added to punched minutes and are also listed as "OD:"
             ' in PunchList.
-            WorkDuration = OutDutyRows(0)("Duration")
+            OutDutyDuration = OutDutyRows(0)("Duration")
         End If
 
         Dim CompOffRows() As DataRow = DtCompOffs.Select("[Date]=#" & tmpDay.ToString("yyyy-MM-dd") & "#  and EmployeeId='" & objEmployee.EmployeeId & "'")
@@ -670,8 +670,8 @@ Public Class AttendanceManagement
         End If
 
 
-        If WorkDuration > 0 Then
-            PunchList = PunchList & "OD:" & WorkDuration
+        If OutDutyDuration > 0 Then
+            PunchList = PunchList & "OD:" & OutDutyDuration
         End If
         If FirstPunchDateTime <> CDate("2000-01-01") Then
             InTime = FirstPunchDateTime.ToString("HH:mm")
@@ -685,7 +685,7 @@ Public Class AttendanceManagement
                 EarlyBy = (ShiftEndDateTime - LastPunchDateTimeConsidered).TotalMinutes
             End If
         End If
-        PunchDuration = PunchDuration + WorkDuration
+        PunchDuration = PunchDuration + OutDutyDuration
         ' An approved duration replaces the punched time and out-duty minutes completely. It also
         ' feeds the status and overtime below.
         If ApprovedDuration > -1 Then
@@ -725,7 +725,7 @@ Public Class AttendanceManagement
 
         DRAttendance("Leave") = LeaveDuration
         DRAttendance("LeaveTypeCode") = LeaveTypeCode
-        DRAttendance("OutDuty") = WorkDuration
+        DRAttendance("OutDuty") = OutDutyDuration
         DRAttendance("Holiday") = "0"
         DRAttendance("WeeklyOff") = "0"
 
