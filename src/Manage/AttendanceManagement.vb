@@ -447,7 +447,7 @@ Public Class AttendanceManagement
         Dim Status As Decimal = 0
         Dim OutDutyDuration As Integer = 0
         Dim OverTime As Integer = 0
-        Dim CompOfDuration As Decimal = 0
+        Dim CompOffDuration As Decimal = 0
 
 
         Dim HolidayRow() As DataRow = DtHolidays.Select("[Date]=#" & tmpDay.ToString("yyyy-MM-dd") & "# and (LocationId='0' or LocationId='" & objEmployee.AttendanceLocationId & "')")
@@ -515,9 +515,9 @@ Public Class AttendanceManagement
         Dim CompOffRows() As DataRow = DtCompOffs.Select("[Date]=#" & tmpDay.ToString("yyyy-MM-dd") & "#  and EmployeeId='" & objEmployee.EmployeeId & "'")
         If CompOffRows.Count > 0 Then
             If CompOffRows(0)("Duration").ToString.Contains("Full") Then
-                CompOfDuration = 1.0
+                CompOffDuration = 1.0
             Else
-                CompOfDuration = 0.5
+                CompOffDuration = 0.5
             End If
         End If
 
@@ -833,10 +833,10 @@ Public Class AttendanceManagement
         End If
 
         'CompOff
-        If CompOfDuration <> 0 Then
-            DRAttendance("CompOff") = CompOfDuration
-            Statuss = Statuss & CompOfDuration & "CO"
-            If CompOfDuration = 1.0 Then
+        If CompOffDuration <> 0 Then
+            DRAttendance("CompOff") = CompOffDuration
+            Statuss = Statuss & CompOffDuration & "CO"
+            If CompOffDuration = 1.0 Then
                 Statuss = Statuss.Replace("A", "")
                 DRAttendance("Absent") = 0
             Else
