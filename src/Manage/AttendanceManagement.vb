@@ -573,7 +573,7 @@ Public Class AttendanceManagement
         Dim ApprovedDuration As Integer = -1
         Dim ApprovedOverTime As Integer = -1
         Dim PunchDuration As Integer = 0
-        Dim Statuss As String = ""
+        Dim StatusText As String = ""
         Dim InTime As String = ""
         Dim OutTime As String = ""
         Dim PunchList As String = ""
@@ -770,22 +770,22 @@ Public Class AttendanceManagement
         If Status = 1 Then
             DRAttendance("Present") = "1"
 
-            Statuss = "P"
+            StatusText = "P"
         ElseIf Status = 0.5 Then
             DRAttendance("Present") = "0.5"
             DRAttendance("Absent") = "0.5"
 
-            Statuss = "0.5P"
+            StatusText = "0.5P"
         Else
             DRAttendance("Absent") = "1"
-            Statuss = "A"
+            StatusText = "A"
         End If
 
         ' On a holiday, presence is reported as HP or H and the day is never absent. When overtime
         ' applies, all of the day's duration moves into OverTime.
         If Holiday Then
-            Statuss = Statuss.Replace("P", "HP")
-            Statuss = Statuss.Replace("A", "H")
+            StatusText = StatusText.Replace("P", "HP")
+            StatusText = StatusText.Replace("A", "H")
             DRAttendance("Absent") = "0"
 
             If Status > 0 Then
@@ -803,8 +803,8 @@ Public Class AttendanceManagement
         ' The weekly off rules mirror the holiday rules with WOP and WO. Holiday and WeeklyOff are
         ' never both true, because WeeklyOff clears Holiday above.
         If WeeklyOff Then
-            Statuss = Statuss.Replace("P", "WOP")
-            Statuss = Statuss.Replace("A", "WO")
+            StatusText = StatusText.Replace("P", "WOP")
+            StatusText = StatusText.Replace("A", "WO")
             DRAttendance("Absent") = "0"
             If Status > 0 Then
                 DRAttendance("WeeklyOffPresent") = Status
@@ -818,33 +818,33 @@ Public Class AttendanceManagement
         'Leaves
         If LeaveDuration <> 0 Then
             If LeaveDuration = 1.0 Then
-                Statuss = Statuss.Replace("A", "")
+                StatusText = StatusText.Replace("A", "")
                 DRAttendance("Absent") = 0
             Else
-                Statuss = Statuss.Replace("A", "0.5A")
+                StatusText = StatusText.Replace("A", "0.5A")
                 DRAttendance("Absent") = 0.5
                 If Status > 0 Then
                     DRAttendance("Absent") = 0
-                    Statuss = Statuss.Replace("0.5A", "")
+                    StatusText = StatusText.Replace("0.5A", "")
                 End If
             End If
             ' The code goes on after the absent marker is changed, so an A in it stays.
-            Statuss = Statuss & LeaveDuration & LeaveTypeCode
+            StatusText = StatusText & LeaveDuration & LeaveTypeCode
         End If
 
         'CompOff
         If CompOffDuration <> 0 Then
             DRAttendance("CompOff") = CompOffDuration
-            Statuss = Statuss & CompOffDuration & "CO"
+            StatusText = StatusText & CompOffDuration & "CO"
             If CompOffDuration = 1.0 Then
-                Statuss = Statuss.Replace("A", "")
+                StatusText = StatusText.Replace("A", "")
                 DRAttendance("Absent") = 0
             Else
-                Statuss = Statuss.Replace("A", "0.5A")
+                StatusText = StatusText.Replace("A", "0.5A")
                 DRAttendance("Absent") = 0.5
                 If Status > 0 Then
                     DRAttendance("Absent") = 0
-                    Statuss = Statuss.Replace("0.5A", "")
+                    StatusText = StatusText.Replace("0.5A", "")
                 End If
             End If
         End If
@@ -852,9 +852,9 @@ Public Class AttendanceManagement
         ' This is the final text form. "0.5" becomes "½", then every "1" is dropped. For example,
         ' absent with a half-day CL goes "A0.5CL" to "0.5A0.5CL" to "½A½CL", and present with a
         ' full CL goes "P1CL" to "PCL".
-        Statuss = Statuss.Replace("0.5", "½")
-        Statuss = Statuss.Replace("1", "")
-        DRAttendance("Status") = Statuss
+        StatusText = StatusText.Replace("0.5", "½")
+        StatusText = StatusText.Replace("1", "")
+        DRAttendance("Status") = StatusText
 
 
     End Sub
