@@ -347,7 +347,6 @@ Public Class AttendanceManagement
     ''' handling. Return values follow GetAttendanceDataSet.
     ''' </summary>
     Public Shared Function GetPeriodAttendanceDataSet(ByRef objGlobalDataSet As DataSet, ByVal LocationId As String, ByVal EmployeeCode As String, ByVal FromDate As String, ByVal ToDate As String, ByRef objError As ErrorObj, Optional ByVal AscDesc As String = " asc")
-        Dim dt As New DataTable
         objGlobalDataSet.Tables.Add("dtAttendance")
         objGlobalDataSet.Tables.Add("dtPunches")
         objGlobalDataSet.Tables.Add("dtEmployees")

@@ -288,7 +288,6 @@ Namespace Manage
                 End If
                 objCompOff.EmployeeId = dtemployee.Rows(0).Item("EmployeeId")
                 Dim AttendanceLocationId = dtemployee.Rows(0).Item("AttendanceLocationId")
-                Dim ReportingTo = dtemployee.Rows(0).Item("ReportingTo")
 
                 ' A user with no UserLocation restriction skips this check and may act for an
                 ' employee at any location.

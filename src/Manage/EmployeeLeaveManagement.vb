@@ -114,11 +114,9 @@ Public Class EmployeeLeaveManagement
             Dim Command1 As New OleDb.OleDbCommand("Select coalesce((select Value From MasterSettings where Name='AttendanceMonth'), '01') as AttendanceYearStartMonth, coalesce((select Value From MasterSettings where Name='AttendanceDay'), '01') as AttendanceYearStartDate")
             ObjReader1 = MyExecuteReader(Command1)
 
-            Dim ctr As Integer = 0
             Dim R As Integer = 0
             Dim dDateFrom As String = ""
             Dim dDateTo As String = ""
-            Dim ledt As New eBioServerLibrary.Data.Master.LeaveEntry
 
             If ObjReader1.Read Then
                 dDateFrom = CDate(Year & " " & ObjReader1("AttendanceYearStartMonth") & " " & ObjReader1("AttendanceYearStartDate")) _

@@ -320,7 +320,6 @@ Public Class LeaveManagement
             End If
 
             Dim AttendanceLocationId = dtEmployees.Rows(0).Item("AttendanceLocationId")
-            Dim ReportingTo = dtEmployees.Rows(0).Item("ReportingTo")
 
             'check if UserHas Access to Employee
             If UserLocation <> "" Then

@@ -302,7 +302,6 @@ Public Class OutDutyManagement
             ' value the caller set.
             objOutDuty.EmployeeId = dt.Rows(0).Item("EmployeeId")
             Dim AttLocId As Object = dt.Rows(0).Item("AttendanceLocationId")
-            Dim ReportingTo = dt.Rows(0).Item("ReportingTo")
             'Get Location for Employee is in User Role
             If (UserLocation <> "") Then
                 Dim dtEmpLoc As New DataTable
