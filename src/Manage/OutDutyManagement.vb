@@ -491,7 +491,7 @@ Public Class OutDutyManagement
     End Function
 
     Private Shared Sub AddParameter(ByVal cmd As OleDbCommand, ByVal value As Object)
-        cmd.Parameters.AddWithValue("?", If(value, CObj("")))
+        cmd.Parameters.AddWithValue("?", If(value, ""))
     End Sub
 
     ''' <summary>

@@ -168,7 +168,7 @@ Public Class PayComponentManagement
     ''' Nothing is sent as an empty string, not as NULL.
     ''' </summary>
     Private Shared Sub AddParameter(ByVal cmd As OleDbCommand, ByVal value As Object)
-        cmd.Parameters.AddWithValue("?", If(value, CObj("")))
+        cmd.Parameters.AddWithValue("?", If(value, ""))
     End Sub
 
 End Class
