@@ -80,16 +80,16 @@ Public Class EmployeeLeaveManagement
             End If
 
             setupDB()
-            For Helper As Integer = 0 To arrEmployeeId.Count - 1
+            For i As Integer = 0 To arrEmployeeId.Count - 1
                 Dim Command As OleDb.OleDbCommand
-                Command = New OleDb.OleDbCommand("Select EmployeeLeavesId from EmployeeLeaves where EmployeeId= " & arrEmployeeId(Helper) & " and LeaveYear=" & CInt(Year) & " and LeaveTypeId=" & arrLeaveTypeId(Helper))
+                Command = New OleDb.OleDbCommand("Select EmployeeLeavesId from EmployeeLeaves where EmployeeId= " & arrEmployeeId(i) & " and LeaveYear=" & CInt(Year) & " and LeaveTypeId=" & arrLeaveTypeId(i))
                 Dim DbReader As IDataReader = MyExecuteReader(Command)
 
                 If DbReader.Read Then
                     Command = New OleDb.OleDbCommand("Update EmployeeLeaves set " & "AllowedLeaves=" & AllowedLeaves.ToString(Globalization.CultureInfo.InvariantCulture) & " where EmployeeLeavesId=" & DbReader("EmployeeLeavesId"))
                 Else
                     Command = New OleDb.OleDbCommand("Insert into EmployeeLeaves(EmployeeId,LeaveTypeId,LeaveYear,AllowedLeaves) " & _
-                                                    "values(" & arrEmployeeId(Helper) & "," & arrLeaveTypeId(Helper) & "," & CInt(Year) & "," & AllowedLeaves.ToString(Globalization.CultureInfo.InvariantCulture) & ")")
+                                                    "values(" & arrEmployeeId(i) & "," & arrLeaveTypeId(i) & "," & CInt(Year) & "," & AllowedLeaves.ToString(Globalization.CultureInfo.InvariantCulture) & ")")
                 End If
                 DbReader.Close()
 
