@@ -197,7 +197,7 @@ Public Class LeaveTypeManagement
         Dim DBCon As New DBConnect
         ' "0" is returned both when no code matches and when the query fails, so check objError to
         ' tell them apart.
-        Dim LeaveId As String = "0"
+        Dim LeaveTypeId As String = "0"
         Try
             Dim cmd As New OleDbCommand
             Dim objdatatable As New DataTable
@@ -206,7 +206,7 @@ Public Class LeaveTypeManagement
             DBCon.MyTableFill(cmd, objdatatable)
             If objdatatable.Rows.Count > 0 Then
                 ' Codes are kept unique by validation, so the first row is the only match.
-                LeaveId = objdatatable.Rows(0).Item(0)
+                LeaveTypeId = objdatatable.Rows(0).Item(0)
             End If
 
         Catch ex As Exception
@@ -215,7 +215,7 @@ Public Class LeaveTypeManagement
         Finally
             DBCon.UnloadDB()
         End Try
-        Return LeaveId
+        Return LeaveTypeId
     End Function
 
 End Class
