@@ -289,19 +289,19 @@ Public Class OutDutyManagement
             Return "Special characters are not allowed. [  ] ' ! @ % #"
         End If
 
-        Dim dt As New DataTable
-        Dim dt1 As New DataTable
+        Dim dtEmployee As New DataTable
+        Dim dtOutDuties As New DataTable
         Dim db As New DBConnect
         Try
             Dim cmd As New OleDbCommand("Select EmployeeId, AttendanceLocationId, ReportingTo From Employees " + _
                                         "Where EmployeeCode = ? ")
             AddParameter(cmd, objOutDuty.EmployeeCode)
-            db.MyTableFill(cmd, dt)
-            If dt.Rows.Count <= 0 Then Return "Invalid EmployeeCode."
+            db.MyTableFill(cmd, dtEmployee)
+            If dtEmployee.Rows.Count <= 0 Then Return "Invalid EmployeeCode."
             ' The saved EmployeeId always comes from this EmployeeCode lookup and replaces any
             ' value the caller set.
-            objOutDuty.EmployeeId = dt.Rows(0).Item("EmployeeId")
-            Dim AttLocId As Object = dt.Rows(0).Item("AttendanceLocationId")
+            objOutDuty.EmployeeId = dtEmployee.Rows(0).Item("EmployeeId")
+            Dim AttLocId As Object = dtEmployee.Rows(0).Item("AttendanceLocationId")
             'Get Location for Employee is in User Role
             If (UserLocation <> "") Then
                 Dim dtEmpLoc As New DataTable
@@ -324,13 +324,13 @@ Public Class OutDutyManagement
             ' any earlier approver.
             objOutDuty.ApprovedById = "0"
             If objOutDuty.ApprovedByCode <> "" Then
-                Dim dt2 As New DataTable
+                Dim dtApprover As New DataTable
                 cmd = New OleDbCommand("Select EmployeeId From Employees " + _
                          "Where EmployeeCode = ? ")
                 AddParameter(cmd, objOutDuty.ApprovedByCode)
-                db.MyTableFill(cmd, dt2)
-                If dt2.Rows.Count > 0 Then
-                    objOutDuty.ApprovedById = dt2.Rows(0).Item("EmployeeId")
+                db.MyTableFill(cmd, dtApprover)
+                If dtApprover.Rows.Count > 0 Then
+                    objOutDuty.ApprovedById = dtApprover.Rows(0).Item("EmployeeId")
                 Else
                     db.UnloadDB()
                     Return "Invalid Employee Approver."
@@ -339,13 +339,13 @@ Public Class OutDutyManagement
             End If
             ' A named approver must be one of the employee's managers in EmployeeManagers.
             If objOutDuty.ApprovedById <> "0" Then
-                Dim dt2 As New DataTable
+                Dim dtApprover As New DataTable
                 cmd = New OleDbCommand("Select 1 from EmployeeManagers  where EmployeeManagers.EmployeeId=? and EmployeeManagers.ManagerId=?")
                 AddParameter(cmd, objOutDuty.EmployeeId)
                 AddParameter(cmd, objOutDuty.ApprovedById)
 
-                db.MyTableFill(cmd, dt2)
-                If dt2.Rows.Count = 0 Then
+                db.MyTableFill(cmd, dtApprover)
+                If dtApprover.Rows.Count = 0 Then
                     db.UnloadDB()
                     Return "Invalid Employee Approver."
                 End If
@@ -365,7 +365,7 @@ Public Class OutDutyManagement
             AddParameter(cmd, objOutDuty.EmployeeId)
             AddParameter(cmd, objOutDuty.OutDutyDate)
             If hasId Then AddParameter(cmd, objOutDuty.Id)
-            db.MyTableFill(cmd, dt1)
+            db.MyTableFill(cmd, dtOutDuties)
 
         Catch ex As Exception
             db.UnloadDB()
@@ -374,7 +374,7 @@ Public Class OutDutyManagement
             db.UnloadDB()
         End Try
         ' The duplicate check runs after Finally, so the connection is already released.
-        If dt1.Rows.Count > 0 Then
+        If dtOutDuties.Rows.Count > 0 Then
             Return "Out Duty record already exists on same Day."
         End If
         ' AppliedDate is today's date in invariant yyyy-MM-dd form, whatever the server culture.
