@@ -267,10 +267,10 @@ Namespace Manage
                 ' objError. A Freezed cycle skips the sync and only lists the payslips it already
                 ' has.
                 If dtCycle.Rows(0).Item("Status") <> "Freezed" Then
-                    Dim dtStartDate As DateTime = dtCycle.Rows(0).Item("PayDate")
+                    Dim dtPayDate As DateTime = dtCycle.Rows(0).Item("PayDate")
                     ' The pay date is formatted as invariant yyyy-MM-dd so the EffectiveDate
                     ' comparison does not depend on the server or thread culture.
-                    Dim Y1 As String = dtStartDate.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture)
+                    Dim strPayDate As String = dtPayDate.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture)
                     Dim dtEmployees As New DataTable
                     objOleDbCommand.Parameters.Clear()
                     objOleDbCommand.CommandText = "SELECT EmployeeId,WorkStatus from Employees "
@@ -314,7 +314,7 @@ Namespace Manage
                                 Else
                                     objOleDbCommand.CommandText = "select Top 1 * from SalaryStructures where EffectiveDate <= ? and EmployeeId=? order by EffectiveDate desc"
                                 End If
-                                objOleDbCommand.Parameters.AddWithValue("?", Y1)
+                                objOleDbCommand.Parameters.AddWithValue("?", strPayDate)
                                 objOleDbCommand.Parameters.AddWithValue("?", EmpId)
                                 objDBConnect.MyTableFill(objOleDbCommand, dtSalaryStructure)
                                 objOleDbCommand.Parameters.Clear()
@@ -413,8 +413,8 @@ Namespace Manage
                 ' error is reported through objErrorObj, and the ByRef outputs filled so far stay
                 ' set.
                 PayCycleStatus = dtCycle.Rows(0).Item("Status")
-                Dim dtStartDate As DateTime = dtCycle.Rows(0).Item("PayDate")
-                Dim Y1 As String = dtStartDate.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture)
+                Dim dtPayDate As DateTime = dtCycle.Rows(0).Item("PayDate")
+                Dim strPayDate As String = dtPayDate.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture)
                 dtPayslip = New DataTable
 
                 objOleDbCommand.Parameters.Clear()
@@ -431,7 +431,7 @@ Namespace Manage
                     ' currently effective for this cycle's pay date.
                     objOleDbCommand.CommandText = "select Top 1 * from SalaryStructures where EffectiveDate <= ? and EmployeeId=?  order by EffectiveDate desc "
                 End If
-                objOleDbCommand.Parameters.AddWithValue("?", Y1)
+                objOleDbCommand.Parameters.AddWithValue("?", strPayDate)
                 objOleDbCommand.Parameters.AddWithValue("?", EmployeeId)
 
                 objDBConnect.MyTableFill(objOleDbCommand, dtSalaryStructure)
