@@ -331,11 +331,11 @@ Namespace Manage
                                     ' Component columns are named "1" to "50". Numeric names must
                                     ' be quoted, with backticks on MySQL and brackets on SQL
                                     ' Server.
-                                    For N1 = 1 To 50
+                                    For ComponentId = 1 To 50
                                         If objDBConnect.DBType.Contains("MYSQL") Then
-                                            objOleDbCommand.CommandText = objOleDbCommand.CommandText & "`" & N1 & "`,"
+                                            objOleDbCommand.CommandText = objOleDbCommand.CommandText & "`" & ComponentId & "`,"
                                         Else
-                                            objOleDbCommand.CommandText = objOleDbCommand.CommandText & "[" & N1 & "],"
+                                            objOleDbCommand.CommandText = objOleDbCommand.CommandText & "[" & ComponentId & "],"
 
                                         End If
                                     Next
@@ -349,9 +349,9 @@ Namespace Manage
                                     ' the same order as its column. That makes 2 ids, 2 totals, 50
                                     ' components and Remarks, 55 in all. SalaryStructures must
                                     ' also have columns "1" to "50".
-                                    For N1 = 1 To 50
+                                    For ComponentId = 1 To 50
                                         objOleDbCommand.CommandText = objOleDbCommand.CommandText & "?,"
-                                        objOleDbCommand.Parameters.AddWithValue("?", Convert.ToString(dtSalaryStructure.Rows(0).Item(N1.ToString())))
+                                        objOleDbCommand.Parameters.AddWithValue("?", Convert.ToString(dtSalaryStructure.Rows(0).Item(ComponentId.ToString())))
                                     Next
                                     objOleDbCommand.CommandText = objOleDbCommand.CommandText & "?)"
                                     objOleDbCommand.Parameters.AddWithValue("?", Convert.ToString(dtSalaryStructure.Rows(0).Item("Remarks")))
