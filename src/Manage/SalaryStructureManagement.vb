@@ -262,12 +262,12 @@ Public Class SalaryStructureManagement
             objSalaryStructure.EmployeeId = dt.Rows(0)("EmployeeId")
             Dim EmplLocationId = dt.Rows(0)("AttendanceLocationId")
             If UserLocation <> "" Then
-                Dim t As New DataTable
+                Dim dtUserLocations As New DataTable
                 objCMD = New OleDbCommand("Select 1 from UserLocations where LocationId= ? and UserId= ?")
                 objCMD.Parameters.AddWithValue("?", EmplLocationId)
                 objCMD.Parameters.AddWithValue("?", UserId)
-                objdbconnection.MyTableFill(objCMD, t)
-                If t.Rows.Count = 0 Then
+                objdbconnection.MyTableFill(objCMD, dtUserLocations)
+                If dtUserLocations.Rows.Count = 0 Then
                     objdbconnection.UnloadDB()
                     Return "No Access to Employee Code."
                 End If
