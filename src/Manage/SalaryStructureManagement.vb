@@ -34,9 +34,9 @@ Public Class SalaryStructureManagement
                 objcommand.Parameters.AddWithValue("?", UserId)
             End If
 
-            Dim objdatasource As New DataSet
-            objdbconnection.MyFill(objcommand, objdatasource)
-            objdataview = objdatasource.Tables(0).DefaultView
+            Dim objDataSet As New DataSet
+            objdbconnection.MyFill(objcommand, objDataSet)
+            objdataview = objDataSet.Tables(0).DefaultView
         Catch Ex As Exception
             objError.Message = Ex.Message
         Finally
