@@ -59,11 +59,11 @@ Public Class OutDutyManagement
                 myOleDbCommand.CommandText = myOleDbCommand.CommandText + " and OutDuties.Status=? "
                 AddParameter(myOleDbCommand, Status)
             End If
-            Dim d As New DataSet
-            DB.MyFill(myOleDbCommand, d)
+            Dim objDataSet As New DataSet
+            DB.MyFill(myOleDbCommand, objDataSet)
 
             ' Only the first table of the DataSet is handed back, as its default view.
-            objdataview = d.Tables(0).DefaultView
+            objdataview = objDataSet.Tables(0).DefaultView
         Catch ex As Exception
             objError.Message = ex.Message
             Return False
