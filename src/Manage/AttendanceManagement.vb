@@ -1,6 +1,5 @@
 Imports eBioServerLibrary.Data.Master
 Imports eBioServerLibrary.Data.Common
-Imports eBioServerLibrary.Database
 
 Namespace Manage
 Public Class AttendanceManagement
@@ -348,7 +347,6 @@ Public Class AttendanceManagement
     ''' handling. Return values follow GetAttendanceDataSet.
     ''' </summary>
     Public Shared Function GetPeriodAttendanceDataSet(ByRef objGlobalDataSet As DataSet, ByVal LocationId As String, ByVal EmployeeCode As String, ByVal FromDate As String, ByVal ToDate As String, ByRef objError As ErrorObj, Optional ByVal AscDesc As String = " asc")
-        Dim dt As New DataTable
         objGlobalDataSet.Tables.Add("dtAttendance")
         objGlobalDataSet.Tables.Add("dtPunches")
         objGlobalDataSet.Tables.Add("dtEmployees")
@@ -446,9 +444,9 @@ Public Class AttendanceManagement
         Dim LateBy As Integer = 0
         Dim EarlyBy As Integer = 0
         Dim Status As Decimal = 0
-        Dim WorkDuration As Integer = 0
+        Dim OutDutyDuration As Integer = 0
         Dim OverTime As Integer = 0
-        Dim CompOfDuration As Decimal = 0
+        Dim CompOffDuration As Decimal = 0
 
 
         Dim HolidayRow() As DataRow = DtHolidays.Select("[Date]=#" & tmpDay.ToString("yyyy-MM-dd") & "# and (LocationId='0' or LocationId='" & objEmployee.AttendanceLocationId & "')")
@@ -510,15 +508,15 @@ Public Class AttendanceManagement
         If OutDutyRows.Count > 0 Then
             ' Approved out-duty minutes are added to punched minutes and are also listed as "OD:"
             ' in PunchList.
-            WorkDuration = OutDutyRows(0)("Duration")
+            OutDutyDuration = OutDutyRows(0)("Duration")
         End If
 
         Dim CompOffRows() As DataRow = DtCompOffs.Select("[Date]=#" & tmpDay.ToString("yyyy-MM-dd") & "#  and EmployeeId='" & objEmployee.EmployeeId & "'")
         If CompOffRows.Count > 0 Then
             If CompOffRows(0)("Duration").ToString.Contains("Full") Then
-                CompOfDuration = 1.0
+                CompOffDuration = 1.0
             Else
-                CompOfDuration = 0.5
+                CompOffDuration = 0.5
             End If
         End If
 
@@ -574,7 +572,7 @@ Public Class AttendanceManagement
         Dim ApprovedDuration As Integer = -1
         Dim ApprovedOverTime As Integer = -1
         Dim PunchDuration As Integer = 0
-        Dim Statuss As String = ""
+        Dim StatusText As String = ""
         Dim InTime As String = ""
         Dim OutTime As String = ""
         Dim PunchList As String = ""
@@ -671,8 +669,8 @@ Public Class AttendanceManagement
         End If
 
 
-        If WorkDuration > 0 Then
-            PunchList = PunchList & "OD:" & WorkDuration
+        If OutDutyDuration > 0 Then
+            PunchList = PunchList & "OD:" & OutDutyDuration
         End If
         If FirstPunchDateTime <> CDate("2000-01-01") Then
             InTime = FirstPunchDateTime.ToString("HH:mm")
@@ -686,7 +684,7 @@ Public Class AttendanceManagement
                 EarlyBy = (ShiftEndDateTime - LastPunchDateTimeConsidered).TotalMinutes
             End If
         End If
-        PunchDuration = PunchDuration + WorkDuration
+        PunchDuration = PunchDuration + OutDutyDuration
         ' An approved duration replaces the punched time and out-duty minutes completely. It also
         ' feeds the status and overtime below.
         If ApprovedDuration > -1 Then
@@ -726,7 +724,7 @@ Public Class AttendanceManagement
 
         DRAttendance("Leave") = LeaveDuration
         DRAttendance("LeaveTypeCode") = LeaveTypeCode
-        DRAttendance("OutDuty") = WorkDuration
+        DRAttendance("OutDuty") = OutDutyDuration
         DRAttendance("Holiday") = "0"
         DRAttendance("WeeklyOff") = "0"
 
@@ -771,22 +769,22 @@ Public Class AttendanceManagement
         If Status = 1 Then
             DRAttendance("Present") = "1"
 
-            Statuss = "P"
+            StatusText = "P"
         ElseIf Status = 0.5 Then
             DRAttendance("Present") = "0.5"
             DRAttendance("Absent") = "0.5"
 
-            Statuss = "0.5P"
+            StatusText = "0.5P"
         Else
             DRAttendance("Absent") = "1"
-            Statuss = "A"
+            StatusText = "A"
         End If
 
         ' On a holiday, presence is reported as HP or H and the day is never absent. When overtime
         ' applies, all of the day's duration moves into OverTime.
         If Holiday Then
-            Statuss = Statuss.Replace("P", "HP")
-            Statuss = Statuss.Replace("A", "H")
+            StatusText = StatusText.Replace("P", "HP")
+            StatusText = StatusText.Replace("A", "H")
             DRAttendance("Absent") = "0"
 
             If Status > 0 Then
@@ -804,8 +802,8 @@ Public Class AttendanceManagement
         ' The weekly off rules mirror the holiday rules with WOP and WO. Holiday and WeeklyOff are
         ' never both true, because WeeklyOff clears Holiday above.
         If WeeklyOff Then
-            Statuss = Statuss.Replace("P", "WOP")
-            Statuss = Statuss.Replace("A", "WO")
+            StatusText = StatusText.Replace("P", "WOP")
+            StatusText = StatusText.Replace("A", "WO")
             DRAttendance("Absent") = "0"
             If Status > 0 Then
                 DRAttendance("WeeklyOffPresent") = Status
@@ -819,33 +817,33 @@ Public Class AttendanceManagement
         'Leaves
         If LeaveDuration <> 0 Then
             If LeaveDuration = 1.0 Then
-                Statuss = Statuss.Replace("A", "")
+                StatusText = StatusText.Replace("A", "")
                 DRAttendance("Absent") = 0
             Else
-                Statuss = Statuss.Replace("A", "0.5A")
+                StatusText = StatusText.Replace("A", "0.5A")
                 DRAttendance("Absent") = 0.5
                 If Status > 0 Then
                     DRAttendance("Absent") = 0
-                    Statuss = Statuss.Replace("0.5A", "")
+                    StatusText = StatusText.Replace("0.5A", "")
                 End If
             End If
             ' The code goes on after the absent marker is changed, so an A in it stays.
-            Statuss = Statuss & LeaveDuration & LeaveTypeCode
+            StatusText = StatusText & LeaveDuration & LeaveTypeCode
         End If
 
         'CompOff
-        If CompOfDuration <> 0 Then
-            DRAttendance("CompOff") = CompOfDuration
-            Statuss = Statuss & CompOfDuration & "CO"
-            If CompOfDuration = 1.0 Then
-                Statuss = Statuss.Replace("A", "")
+        If CompOffDuration <> 0 Then
+            DRAttendance("CompOff") = CompOffDuration
+            StatusText = StatusText & CompOffDuration & "CO"
+            If CompOffDuration = 1.0 Then
+                StatusText = StatusText.Replace("A", "")
                 DRAttendance("Absent") = 0
             Else
-                Statuss = Statuss.Replace("A", "0.5A")
+                StatusText = StatusText.Replace("A", "0.5A")
                 DRAttendance("Absent") = 0.5
                 If Status > 0 Then
                     DRAttendance("Absent") = 0
-                    Statuss = Statuss.Replace("0.5A", "")
+                    StatusText = StatusText.Replace("0.5A", "")
                 End If
             End If
         End If
@@ -853,9 +851,9 @@ Public Class AttendanceManagement
         ' This is the final text form. "0.5" becomes "½", then every "1" is dropped. For example,
         ' absent with a half-day CL goes "A0.5CL" to "0.5A0.5CL" to "½A½CL", and present with a
         ' full CL goes "P1CL" to "PCL".
-        Statuss = Statuss.Replace("0.5", "½")
-        Statuss = Statuss.Replace("1", "")
-        DRAttendance("Status") = Statuss
+        StatusText = StatusText.Replace("0.5", "½")
+        StatusText = StatusText.Replace("1", "")
+        DRAttendance("Status") = StatusText
 
 
     End Sub

@@ -80,16 +80,16 @@ Public Class EmployeeLeaveManagement
             End If
 
             setupDB()
-            For Helper As Integer = 0 To arrEmployeeId.Count - 1
+            For i As Integer = 0 To arrEmployeeId.Count - 1
                 Dim Command As OleDb.OleDbCommand
-                Command = New OleDb.OleDbCommand("Select EmployeeLeavesId from EmployeeLeaves where EmployeeId= " & arrEmployeeId(Helper) & " and LeaveYear=" & CInt(Year) & " and LeaveTypeId=" & arrLeaveTypeId(Helper))
+                Command = New OleDb.OleDbCommand("Select EmployeeLeavesId from EmployeeLeaves where EmployeeId= " & arrEmployeeId(i) & " and LeaveYear=" & CInt(Year) & " and LeaveTypeId=" & arrLeaveTypeId(i))
                 Dim DbReader As IDataReader = MyExecuteReader(Command)
 
                 If DbReader.Read Then
                     Command = New OleDb.OleDbCommand("Update EmployeeLeaves set " & "AllowedLeaves=" & AllowedLeaves.ToString(Globalization.CultureInfo.InvariantCulture) & " where EmployeeLeavesId=" & DbReader("EmployeeLeavesId"))
                 Else
                     Command = New OleDb.OleDbCommand("Insert into EmployeeLeaves(EmployeeId,LeaveTypeId,LeaveYear,AllowedLeaves) " & _
-                                                    "values(" & arrEmployeeId(Helper) & "," & arrLeaveTypeId(Helper) & "," & CInt(Year) & "," & AllowedLeaves.ToString(Globalization.CultureInfo.InvariantCulture) & ")")
+                                                    "values(" & arrEmployeeId(i) & "," & arrLeaveTypeId(i) & "," & CInt(Year) & "," & AllowedLeaves.ToString(Globalization.CultureInfo.InvariantCulture) & ")")
                 End If
                 DbReader.Close()
 
@@ -114,11 +114,9 @@ Public Class EmployeeLeaveManagement
             Dim Command1 As New OleDb.OleDbCommand("Select coalesce((select Value From MasterSettings where Name='AttendanceMonth'), '01') as AttendanceYearStartMonth, coalesce((select Value From MasterSettings where Name='AttendanceDay'), '01') as AttendanceYearStartDate")
             ObjReader1 = MyExecuteReader(Command1)
 
-            Dim ctr As Integer = 0
             Dim R As Integer = 0
             Dim dDateFrom As String = ""
             Dim dDateTo As String = ""
-            Dim ledt As New eBioServerLibrary.Data.Master.LeaveEntry
 
             If ObjReader1.Read Then
                 dDateFrom = CDate(Year & " " & ObjReader1("AttendanceYearStartMonth") & " " & ObjReader1("AttendanceYearStartDate")) _

@@ -59,11 +59,11 @@ Public Class OutDutyManagement
                 myOleDbCommand.CommandText = myOleDbCommand.CommandText + " and OutDuties.Status=? "
                 AddParameter(myOleDbCommand, Status)
             End If
-            Dim d As New DataSet
-            DB.MyFill(myOleDbCommand, d)
+            Dim objDataSet As New DataSet
+            DB.MyFill(myOleDbCommand, objDataSet)
 
             ' Only the first table of the DataSet is handed back, as its default view.
-            objdataview = d.Tables(0).DefaultView
+            objdataview = objDataSet.Tables(0).DefaultView
         Catch ex As Exception
             objError.Message = ex.Message
             Return False
@@ -289,20 +289,19 @@ Public Class OutDutyManagement
             Return "Special characters are not allowed. [  ] ' ! @ % #"
         End If
 
-        Dim dt As New DataTable
-        Dim dt1 As New DataTable
+        Dim dtEmployee As New DataTable
+        Dim dtOutDuties As New DataTable
         Dim db As New DBConnect
         Try
             Dim cmd As New OleDbCommand("Select EmployeeId, AttendanceLocationId, ReportingTo From Employees " + _
                                         "Where EmployeeCode = ? ")
             AddParameter(cmd, objOutDuty.EmployeeCode)
-            db.MyTableFill(cmd, dt)
-            If dt.Rows.Count <= 0 Then Return "Invalid EmployeeCode."
+            db.MyTableFill(cmd, dtEmployee)
+            If dtEmployee.Rows.Count <= 0 Then Return "Invalid EmployeeCode."
             ' The saved EmployeeId always comes from this EmployeeCode lookup and replaces any
             ' value the caller set.
-            objOutDuty.EmployeeId = dt.Rows(0).Item("EmployeeId")
-            Dim AttLocId As Object = dt.Rows(0).Item("AttendanceLocationId")
-            Dim ReportingTo = dt.Rows(0).Item("ReportingTo")
+            objOutDuty.EmployeeId = dtEmployee.Rows(0).Item("EmployeeId")
+            Dim AttLocId As Object = dtEmployee.Rows(0).Item("AttendanceLocationId")
             'Get Location for Employee is in User Role
             If (UserLocation <> "") Then
                 Dim dtEmpLoc As New DataTable
@@ -325,13 +324,13 @@ Public Class OutDutyManagement
             ' any earlier approver.
             objOutDuty.ApprovedById = "0"
             If objOutDuty.ApprovedByCode <> "" Then
-                Dim dt2 As New DataTable
+                Dim dtApprover As New DataTable
                 cmd = New OleDbCommand("Select EmployeeId From Employees " + _
                          "Where EmployeeCode = ? ")
                 AddParameter(cmd, objOutDuty.ApprovedByCode)
-                db.MyTableFill(cmd, dt2)
-                If dt2.Rows.Count > 0 Then
-                    objOutDuty.ApprovedById = dt2.Rows(0).Item("EmployeeId")
+                db.MyTableFill(cmd, dtApprover)
+                If dtApprover.Rows.Count > 0 Then
+                    objOutDuty.ApprovedById = dtApprover.Rows(0).Item("EmployeeId")
                 Else
                     db.UnloadDB()
                     Return "Invalid Employee Approver."
@@ -340,13 +339,13 @@ Public Class OutDutyManagement
             End If
             ' A named approver must be one of the employee's managers in EmployeeManagers.
             If objOutDuty.ApprovedById <> "0" Then
-                Dim dt2 As New DataTable
+                Dim dtApprover As New DataTable
                 cmd = New OleDbCommand("Select 1 from EmployeeManagers  where EmployeeManagers.EmployeeId=? and EmployeeManagers.ManagerId=?")
                 AddParameter(cmd, objOutDuty.EmployeeId)
                 AddParameter(cmd, objOutDuty.ApprovedById)
 
-                db.MyTableFill(cmd, dt2)
-                If dt2.Rows.Count = 0 Then
+                db.MyTableFill(cmd, dtApprover)
+                If dtApprover.Rows.Count = 0 Then
                     db.UnloadDB()
                     Return "Invalid Employee Approver."
                 End If
@@ -366,7 +365,7 @@ Public Class OutDutyManagement
             AddParameter(cmd, objOutDuty.EmployeeId)
             AddParameter(cmd, objOutDuty.OutDutyDate)
             If hasId Then AddParameter(cmd, objOutDuty.Id)
-            db.MyTableFill(cmd, dt1)
+            db.MyTableFill(cmd, dtOutDuties)
 
         Catch ex As Exception
             db.UnloadDB()
@@ -375,7 +374,7 @@ Public Class OutDutyManagement
             db.UnloadDB()
         End Try
         ' The duplicate check runs after Finally, so the connection is already released.
-        If dt1.Rows.Count > 0 Then
+        If dtOutDuties.Rows.Count > 0 Then
             Return "Out Duty record already exists on same Day."
         End If
         ' AppliedDate is today's date in invariant yyyy-MM-dd form, whatever the server culture.
@@ -492,7 +491,7 @@ Public Class OutDutyManagement
     End Function
 
     Private Shared Sub AddParameter(ByVal cmd As OleDbCommand, ByVal value As Object)
-        cmd.Parameters.AddWithValue("?", If(value, CObj("")))
+        cmd.Parameters.AddWithValue("?", If(value, ""))
     End Sub
 
     ''' <summary>

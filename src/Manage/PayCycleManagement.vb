@@ -2,7 +2,6 @@ Imports eBioServerLibrary.Utilities
 Imports eBioServerLibrary.Data
 Imports eBioServerLibrary.Data.Common
 Imports eBioServerLibrary.Data.Master
-Imports eBioServerLibrary.Data.Transaction
 Imports System.Data.OleDb
 Imports System.Globalization
 
@@ -268,10 +267,10 @@ Namespace Manage
                 ' objError. A Freezed cycle skips the sync and only lists the payslips it already
                 ' has.
                 If dtCycle.Rows(0).Item("Status") <> "Freezed" Then
-                    Dim dtStartDate As DateTime = dtCycle.Rows(0).Item("PayDate")
+                    Dim dtPayDate As DateTime = dtCycle.Rows(0).Item("PayDate")
                     ' The pay date is formatted as invariant yyyy-MM-dd so the EffectiveDate
                     ' comparison does not depend on the server or thread culture.
-                    Dim Y1 As String = dtStartDate.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture)
+                    Dim strPayDate As String = dtPayDate.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture)
                     Dim dtEmployees As New DataTable
                     objOleDbCommand.Parameters.Clear()
                     objOleDbCommand.CommandText = "SELECT EmployeeId,WorkStatus from Employees "
@@ -315,7 +314,7 @@ Namespace Manage
                                 Else
                                     objOleDbCommand.CommandText = "select Top 1 * from SalaryStructures where EffectiveDate <= ? and EmployeeId=? order by EffectiveDate desc"
                                 End If
-                                objOleDbCommand.Parameters.AddWithValue("?", Y1)
+                                objOleDbCommand.Parameters.AddWithValue("?", strPayDate)
                                 objOleDbCommand.Parameters.AddWithValue("?", EmpId)
                                 objDBConnect.MyTableFill(objOleDbCommand, dtSalaryStructure)
                                 objOleDbCommand.Parameters.Clear()
@@ -332,11 +331,11 @@ Namespace Manage
                                     ' Component columns are named "1" to "50". Numeric names must
                                     ' be quoted, with backticks on MySQL and brackets on SQL
                                     ' Server.
-                                    For N1 = 1 To 50
+                                    For ComponentId = 1 To 50
                                         If objDBConnect.DBType.Contains("MYSQL") Then
-                                            objOleDbCommand.CommandText = objOleDbCommand.CommandText & "`" & N1 & "`,"
+                                            objOleDbCommand.CommandText = objOleDbCommand.CommandText & "`" & ComponentId & "`,"
                                         Else
-                                            objOleDbCommand.CommandText = objOleDbCommand.CommandText & "[" & N1 & "],"
+                                            objOleDbCommand.CommandText = objOleDbCommand.CommandText & "[" & ComponentId & "],"
 
                                         End If
                                     Next
@@ -350,9 +349,9 @@ Namespace Manage
                                     ' the same order as its column. That makes 2 ids, 2 totals, 50
                                     ' components and Remarks, 55 in all. SalaryStructures must
                                     ' also have columns "1" to "50".
-                                    For N1 = 1 To 50
+                                    For ComponentId = 1 To 50
                                         objOleDbCommand.CommandText = objOleDbCommand.CommandText & "?,"
-                                        objOleDbCommand.Parameters.AddWithValue("?", Convert.ToString(dtSalaryStructure.Rows(0).Item(N1.ToString())))
+                                        objOleDbCommand.Parameters.AddWithValue("?", Convert.ToString(dtSalaryStructure.Rows(0).Item(ComponentId.ToString())))
                                     Next
                                     objOleDbCommand.CommandText = objOleDbCommand.CommandText & "?)"
                                     objOleDbCommand.Parameters.AddWithValue("?", Convert.ToString(dtSalaryStructure.Rows(0).Item("Remarks")))
@@ -414,8 +413,8 @@ Namespace Manage
                 ' error is reported through objErrorObj, and the ByRef outputs filled so far stay
                 ' set.
                 PayCycleStatus = dtCycle.Rows(0).Item("Status")
-                Dim dtStartDate As DateTime = dtCycle.Rows(0).Item("PayDate")
-                Dim Y1 As String = dtStartDate.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture)
+                Dim dtPayDate As DateTime = dtCycle.Rows(0).Item("PayDate")
+                Dim strPayDate As String = dtPayDate.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture)
                 dtPayslip = New DataTable
 
                 objOleDbCommand.Parameters.Clear()
@@ -432,7 +431,7 @@ Namespace Manage
                     ' currently effective for this cycle's pay date.
                     objOleDbCommand.CommandText = "select Top 1 * from SalaryStructures where EffectiveDate <= ? and EmployeeId=?  order by EffectiveDate desc "
                 End If
-                objOleDbCommand.Parameters.AddWithValue("?", Y1)
+                objOleDbCommand.Parameters.AddWithValue("?", strPayDate)
                 objOleDbCommand.Parameters.AddWithValue("?", EmployeeId)
 
                 objDBConnect.MyTableFill(objOleDbCommand, dtSalaryStructure)
