@@ -725,8 +725,6 @@ Namespace Manage
                 ElseIf UserLocation <> "" Then
                     objOleDbcommand.CommandText = objOleDbcommand.CommandText & " where Employees.AttendanceLocationId in ( select LocationId from UserLocations where UserId=?) "
                     AddParameter(objOleDbcommand, UserId)
-                Else
-                    objOleDbcommand.CommandText = objOleDbcommand.CommandText
                 End If
                 ' Sorting by StringCode then NumericCode, both in one direction, keeps "A2" before
                 ' "A10" when the codes split into text and number.
@@ -1080,8 +1078,6 @@ Namespace Manage
                 ElseIf UserLocation <> "" Then
                     objOleDbcommand.CommandText = objOleDbcommand.CommandText & " where Employees.AttendanceLocationId in ( select LocationId from UserLocations where UserId=?) "
                     AddParameter(objOleDbcommand, UserId)
-                Else
-                    objOleDbcommand.CommandText = objOleDbcommand.CommandText
                 End If
 
                 objDataTable = New DataTable
@@ -1200,7 +1196,6 @@ Namespace Manage
                 Dim objOleDbcommand As New OleDbCommand
                 SetCommandText(objOleDbcommand, "SELECT Locations.Code,LocationEmployees.Settings " _
                 & " FROM LocationEmployees inner join Locations on LocationId=Locations.Id where LocationEmployees.EmployeeId=? order by Code", EmployeeId)
-                Dim objDataset As New DataSet
                 ' objdatatable is filled as passed in, so the caller must supply a DataTable.
                 objDb.MyTableFill(objOleDbcommand, objdatatable)
 
@@ -1222,7 +1217,6 @@ Namespace Manage
                 Dim objOleDbcommand As New OleDbCommand
                 Dim objDatatable As New DataTable
                 SetCommandText(objOleDbcommand, "select AllowedLimit from EmployeeLeaveLimits  where LeaveTypeId=? and EmployeeId=? and Year=?", LeaveTypeId, EmployeeId, Year)
-                Dim objDataset As New DataSet
                 objDb.MyTableFill(objOleDbcommand, objDatatable)
                 If objDatatable.Rows.Count > 0 Then
                     AllowedLimit = objDatatable.Rows(0).Item(0)
@@ -1320,7 +1314,6 @@ Namespace Manage
                     If manager <> "" Then
                         Dim managerId As String = "0"
                         Dim objdatatable As New DataTable
-                        objdatatable = New DataTable
                         SetCommandText(OleDbCommand, "select EmployeeId from Employees where EmployeeCode=?", manager)
                         objDb.MyTableFill(OleDbCommand, objdatatable)
                         If objdatatable.Rows.Count > 0 Then
