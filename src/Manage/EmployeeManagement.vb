@@ -1249,14 +1249,14 @@ Namespace Manage
             End If
 
             Dim objDb As New DBConnect()
-            Dim datLocation As New DataTable
+            Dim datLeaveLimit As New DataTable
             Try
 
                 Dim OleDbCommand As New OleDb.OleDbCommand
                 SetCommandText(OleDbCommand, "select Id from EmployeeLeaveLimits where EmployeeId=? and Year=? and LeaveTypeId=? ", objEmployeeLeaveLimit.EmployeeId, objEmployeeLeaveLimit.Year, objEmployeeLeaveLimit.LeaveTypeId)
-                objDb.MyTableFill(OleDbCommand, datLocation)
-                If datLocation.Rows.Count > 0 Then
-                    objEmployeeLeaveLimit.Id = datLocation.Rows(0).Item(0)
+                objDb.MyTableFill(OleDbCommand, datLeaveLimit)
+                If datLeaveLimit.Rows.Count > 0 Then
+                    objEmployeeLeaveLimit.Id = datLeaveLimit.Rows(0).Item(0)
                     SetCommandText(OleDbCommand, "Update EmployeeLeaveLimits set AllowedLimit = ? where Id=? ", objEmployeeLeaveLimit.AllowedLimit, objEmployeeLeaveLimit.Id)
                 Else
                     SetCommandText(OleDbCommand, "insert into EmployeeLeaveLimits (EmployeeId, Year, LeaveTypeId, AllowedLimit) values (?,?,?,?)", objEmployeeLeaveLimit.EmployeeId, objEmployeeLeaveLimit.Year, objEmployeeLeaveLimit.LeaveTypeId, objEmployeeLeaveLimit.AllowedLimit)
