@@ -14,13 +14,13 @@ Namespace Manage
             Try
                 ' Converts using the server's current culture, then stores the result as invariant
                 ' yyyy-MM-dd. An unparsable or empty value falls back to 2000-01-01.
-                Dim d As Date = CType(objMember.ExpiryFrom, String)
+                Dim d As Date = objMember.ExpiryFrom
                 objMember.ExpiryFrom = d.ToString("yyyy-MM-dd", System.Globalization.CultureInfo.InvariantCulture)
             Catch ex As Exception
                 objMember.ExpiryFrom = "2000-01-01"
             End Try
             Try
-                Dim d As Date = CType(objMember.ExpiryTo, String)
+                Dim d As Date = objMember.ExpiryTo
                 objMember.ExpiryTo = d.ToString("yyyy-MM-dd", System.Globalization.CultureInfo.InvariantCulture)
             Catch ex As Exception
                 ' An unparsable or empty end date becomes 3000-01-01, which effectively means no
