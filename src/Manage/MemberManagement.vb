@@ -63,47 +63,47 @@ Namespace Manage
                 ' two columns.
                 CommonFunctions.BreakStringIntoStringandNumber(objMember.MemberCode, objMember.StringCode, objMember.NumericCode)
                 Try
-                    Dim myCommand2 As New OleDbCommand
+                    Dim myCommand As New OleDbCommand
                     ' OleDb parameters are positional, so they must be added in the column order
                     ' of the insert below.
-                    AddParam(myCommand2, Trim(objMember.MemberName))
-                    AddParam(myCommand2, Trim(objMember.MemberCode))
-                    AddParam(myCommand2, Trim(objMember.Location))
-                    AddParam(myCommand2, Trim(objMember.Role))
-                    AddParam(myCommand2, objMember.VerificationType)
-                    AddParam(myCommand2, objMember.StringCode)
-                    AddParam(myCommand2, objMember.NumericCode)
-                    AddParam(myCommand2, objMember.MemberRFIDNumber)
-                    AddParam(myCommand2, objMember.ExpiryFrom)
-                    AddParam(myCommand2, objMember.ExpiryTo)
-                    AddParam(myCommand2, objMember.GroupId)
-                    AddParam(myCommand2, objMember.AttendanceLocation)
+                    AddParam(myCommand, Trim(objMember.MemberName))
+                    AddParam(myCommand, Trim(objMember.MemberCode))
+                    AddParam(myCommand, Trim(objMember.Location))
+                    AddParam(myCommand, Trim(objMember.Role))
+                    AddParam(myCommand, objMember.VerificationType)
+                    AddParam(myCommand, objMember.StringCode)
+                    AddParam(myCommand, objMember.NumericCode)
+                    AddParam(myCommand, objMember.MemberRFIDNumber)
+                    AddParam(myCommand, objMember.ExpiryFrom)
+                    AddParam(myCommand, objMember.ExpiryTo)
+                    AddParam(myCommand, objMember.GroupId)
+                    AddParam(myCommand, objMember.AttendanceLocation)
                     ' On MySQL the new id comes from last_insert_id(), which is per connection. It
                     ' must run on the same dBConnect before UnloadDB. SQL Server returns the id
                     ' from the insert itself through OUTPUT INSERTED.MemberId.
                     If dBConnect.DBType.Contains("MYSQL") Then
-                        myCommand2.CommandText = "Insert into Members(MemberName,MemberCode,Location,Role,VerificationType,StringCode,NumericCode,MemberRFIDNumber, ExpiryFrom,ExpiryTo, GroupId, AttendanceLocation,WorkStatus) " & _
+                        myCommand.CommandText = "Insert into Members(MemberName,MemberCode,Location,Role,VerificationType,StringCode,NumericCode,MemberRFIDNumber, ExpiryFrom,ExpiryTo, GroupId, AttendanceLocation,WorkStatus) " & _
                             "  values(?,?,?,?,?,?,?,?,?,?,?,?,'w' ) "
-                        dBConnect.MyExecuteNonQuery(myCommand2)
+                        dBConnect.MyExecuteNonQuery(myCommand)
                         ' The id query takes no parameters, so the insert's values must be removed
                         ' first.
-                        myCommand2.Parameters.Clear()
-                        myCommand2.CommandText = "select last_insert_id() "
-                        objMember.MemberId = dBConnect.MyExecuteScalar(myCommand2)
+                        myCommand.Parameters.Clear()
+                        myCommand.CommandText = "select last_insert_id() "
+                        objMember.MemberId = dBConnect.MyExecuteScalar(myCommand)
                     Else
-                        myCommand2.CommandText = "Insert into Members(MemberName,MemberCode,Location,Role,VerificationType,StringCode,NumericCode,MemberRFIDNumber, ExpiryFrom,ExpiryTo, GroupId, AttendanceLocation,WorkStatus) " & _
+                        myCommand.CommandText = "Insert into Members(MemberName,MemberCode,Location,Role,VerificationType,StringCode,NumericCode,MemberRFIDNumber, ExpiryFrom,ExpiryTo, GroupId, AttendanceLocation,WorkStatus) " & _
                             " output INSERTED.MemberId values(?,?,?,?,?,?,?,?,?,?,?,?,'w' ) "
-                        objMember.MemberId = dBConnect.MyExecuteScalar(myCommand2)
+                        objMember.MemberId = dBConnect.MyExecuteScalar(myCommand)
                     End If
 
                     ' The password is written in a separate update, once the new MemberId is
                     ' known.
                     If objMember.MemberDevicePassword <> "" Then
-                        myCommand2 = New OleDbCommand
-                        myCommand2.CommandText = "Update Members set MemberDevicePassword=? where MemberId=?"
-                        AddParam(myCommand2, objMember.MemberDevicePassword)
-                        AddParam(myCommand2, objMember.MemberId)
-                        dBConnect.MyExecuteNonQuery(myCommand2)
+                        myCommand = New OleDbCommand
+                        myCommand.CommandText = "Update Members set MemberDevicePassword=? where MemberId=?"
+                        AddParam(myCommand, objMember.MemberDevicePassword)
+                        AddParam(myCommand, objMember.MemberId)
+                        dBConnect.MyExecuteNonQuery(myCommand)
                     End If
                 Catch ex As Exception
                     objErrorObj.Message = ex.Message
@@ -246,23 +246,23 @@ Namespace Manage
         Public Shared Sub UpdateMemberPhoto(ByRef objMember As Data.Master.Member, ByRef objErrorObj As Common.ErrorObj)
             Dim dBConnect As New DBConnect
             Try
-                Dim myCommand4 As New OleDbCommand
-                myCommand4.CommandText = "select count(1) from MembersBio where BioName='AI' and MemberCode=?"
-                AddParam(myCommand4, objMember.MemberCode)
-                Dim MemberPhotoId As String = dBConnect.MyExecuteScalar(myCommand4)
-                myCommand4.Parameters.Clear()
+                Dim myCommand As New OleDbCommand
+                myCommand.CommandText = "select count(1) from MembersBio where BioName='AI' and MemberCode=?"
+                AddParam(myCommand, objMember.MemberCode)
+                Dim MemberPhotoId As String = dBConnect.MyExecuteScalar(myCommand)
+                myCommand.Parameters.Clear()
                 ' Keeps at most one AI face row per member code by inserting only when the count
                 ' is "0".
                 If MemberPhotoId = "0" Then
-                    myCommand4.CommandText = "insert into MembersBio (MemberCode, BioName, BioDescription, Bio) values (?,'AI','AI Face',?)"
-                    AddParam(myCommand4, objMember.MemberCode)
-                    AddParam(myCommand4, objMember.Photo)
-                    dBConnect.MyExecuteNonQuery(myCommand4)
+                    myCommand.CommandText = "insert into MembersBio (MemberCode, BioName, BioDescription, Bio) values (?,'AI','AI Face',?)"
+                    AddParam(myCommand, objMember.MemberCode)
+                    AddParam(myCommand, objMember.Photo)
+                    dBConnect.MyExecuteNonQuery(myCommand)
                 Else
-                    myCommand4.CommandText = "Update  MembersBio set Bio=?  where MemberCode = ? and BioName = 'AI' "
-                    AddParam(myCommand4, objMember.Photo)
-                    AddParam(myCommand4, objMember.MemberCode)
-                    dBConnect.MyExecuteNonQuery(myCommand4)
+                    myCommand.CommandText = "Update  MembersBio set Bio=?  where MemberCode = ? and BioName = 'AI' "
+                    AddParam(myCommand, objMember.Photo)
+                    AddParam(myCommand, objMember.MemberCode)
+                    dBConnect.MyExecuteNonQuery(myCommand)
                 End If
                 ' Re-queues the member on its devices so the changed photo is sent to them.
                 UpdateMemberAccess(objMember, objErrorObj)
@@ -495,9 +495,9 @@ Namespace Manage
                 Dim myCommand As New OleDbCommand
                 myCommand.CommandText = "SELECT BioName  FROM MembersBio where MemberCode=?"
                 AddParam(myCommand, MemberCode)
-                Dim dataTable4 As New DataTable
-                dBConnect.MyTableFill(myCommand, dataTable4)
-                For Each row In dataTable4.Rows
+                Dim bioDataTable As New DataTable
+                dBConnect.MyTableFill(myCommand, bioDataTable)
+                For Each row In bioDataTable.Rows
                     BioString += row(0) + ","
                 Next
             Catch ex As Exception
@@ -509,20 +509,20 @@ Namespace Manage
             Return BioString
         End Function
         Public Shared Function GetMemberAIFace(ByVal MemberCode As String, ByRef objError As Common.ErrorObj) As String
-            Dim r As String = ""
+            Dim AIFace As String = ""
             Dim dBConnect As New DBConnect
             Try
                 Dim myCommand As New OleDbCommand
                 myCommand.CommandText = "SELECT Bio  FROM MembersBio where MemberCode=? and BioName='AI'"
                 AddParam(myCommand, MemberCode)
-                Dim dataTable4 As New DataTable
-                dBConnect.MyTableFill(myCommand, dataTable4)
+                Dim bioDataTable As New DataTable
+                dBConnect.MyTableFill(myCommand, bioDataTable)
                 ' Returns "" when the member has no AI face. On failure the error text is returned
                 ' instead.
-                If dataTable4.Rows.Count > 0 Then
-                    r = dataTable4.Rows(0)(0)
+                If bioDataTable.Rows.Count > 0 Then
+                    AIFace = bioDataTable.Rows(0)(0)
                 Else
-                    r = ""
+                    AIFace = ""
                 End If
             Catch ex As Exception
                 objError.Message = ex.Message
@@ -530,7 +530,7 @@ Namespace Manage
             Finally
                 dBConnect.UnloadDB()
             End Try
-            Return r
+            Return AIFace
         End Function
         Public Shared Function GetMemberCodes(ByRef objDataTable As DataTable, ByVal Location As String, ByRef objError As Common.ErrorObj) As Object
             Dim dBConnect As New DBConnect
