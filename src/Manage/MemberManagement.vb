@@ -219,11 +219,11 @@ Namespace Manage
                 Dim Locations As String() = objMember.Location.Split(",")
                 For Each Location In Locations
                     If Location <> "" Then
-                        Dim memberDataTable = New DataTable
+                        Dim deviceDataTable = New DataTable
                         myCommand = New OleDbCommand("select DeviceId from Devices where Location=? ")
                         AddParam(myCommand, Location)
-                        dBConnect.MyTableFill(myCommand, memberDataTable)
-                        For Each row In memberDataTable.Rows
+                        dBConnect.MyTableFill(myCommand, deviceDataTable)
+                        For Each row In deviceDataTable.Rows
                             myCommand = New OleDbCommand("Delete from  DeviceMembers where MemberId=? and DeviceId=?")
                             AddParam(myCommand, objMember.MemberId)
                             AddParam(myCommand, row("DeviceId"))
@@ -249,11 +249,11 @@ Namespace Manage
                 Dim myCommand As New OleDbCommand
                 myCommand.CommandText = "select count(1) from MembersBio where BioName='AI' and MemberCode=?"
                 AddParam(myCommand, objMember.MemberCode)
-                Dim MemberPhotoId As String = dBConnect.MyExecuteScalar(myCommand)
+                Dim AIFaceCount As String = dBConnect.MyExecuteScalar(myCommand)
                 myCommand.Parameters.Clear()
                 ' Keeps at most one AI face row per member code by inserting only when the count
                 ' is "0".
-                If MemberPhotoId = "0" Then
+                If AIFaceCount = "0" Then
                     myCommand.CommandText = "insert into MembersBio (MemberCode, BioName, BioDescription, Bio) values (?,'AI','AI Face',?)"
                     AddParam(myCommand, objMember.MemberCode)
                     AddParam(myCommand, objMember.Photo)
@@ -555,7 +555,7 @@ Namespace Manage
 
         Public Shared Function GetMemberDeviceLogs(ByVal FromDate As String, ByVal ToDate As String, ByVal MemberCode As String, ByRef objError As Common.ErrorObj) As DataTable
             ' Stays Nothing if the failure happens before the table is created.
-            Dim dataset_Logs As DataTable = Nothing
+            Dim logsDataTable As DataTable = Nothing
             Dim dBConnect As New DBConnect
             Try
                 Dim myCommand As New OleDbCommand
@@ -568,14 +568,14 @@ Namespace Manage
                 If dBConnect.DBType.Contains("MYSQL") Then
                     myCommand.CommandText = myCommand.CommandText.Replace("with(nolock)", "")
                 End If
-                dataset_Logs = New DataTable
-                dBConnect.MyTableFill(myCommand, dataset_Logs)
+                logsDataTable = New DataTable
+                dBConnect.MyTableFill(myCommand, logsDataTable)
             Catch ex As Exception
                 objError.Message = ex.Message
             Finally
                 dBConnect.UnloadDB()
             End Try
-            Return dataset_Logs
+            Return logsDataTable
         End Function
 
         ''' <summary>
