@@ -240,7 +240,10 @@ Namespace Manage
                     End If
                 Next
 
-            Catch ex As Exception : objErrorObj.Message = ex.Message : Finally : dBConnect.UnloadDB()
+            Catch ex As Exception
+                objErrorObj.Message = ex.Message
+            Finally
+                dBConnect.UnloadDB()
             End Try
         End Sub
         Public Shared Sub UpdateMemberPhoto(ByRef objMember As Data.Master.Member, ByRef objErrorObj As Common.ErrorObj)
