@@ -158,16 +158,16 @@ Namespace Manage
                             remove = True
                         Else
                             For Each userLoc As String In userLocArr
-                                Dim shouldRemove As Boolean = False
+                                Dim found As Boolean = False
                                 If userLoc <> "" Then
                                     For Each loc As String In split
                                         If loc <> "" Then
                                             If loc.ToLower() = userLoc.ToLower() Then
-                                                shouldRemove = True
+                                                found = True
                                             End If
                                         End If
                                     Next
-                                    If shouldRemove = False Then
+                                    If found = False Then
                                         remove = True
                                     End If
                                 End If
