@@ -233,7 +233,7 @@ Namespace Manage
                 If objDt.Rows.Count > 0 Then
                     Dim InvalidCount As Integer = 0
                     Dim BlockTime As Date = Now
-                    Dim loginText As String = objDt.Rows(0)("LoginPassword")
+                    Dim storedPassword As String = objDt.Rows(0)("LoginPassword")
                     Dim expiryTime As String = IIf(IsDBNull(objDt.Rows(0)("Expiry")), "", objDt.Rows(0)("Expiry"))
                     Dim blockedTime As String = "0"
                     Dim blockInvalid As String = IIf(IsDBNull(objDt.Rows(0)("BlockInvalidLogin")), "0", objDt.Rows(0)("BlockInvalidLogin").ToString())
@@ -245,7 +245,7 @@ Namespace Manage
                         blockedTime = "0"
                     End If
 
-                    If ObjLoginUser.Password <> loginText Then
+                    If ObjLoginUser.Password <> storedPassword Then
                         If blockInvalid = "0" Then
                             GetLoginDetails = "Invalid Login Details."
                         Else
