@@ -27,8 +27,6 @@ Namespace Manage
                 ElseIf UserLocation <> "" Then
                     objCMD.CommandText = objCMD.CommandText & " where VisitorCards.LocationId in ( select LocationId from UserLocations where UserId = ?) "
                     AddParameter(objCMD, UserId)
-                Else
-                    objCMD.CommandText = objCMD.CommandText
                 End If
 
                 objCMD.CommandText = objCMD.CommandText & " order by VisitorCards.Name "
