@@ -208,23 +208,23 @@ Namespace Manage
                 AddParameter(objCMD, objVisitorCard.Id)
                 myDB.MyTableFill(objCMD, objDT)
                 For Each dr In objDT.Rows
-                    Dim objDT1 As New DataTable
+                    Dim objDevicesDT As New DataTable
                     objCMD = New OleDbCommand("select DeviceId from Devices where LocationId = ? ")
                     AddParameter(objCMD, dr("LocationId"))
-                    myDB.MyTableFill(objCMD, objDT1)
-                    For Each dr1 In objDT1.Rows
+                    myDB.MyTableFill(objCMD, objDevicesDT)
+                    For Each objDeviceDR In objDevicesDT.Rows
                         objCMD = New OleDbCommand("Delete from  DeviceVisitorCards where VisitorCardId = ? and DeviceId = ?")
                         AddParameter(objCMD, objVisitorCard.Id)
-                        AddParameter(objCMD, dr1("DeviceId"))
+                        AddParameter(objCMD, objDeviceDR("DeviceId"))
                         myDB.MyExecuteNonQuery(objCMD)
                         ' Rows with the same code are removed even when filed under another card
                         ' Id, so each device ends with one row for this code.
                         objCMD = New OleDbCommand("Delete from  DeviceVisitorCards where VisitorCardCode = ? and DeviceId = ?")
                         AddParameter(objCMD, objVisitorCard.VisitorCardCode)
-                        AddParameter(objCMD, dr1("DeviceId"))
+                        AddParameter(objCMD, objDeviceDR("DeviceId"))
                         myDB.MyExecuteNonQuery(objCMD)
                         objCMD = New OleDbCommand("insert into DeviceVisitorCards (DeviceId,VisitorCardId,VisitorCardCode, IsDirtyDateTime, SyncDate, Command, Status) values (?,?,?, '" & Now.ToString("yyyy-MM-dd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "', '', 'Add', 'Pending')")
-                        AddParameter(objCMD, dr1("DeviceId"))
+                        AddParameter(objCMD, objDeviceDR("DeviceId"))
                         AddParameter(objCMD, objVisitorCard.Id)
                         AddParameter(objCMD, objVisitorCard.VisitorCardCode)
                         myDB.MyExecuteNonQuery(objCMD)
