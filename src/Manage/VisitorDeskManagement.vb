@@ -20,8 +20,6 @@ Public Class VisitorDeskManagement : Inherits DatabaseConnection
             ElseIf UserLocation <> "" Then
                 objdatacommand.CommandText += " where VisitorDesks.LocationId in ( select LocationId from UserLocations where UserId=?) "
                 objdatacommand.Parameters.AddWithValue("?", UserId)
-            Else
-                objdatacommand.CommandText += ""
             End If
             objdatacommand.CommandText += " order by VisitorDesks.Name "
             Dim ds As New DataSet
