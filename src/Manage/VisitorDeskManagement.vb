@@ -84,7 +84,7 @@ Public Class VisitorDeskManagement : Inherits DatabaseConnection
                 Return
             End If
 
-            Dim objdatacommand As New OleDb.OleDbCommand
+            Dim objdatacommand As OleDb.OleDbCommand
             Dim strSql As String
             If objVisitorDesk.Password <> "" Then
                 strSql = "Update VisitorDesks set UUID=?,   Name=?,LocationId=?,LoginName=?, Password=? where (Id = ?)"

@@ -112,7 +112,7 @@ Public Class VisitorLogsManagement : Inherits DatabaseConnection
                 Return
             End If
 
-            Dim objdatacommand As New OleDb.OleDbCommand
+            Dim objdatacommand As OleDb.OleDbCommand
             Dim strSql As String
             strSql = "Update VisitorLogs set  Name=?,ContactNumber=?,Email=?,Purpose=?,ToMeetId=?,Photo=?,Company=?,Designation=?,VisitorCardId=?,InDate=?,OutDate=?,Remarks=?,Status=?,VisitorDeskId=?,LocationId=? where Id=?"
 
