@@ -129,7 +129,6 @@ Public Class VisitorLogsManagement : Inherits DatabaseConnection
     End Sub
 
     Public Shared Function ValidateVisitorLog(ByVal objVisitorLog As VisitorLog)
-        Dim ErrorString As String = ""
         Dim objDBConnect As New DBConnect
         Try
             Dim objdatacommand As New OleDbCommand("Select EmployeeId From Employees Where EmployeeCode =? ")
@@ -205,7 +204,7 @@ Public Class VisitorLogsManagement : Inherits DatabaseConnection
             Return "Special characters are not allowed. [  ] ' ! @ % #"
         End If
 
-        Return ErrorString
+        Return ""
     End Function
 
     Public Shared Function CheckSpecialCharacters(ByRef str As String, Optional ByVal ExludeAt As Boolean = False) As Boolean
