@@ -1,5 +1,4 @@
 Imports eBioServerLibrary.Data.Common
-Imports eBioServerLibrary.Data.Payroll
 Imports System.Data.OleDb
 Imports System.Data
 Imports System.Data.SqlClient
