@@ -20,8 +20,6 @@ Public Class VisitorDeskManagement : Inherits DatabaseConnection
             ElseIf UserLocation <> "" Then
                 objdatacommand.CommandText += " where VisitorDesks.LocationId in ( select LocationId from UserLocations where UserId=?) "
                 objdatacommand.Parameters.AddWithValue("?", UserId)
-            Else
-                objdatacommand.CommandText += ""
             End If
             objdatacommand.CommandText += " order by VisitorDesks.Name "
             Dim ds As New DataSet
@@ -86,7 +84,7 @@ Public Class VisitorDeskManagement : Inherits DatabaseConnection
                 Return
             End If
 
-            Dim objdatacommand As New OleDb.OleDbCommand
+            Dim objdatacommand As OleDb.OleDbCommand
             Dim strSql As String
             If objVisitorDesk.Password <> "" Then
                 strSql = "Update VisitorDesks set UUID=?,   Name=?,LocationId=?,LoginName=?, Password=? where (Id = ?)"
